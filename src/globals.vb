@@ -2756,7 +2756,7 @@ Partial Module globals
         l.Quality = quality
         l.PitchAndFamily = LogFontPitchAndFamily.Default
         l.FaceName = family
-        Return Font.FromLogFont(l)
+        Return New Font(l.FaceName, l.Height, If(l.Weight >= LogFontWeight.SemiBold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Pixel)
 
     End Function
 

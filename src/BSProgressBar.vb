@@ -1,0 +1,3 @@
+Public Class BSProgressBar
+    Inherits Control
+End Class

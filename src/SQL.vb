@@ -1,0 +1,4 @@
+Public Module SQL
+End Module
+Public Class sqlcommon
+End Class

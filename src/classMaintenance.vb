@@ -1,0 +1,6 @@
+Public Class classMaintenance
+    Public Class classServiceInspection
+        Public Class classEvent
+        End Class
+    End Class
+End Class

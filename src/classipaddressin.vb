@@ -1,0 +1,6 @@
+Public Class classipaddressin
+    Public Enum ipaddressinaction
+        quit
+        enter
+    End Enum
+End Class

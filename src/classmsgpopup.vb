@@ -1,0 +1,2 @@
+Public Class classmsgpopup
+End Class

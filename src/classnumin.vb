@@ -1,0 +1,6 @@
+Public Class classnumin
+    Public Enum actionresults
+        quit
+        entered
+    End Enum
+End Class

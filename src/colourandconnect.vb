@@ -1,0 +1,4 @@
+Public Module colourandconnect
+    Public Class usbdisk
+    End Class
+End Module

@@ -1,0 +1,2 @@
+Public Class structlang
+End Class
