@@ -360,15 +360,22 @@ Partial Module globals
 
     Public Sub main()
 
+        createfonts()
         renderbuttons()
         setupmenuicons()
+        init7segbitmaps()
+        createpeltiericons()
+        frmBlankScreen.Show()
 
-        ' This loop has no exit, so main never returns. Each pass shows the three forms modally in
-        ' turn.
+        ' This loop has no exit, so main never returns. Each pass is one power-on: the loader, the
+        ' instrument switched on, the measurement display until it is switched off, then standby.
         Do
-            frmOldDisplay.ShowDialog()
-            frm_UIAlphaEntry.ShowDialog()
-            frm_UINumericEntry.ShowDialog()
+            Dim loader As New frmPowerUpLoading
+            loader.ShowDialog()
+            poweron()
+            frmMeasDisp = New frmMeasurementDisplay
+            frmMeasDisp.ShowDialog()
+            frmBlankScreen.standby()
         Loop
 
 

@@ -1,0 +1,4 @@
+Partial Public Module colourandconnect
+    Public Class usbdisk
+    End Class
+End Module

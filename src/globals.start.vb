@@ -1,0 +1,44 @@
+Imports Microsoft.WindowsCE.Forms
+
+''' <summary>
+''' The part of globals that the start needs: the measurement display on screen, the serial port,
+''' and the fonts that every screen draws with.
+''' </summary>
+Partial Module globals
+
+    ''' <summary>
+    ''' The measurement display on screen. The measuring thread reaches it through this variable,
+    ''' because a default instance would be a new form on that thread.
+    ''' </summary>
+    Public frmMeasDisp As frmMeasurementDisplay
+
+    ''' <summary>
+    ''' Serial port for the printer, the CSV output and remote commands. Its name is the setting
+    ''' ADP600_SERIALPORT (COM1 on the instrument); it stays closed when the port cannot be opened.
+    ''' </summary>
+    Public ComPort1 As New System.IO.Ports.SerialPort(If(Environment.GetEnvironmentVariable("ADP600_SERIALPORT"), "COM1"), 9600)
+
+    Public Sub createfonts()
+        ftmenubutton = CreateFont(stdfontface, stdfontsize, LogFontWeight.Bold, LogFontQuality.ClearType)
+        ftmenuvalue = CreateFont(stdfontface, stdfontsize, LogFontWeight.Normal, LogFontQuality.ClearType)
+        ftsmallnarrowfont = CreateFont(stdnarrowfontface, stdfontsize - 4, LogFontWeight.Normal, LogFontQuality.ClearType)
+        ftsmallfontnotbold = CreateFont(stdfontface, stdfontsize - 4, LogFontWeight.Normal, LogFontQuality.ClearType)
+        ftboldarial = CreateFont("Arial", stdfontsize, LogFontWeight.Bold, LogFontQuality.ClearType)
+        ftregulararial = CreateFont("Arial", stdfontsize, LogFontWeight.Normal, LogFontQuality.ClearType)
+        ftmenuwesternbutton = CreateFont(stdwestfontface, stdfontsize, LogFontWeight.Bold, LogFontQuality.ClearType)
+        ftmenuwesternvalue = CreateFont(stdwestfontface, stdfontsize, LogFontWeight.Normal, LogFontQuality.ClearType)
+    End Sub
+
+    ''' <summary>Opens the serial port, switches the instrument on and starts the header clock.</summary>
+    Public Sub poweron()
+        If Not ComPort1.IsOpen Then
+            Try
+                ComPort1.Open()
+            Catch ex As Exception
+            End Try
+        End If
+        galravelstartup.poweron()
+        frmBlankScreen.timerDrawInfoHeader.Enabled = True
+    End Sub
+
+End Module
