@@ -65,9 +65,9 @@ Public Class classmenu
 
     ''' <summary>
     ''' Loads title, count, row names and flags of preset menu index from the language data
-    ''' (lang.menupreset: 0 title, 1 count, 2-11 names, 12 flags). init (on Load) also puts the
-    ''' cursor at the top; afterwards the rows are renamed (a dialog may have changed the language)
-    ''' and cursor, values and flags are kept.
+    ''' (lang.menupreset: 0 title, 1 count, 2-11 names, 12 flags). init (on Load) also clears the
+    ''' values and puts the cursor at the top; later calls (a dialog may have changed the language)
+    ''' keep the values and the cursor.
     ''' </summary>
     Public Sub presetmenu(ByVal index As Integer, ByVal init As Boolean)
         Dim fields() As String = lang.menupreset(index)
@@ -75,13 +75,9 @@ Public Class classmenu
         title = fields(MENUSETUP_TITLES)
         If IsNumeric(fields(MENUSETUP_NOOFITEMS)) Then count = CInt(fields(MENUSETUP_NOOFITEMS))
         For i As Integer = 0 To 9
-            If init Then
-                Dim f As Integer = 0
-                If i < flags.Length AndAlso IsNumeric(flags(i)) Then f = CInt(flags(i))
-                item(i).setup(fields(MENUSETUP_ITEMS + i), f, "", 0)
-            Else
-                item(i).name = fields(MENUSETUP_ITEMS + i)
-            End If
+            Dim f As Integer = 0
+            If i < flags.Length AndAlso IsNumeric(flags(i)) Then f = CInt(flags(i))
+            item(i).setup(fields(MENUSETUP_ITEMS + i), f, If(init, "", item(i).value), 0)
         Next
         If init Then
             curpos = 0
@@ -218,8 +214,7 @@ Public Class classmenu
         ElseIf (it.flags And menuflags.value) <> 0 And it.value <> "" Then
             valuewidth = 190
         End If
-        Dim dummy As New Bitmap(1, 1)
-        drawmenuiconbutton(bm, it.icon, buttoncolouropt, state, it.name, id + 1, ftmenubutton, 20, dummy)
+        drawmenuiconbutton(bm, it.icon, buttoncolouropt, state, it.name, id + 1, ftmenubutton, 20)
         Dim g As Graphics = Graphics.FromImage(bm)
         If valuewidth > 0 Then
             Dim face As Color = buttoncolours(buttoncolouropt, state, buttonpart.face)

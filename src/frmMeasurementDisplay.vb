@@ -1464,7 +1464,7 @@ Public Class frmMeasurementDisplay
         Dim reading As Integer
         Dim difference As TimeSpan
 
-        If ComPort1.BytesToRead > 0 Then
+        If ComPort1.IsOpen AndAlso ComPort1.BytesToRead > 0 Then
             serialinterface(ComPort1)
         End If
 

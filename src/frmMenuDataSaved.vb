@@ -827,4 +827,21 @@ Partial Public Class frmMenuDataSaved
 
 #End Region
 
+
+    Private Sub updateUp(ByVal buttonstate As Integer)
+        drawiconbutton(picUp, buttonstate, "", MENUICONS_UP, True, buttoncolouropt)
+    End Sub
+
+    Private Sub updateDown(ByVal buttonstate As Integer)
+        drawiconbutton(picDown, buttonstate, "", MENUICONS_DOWN, True, buttoncolouropt)
+    End Sub
+
+    Private Sub updateOption(ByVal buttonstate As Integer)
+        drawiconbutton(picOption, buttonstate, "", MENUICONS_SETUP, True, buttoncolouropt)
+    End Sub
+
+    Private Sub updateView(ByVal buttonstate As Integer)
+        drawiconbutton(picView, buttonstate, "", MENUICONS_INFO, True, buttoncolouropt)
+    End Sub
+
 End Class

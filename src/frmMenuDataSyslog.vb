@@ -645,4 +645,21 @@ Public Class frmMenuDataSyslog
     Private Sub picOption_Click(ByVal sender As Object, ByVal e As EventArgs) Handles picOption.Click
 
     End Sub
+
+    Private Sub updateUp(ByVal buttonstate As Integer)
+        drawiconbutton(picUp, buttonstate, "", MENUICONS_UP, True, buttoncolouropt)
+    End Sub
+
+    Private Sub updateDown(ByVal buttonstate As Integer)
+        drawiconbutton(picDown, buttonstate, "", MENUICONS_DOWN, True, buttoncolouropt)
+    End Sub
+
+    Private Sub updateOption(ByVal buttonstate As Integer)
+        drawiconbutton(picOption, buttonstate, "", MENUICONS_SETUP, True, buttoncolouropt)
+    End Sub
+
+    Private Sub updateView(ByVal buttonstate As Integer)
+        drawiconbutton(picView, buttonstate, "", MENUICONS_INFO, True, buttoncolouropt)
+    End Sub
+
 End Class

@@ -363,7 +363,7 @@ Public Class frmMenuSetupUsersCustom
 
         picButDown.Location = New Point(389, 598)
         picButDown.Size = New Size(76, 76)
-        picButUp.Tag = -4
+        picButDown.Tag = -4
 
 
         Me.Controls.Add(picHeader)
@@ -820,5 +820,32 @@ Public Class frmMenuSetupUsersCustom
 
 
 #End Region
+
+
+    Private Sub updateUp(ByVal buttonstate As Integer)
+        drawiconbutton(picButUp, buttonstate, "", MENUICONS_UP, True, buttoncolouropt)
+    End Sub
+
+    Private Sub updateDown(ByVal buttonstate As Integer)
+        drawiconbutton(picButDown, buttonstate, "", MENUICONS_DOWN, True, buttoncolouropt)
+    End Sub
+
+    ''' <summary>
+    ''' The scrollbar with its handle where touchedScrollHandle finds it; state 2 while dragged.
+    ''' </summary>
+    Private Sub updateScrollbar(ByVal buttonstate As Integer)
+        If menus.count < 1 Then Exit Sub
+        Dim g As Graphics = Graphics.FromImage(bmscrollbar)
+        Dim tpos As Integer = (menus.toppos / menus.count) * (bmscrollbar.Height - 4)
+        Dim theight As Integer = (7 / menus.count) * (bmscrollbar.Height - 4)
+        g.Clear(mainbackcolour)
+        g.DrawRectangle(New Pen(sbtextonform.Color), 0, 0, bmscrollbar.Width - 1, bmscrollbar.Height - 1)
+        Dim handle As New Bitmap(bmscrollbar.Width - 4, Math.Max(26, theight))
+        drawblankbutton(handle, bmbuttonsblank(buttoncolouropt, buttonstate))
+        g.DrawImage(handle, 2, tpos + 2)
+        g.Dispose()
+        picScrollbar.Image = bmscrollbar
+        picScrollbar.Refresh()
+    End Sub
 
 End Class

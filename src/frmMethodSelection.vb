@@ -245,4 +245,39 @@ Public Class frmMethodSelection
         End If
         keyheld = ""
     End Sub
+    Private Sub frmMethodSelection_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        selectedmethod = methods.items(methods.selected).name
+        alist.topitem = 0
+        availablemethods()
+        For idx As Integer = 0 To 3
+            drawfilterbutton(idx, idx, 1, filterselected(idx))
+            returnpicButFilter(idx).Image = bmFilter(idx)
+        Next
+        drawmethodlist()
+        bmquit = New Bitmap(picMenuCaption.Width, picMenuCaption.Height)
+        drawiconbutton(bmquit, 1, lang.dialogs(79), MENUICONS_NONE, True, buttoncolouropt)
+        picMenuCaption.Image = bmquit
+        bmquit = New Bitmap(picQuit.Width, picQuit.Height)
+        drawiconbutton(bmquit, 1, "", MENUICONS_REDQUIT, True, buttoncolouropt)
+        picQuit.Image = bmquit
+    End Sub
+    Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
+        bmquit = New Bitmap(picQuit.Width, picQuit.Height)
+        drawiconbutton(bmquit, 2, "", MENUICONS_REDQUIT, True, buttoncolouropt)
+        picQuit.Image = bmquit
+    End Sub
+    Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp
+        Me.DialogResult = Windows.Forms.DialogResult.OK
+    End Sub
+    ''' <summary>
+    ''' The category name at the top of the button and its check box below (drawfilterstatus).
+    ''' </summary>
+    Private Sub drawfilterbutton(ByVal index As Integer, ByVal colour As Integer, ByVal state As Integer, ByVal selected As Boolean)
+        bmFilter(index) = New Bitmap(100, 76)
+        drawiconbutton(bmFilter(index), state, "", MENUICONS_NONE, True, colour)
+        Dim g As Graphics = Graphics.FromImage(bmFilter(index))
+        g.DrawString(catagoriesnames(index), ftsmallnarrowfont, sbenabledtext, New RectangleF(0, 12, 100, 28), New StringFormat() With {.Alignment = StringAlignment.Center})
+        drawfilterstatus(g, bmFilter(index), selected)
+        g.Dispose()
+    End Sub
 End Class

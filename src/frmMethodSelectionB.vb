@@ -382,4 +382,58 @@ Partial Public Class frmMethodSelectionB
     Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
         picHeader.Image = headerbitmap
     End Sub
+    Private Sub frmMenuSetupReadingRecurrance_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+        selectedmethod = methods.items(methods.selected).name
+        alist.topitem = 0
+        availablemethods()
+        For x As Integer = 0 To 3
+            drawfilterbutton(x, catagoriescolours(x), 1, filterselected(x))
+            returnpicButFilter(x).Image = bmFilter(x)
+        Next
+        bmscrollbar = New Bitmap(picScrollbar.Width, picScrollbar.Height)
+        drawleftbutton(1)
+        drawrightbutton(1)
+        drawScrollBar()
+        drawmethodlist()
+        drawiconbutton(bmquit, 1, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
+        picQuit.Image = bmquit
+        timerUpdateHeader.Interval = 1000
+        timerUpdateHeader.Enabled = True
+    End Sub
+    Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        drawiconbutton(bmquit, 2, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
+        picQuit.Image = bmquit
+    End Sub
+    Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        timerUpdateHeader.Enabled = False
+        Me.DialogResult = Windows.Forms.DialogResult.OK
+    End Sub
+    ''' <summary>
+    ''' The category name at the top of the button and its check box below (drawsmallcheckstatus).
+    ''' </summary>
+    Private Sub drawfilterbutton(ByVal index As Integer, ByVal colour As Integer, ByVal state As Integer, ByVal selected As Boolean)
+        bmFilter(index) = New Bitmap(100, 76)
+        drawiconbutton(bmFilter(index), state, "", MENUICONS_NONE, True, colour)
+        Dim g As Graphics = Graphics.FromImage(bmFilter(index))
+        g.DrawString(catagoriesnames(index), ftsmallnarrowfont, sbenabledtext, New RectangleF(0, 12, 100, 28), New StringFormat() With {.Alignment = StringAlignment.Center})
+        drawsmallcheckstatus(g, bmFilter(index), selected)
+        g.Dispose()
+    End Sub
+    ''' <summary>
+    ''' Disabled (Tag "disabled") when the view is at the first column or shows the last item.
+    ''' </summary>
+    Private Sub drawleftbutton(ByVal state As Integer)
+        If alist.topitem <= 0 Then state = 0
+        picButLeft.Tag = If(state = 0, "disabled", "")
+        bmleft = New Bitmap(picButLeft.Width, picButLeft.Height)
+        drawiconbutton(bmleft, state, "", MENUICONS_LEFT, True, buttoncolouropt)
+        picButLeft.Image = bmleft
+    End Sub
+    Private Sub drawrightbutton(ByVal state As Integer)
+        If alist.topitem + 10 >= countavailablemethods() Then state = 0
+        picButRight.Tag = If(state = 0, "disabled", "")
+        bmright = New Bitmap(picButRight.Width, picButRight.Height)
+        drawiconbutton(bmright, state, "", MENUICONS_RIGHT, True, buttoncolouropt)
+        picButRight.Image = bmright
+    End Sub
 End Class

@@ -542,4 +542,9 @@ Public Class frm_UIAlphaEntry
         picHeader.Image = headerbitmap
     End Sub
 
+    Private Sub updateCase(ByVal buttonstate As Integer)
+        drawiconbutton(bmcase, buttonstate, If(caseopt = 0, "ABC", "abc"), 0, True, buttoncolouropt)
+        picCase.Image = bmcase
+    End Sub
+
 End Class

@@ -787,4 +787,39 @@ Public Class frm_UIAlphaEntryFull
         picSelect.Image = bmselect
     End Sub
 
+    ''' <summary>
+    ''' Draws a key with its caption (and its held character small); False for a key with no
+    ''' caption, which then does nothing.
+    ''' </summary>
+    Private Function updatekey(ByVal picKey As PictureBox, ByVal buttonstate As Integer) As Boolean
+        Dim caption As String = keycaption(picKey)
+        If caption = "" Then Return False
+        Dim bm As New Bitmap(picKey.Width, picKey.Height)
+        drawbutton(bm, bmbuttonsblank(buttoncolouropt, buttonstate), caption, sbenabledtext, ftmenubutton, keycaptionheld(picKey).Trim)
+        picKey.Image = bm
+        Return True
+    End Function
+
+    Private Sub updateCase(ByVal buttonstate As Integer)
+        Dim caption As String
+        If charset = CHARSET_NUMBERS Then
+            caption = numopts(shiftopt Xor 1, 0).Substring(0, 1) & numopts(shiftopt Xor 1, 1).Substring(0, 1)
+        Else
+            caption = If(shiftopt = SHIFTOPT_UPPER, "ABC", "abc")
+        End If
+        drawiconbutton(bmcase, buttonstate, caption, 0, True, buttoncolouropt)
+        picCase.Image = bmcase
+    End Sub
+
+    Private Sub updateBackspaceButton(ByVal buttonstate As Integer)
+        drawbuttonwithimageright(bmbackspace, lang.keyrefs(15), 24, buttonstate, True)
+        picBackspace.Image = bmbackspace
+    End Sub
+
+    ''' <summary>Shows the pad the key switches to.</summary>
+    Private Sub updateCharsetButton(ByVal buttonstate As Integer)
+        drawiconbutton(bmcharset, buttonstate, If(charset = CHARSET_LETTERS, "123", "ABC"), 0, True, buttoncolouropt)
+        picCharset.Image = bmcharset
+    End Sub
+
 End Class

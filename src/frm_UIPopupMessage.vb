@@ -372,4 +372,21 @@ Public Class frm_UIPopupMessage
     Private Sub picQuit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles picQuit.Click
 
     End Sub
+
+    ''' <summary>Option n: its caption and icon (msgpopup.softIcons) on bmoptionN.</summary>
+    Private Sub drawOption(ByVal n As Integer, ByVal bm As Bitmap, ByVal pic As PictureBox, ByVal buttonstate As Integer)
+        If bm Is Nothing Then Exit Sub
+        drawiconbutton(bm, buttonstate, msgpopup.softCaptions(n), msgpopup.softIcons(n), True, buttoncolouropt)
+        pic.Image = bm
+        pic.Refresh()
+    End Sub
+    Private Sub drawOption0(ByVal buttonstate As Integer)
+        drawOption(0, bmoption0, picOption0, buttonstate)
+    End Sub
+    Private Sub drawOption1(ByVal buttonstate As Integer)
+        drawOption(1, bmoption1, picOption1, buttonstate)
+    End Sub
+    Private Sub drawOption2(ByVal buttonstate As Integer)
+        drawOption(2, bmoption2, picOption2, buttonstate)
+    End Sub
 End Class

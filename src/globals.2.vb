@@ -1,3 +1,5 @@
+Imports Microsoft.WindowsCE.Forms
+
 ''' <summary>
 ''' Icons the menus, lists and headers name. back, home, settings and tick are menuicons rows;
 ''' info, stop and warning are msgpopup icons (rows of bm_msgboxicons).
@@ -123,7 +125,9 @@ Partial Module globals
         Dim tw As Integer = bm.Width - 16
         Dim icon As Bitmap = menuicon(buttonicon, buttoncolour, buttonstate)
         If Not icon Is Nothing Then
-            If iconleft Then
+            If If(buttontext, "") = "" Then
+                g.DrawImage(icon, (bm.Width - icon.Width) \ 2, (bm.Height - icon.Height) \ 2)
+            ElseIf iconleft Then
                 g.DrawImage(icon, 8, (bm.Height - icon.Height) \ 2)
                 tx = 8 + icon.Width + 4
             Else

@@ -12,6 +12,9 @@ Partial Module globals
     ''' </summary>
     Public frmMeasDisp As frmMeasurementDisplay
 
+    ''' <summary>The PDF writer of every report.</summary>
+    Public pdfoutput As New classpdfoutput
+
     ''' <summary>
     ''' Serial port for the printer, the CSV output and remote commands. Its name is the setting
     ''' ADP600_SERIALPORT (COM1 on the instrument); it stays closed when the port cannot be opened.

@@ -7,7 +7,8 @@
 Imports System.IO
 Imports PdfSharp.Drawing
 Imports PdfSharp.Fonts
-Imports PdfSharp.Pdf
+Imports XDocument = PdfSharp.Pdf.PdfDocument
+Imports XPage = PdfSharp.Pdf.PdfPage
 
 Namespace O2S.Components.PDF4NET
 
@@ -23,7 +24,7 @@ Namespace O2S.Components.PDF4NET
 
     Public Class PDFDocument
         Implements IDisposable
-        Private doc As New PdfDocument
+        Private doc As New XDocument
         Private pages As New List(Of PDFPage)
         Public SecurityManager As Security.PDFSecurityManager
         Public DocumentInformation As PDFDocumentInformation
@@ -57,10 +58,10 @@ Namespace O2S.Components.PDF4NET
     End Class
 
     Public Class PDFPage
-        Private page As PdfPage
+        Private page As XPage
         Private xcanvas As PDFGraphics
 
-        Friend Sub New(ByVal p As PdfPage)
+        Friend Sub New(ByVal p As XPage)
             page = p
         End Sub
 
@@ -217,6 +218,7 @@ Namespace O2S.Components.PDF4NET
 
                 ''' <summary>Width in points.</summary>
                 Public Function MeasureString(ByVal text As String) As Double
+                    MeasureString = 0
                     If measurer Is Nothing Then measurer = XGraphics.CreateMeasureContext(New XSize(595, 842), XGraphicsUnit.Point, XPageDirection.Downwards)
                     For Each part As KeyValuePair(Of String, XFont) In parts(text)
                         MeasureString += measurer.MeasureString(part.Key, part.Value).Width
@@ -314,11 +316,11 @@ Namespace O2S.Components.PDF4NET
             Public AllowAccessibilityExtractContent As Boolean = True
             Public AllowAssembleDocument As Boolean = True
 
-            Friend Sub apply(ByVal doc As PdfDocument)
+            Friend Sub apply(ByVal doc As XDocument)
                 Dim settings As PdfSharp.Pdf.Security.PdfSecuritySettings = doc.SecuritySettings
                 settings.UserPassword = System.Text.Encoding.ASCII.GetString(UserPassword)
                 settings.OwnerPassword = System.Text.Encoding.ASCII.GetString(OwnerPassword)
-                settings.SecurityHandler.SetEncryptionToV2With128Bits()
+                doc.SecurityHandler.SetEncryptionToV2With128Bits()
                 settings.PermitPrint = AllowPrint
                 settings.PermitFullQualityPrint = FullQualityPrint
                 settings.PermitModifyDocument = AllowModifyDocument

@@ -1,0 +1,15 @@
+#!/bin/bash
+# Starts ADP600 on this machine: builds it if needed, seeds Mono's registry with the Windows CE keys
+# the instrument's host provides (src/Registry), then runs the program under Mono.
+# ./run.sh --headless runs it inside Xvfb (screenshots: xwd -root -display ...).
+set -e
+cd "$(dirname "$0")"
+exe=src/bin/Debug/net48/ADP600.exe
+[ -f "$exe" ] || dotnet build src/ADP600.vbproj
+mkdir -p ~/.mono/registry && cp -rn src/Registry/. ~/.mono/registry/
+export MONO_IOMAP=all MONO_REGISTRY_PATH=~/.mono/registry LANG=en_GB.UTF-8
+if [ "$1" = "--headless" ]; then
+  exec xvfb-run -a -s "-screen 0 480x800x24" mono "$exe"
+else
+  exec mono "$exe"
+fi

@@ -1,0 +1,3 @@
+Public Class frmMenuSetupMethodSettings
+    Inherits frm_UIMenuTemplate
+End Class

@@ -1,0 +1,3 @@
+Public Class frmMenuSetupReading
+    Inherits frm_UIMenuTemplate
+End Class

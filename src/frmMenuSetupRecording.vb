@@ -1,0 +1,3 @@
+Public Class frmMenuSetupRecording
+    Inherits frm_UIMenuTemplate
+End Class

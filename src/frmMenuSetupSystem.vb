@@ -1,0 +1,3 @@
+Public Class frmMenuSetupSystem
+    Inherits frm_UIMenuTemplate
+End Class

@@ -1,0 +1,3 @@
+Public Class frmMenuSetupSystemTimeSet
+    Inherits frm_UIMenuTemplate
+End Class

@@ -1,0 +1,3 @@
+Public Class frmMenuSetupWizard
+    Inherits frm_UIMenuTemplate
+End Class

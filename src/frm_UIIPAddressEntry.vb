@@ -1,0 +1,3 @@
+Public Class frm_UIIPAddressEntry
+    Inherits System.Windows.Forms.Form
+End Class

@@ -1,0 +1,3 @@
+Public Class frm_UIListDialog
+    Inherits System.Windows.Forms.Form
+End Class

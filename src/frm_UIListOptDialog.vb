@@ -1,0 +1,3 @@
+Public Class frm_UIListOptDialog
+    Inherits System.Windows.Forms.Form
+End Class

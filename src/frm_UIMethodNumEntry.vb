@@ -1,0 +1,3 @@
+Public Class frm_UIMethodNumEntry
+    Inherits System.Windows.Forms.Form
+End Class

@@ -1,0 +1,3 @@
+Public Class frm_UINumericEntry
+    Inherits System.Windows.Forms.Form
+End Class

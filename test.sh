@@ -1,0 +1,18 @@
+#!/bin/bash
+# Builds the program and its tests, then runs the tests under Mono inside Xvfb (xunit's console runner).
+set -eo pipefail
+cd "$(dirname "$0")"
+dotnet build tests/ADP600.Tests/ADP600.Tests.vbproj
+mkdir -p ~/.mono/registry && cp -rn src/Registry/. ~/.mono/registry/
+export MONO_IOMAP=all MONO_REGISTRY_PATH=~/.mono/registry LANG=en_GB.UTF-8
+runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
+set +e
+xvfb-run -a -s "-screen 0 480x800x24" mono "$runner" tests/ADP600.Tests/bin/Debug/net48/ADP600.Tests.dll -noshadow -xml /tmp/adp600-tests.xml | tee /tmp/adp600-tests.log
+rc=$?
+set -e
+python3 - <<'PY'
+import xml.etree.ElementTree as E
+a = E.parse('/tmp/adp600-tests.xml').getroot().find('assembly')
+print(f"{int(a.get('passed'))} passed, {int(a.get('failed')) + int(a.get('errors', 0))} failed")
+PY
+exit $rc
