@@ -7,7 +7,15 @@ mkdir -p ~/.mono/registry && cp -rn src/Registry/. ~/.mono/registry/
 export MONO_IOMAP=all MONO_REGISTRY_PATH=~/.mono/registry LANG=en_GB.UTF-8
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 set +e
-xvfb-run -a -s "-screen 0 480x800x24" mono "$runner" tests/ADP600.Tests/bin/Debug/net48/ADP600.Tests.dll -noshadow -xml /tmp/adp600-tests.xml | tee /tmp/adp600-tests.log
+run="xvfb-run -a -s '-screen 0 480x800x24' mono $runner tests/ADP600.Tests/bin/Debug/net48/ADP600.Tests.dll -noshadow -xml /tmp/adp600-tests.xml"
+# The tests start from an empty data folder. Where a private mount namespace can be had, /SDMemory is
+# a fresh tmpfs there, so the machine's own /SDMemory is left alone; elsewhere the tests empty it.
+mkdir -p /SDMemory
+if unshare -m true 2>/dev/null; then
+  unshare -m sh -c "mount -t tmpfs tmpfs /SDMemory && $run" | tee /tmp/adp600-tests.log
+else
+  sh -c "$run" | tee /tmp/adp600-tests.log
+fi
 rc=$?
 set -e
 python3 - <<'PY'

@@ -236,18 +236,23 @@ End Module
 ''' one so that it never disturbs the shared connection).
 ''' </summary>
 Public Class sqlcommon
+    ' One statement at a time, as the log may be written from several threads.
+    Private Shared ReadOnly oplock As New Object
+
     Public Shared Function DB_Open(ByRef conn As SqlCeConnection, ByVal open As Boolean, ByVal file As String, ByVal password As String) As Boolean
-        Try
-            If open Then
-                If conn Is Nothing OrElse conn.State <> ConnectionState.Open Then conn = SQL.sqlconnect(file)
-            ElseIf conn IsNot Nothing Then
-                conn.Close()
-            End If
-            Return True
-        Catch ex As Exception
-            Console.Error.WriteLine("sqlcommon.DB_Open " & file & ": " & ex.Message)
-            Return False
-        End Try
+        SyncLock oplock
+            Try
+                If open Then
+                    If conn Is Nothing OrElse conn.State <> ConnectionState.Open Then conn = SQL.sqlconnect(file)
+                ElseIf conn IsNot Nothing Then
+                    conn.Close()
+                End If
+                Return True
+            Catch ex As Exception
+                Console.Error.WriteLine("sqlcommon.DB_Open " & file & ": " & ex.Message)
+                Return False
+            End Try
+        End SyncLock
     End Function
 
     Private Shared Function ready(ByRef conn As SqlCeConnection, ByVal file As String) As Boolean
@@ -255,22 +260,30 @@ Public Class sqlcommon
     End Function
 
     Public Shared Function Count(ByRef conn As SqlCeConnection, ByVal cmd As SqlCeCommand, ByVal file As String, ByVal password As String, ByVal table As String, ByVal column As String, ByVal where As String) As Long
-        If Not ready(conn, file) Then Return -1
-        Return SQL.sqlaggregate(conn, "COUNT", table, column, where)
+        SyncLock oplock
+            If Not ready(conn, file) Then Return -1
+            Return SQL.sqlaggregate(conn, "COUNT", table, column, where)
+        End SyncLock
     End Function
 
     Public Shared Function Get_Text_Generic(ByRef conn As SqlCeConnection, ByVal cmd As SqlCeCommand, ByVal file As String, ByVal password As String, ByVal columns As String, ByVal table As String, ByVal where As String, ByRef result As String) As Boolean
-        If Not ready(conn, file) Then Return False
-        Return SQL.sqlgettext(conn, columns, table, where, result)
+        SyncLock oplock
+            If Not ready(conn, file) Then Return False
+            Return SQL.sqlgettext(conn, columns, table, where, result)
+        End SyncLock
     End Function
 
     Public Shared Function Delete(ByRef conn As SqlCeConnection, ByVal cmd As SqlCeCommand, ByVal file As String, ByVal password As String, ByVal table As String, ByVal where As String) As Boolean
-        If Not ready(conn, file) Then Return False
-        Return SQL.sqlrun(conn, "DELETE FROM " & table & SQL.sqlwhere(where)) >= 0
+        SyncLock oplock
+            If Not ready(conn, file) Then Return False
+            Return SQL.sqlrun(conn, "DELETE FROM " & table & SQL.sqlwhere(where)) >= 0
+        End SyncLock
     End Function
 
     Public Shared Function Add_To_Table(ByRef conn As SqlCeConnection, ByVal cmd As SqlCeCommand, ByVal file As String, ByVal password As String, ByVal table As String, ByVal columns As String, ByVal values As String) As Boolean
-        If Not ready(conn, file) Then Return False
-        Return SQL.sqlrun(conn, "INSERT INTO " & table & " (" & columns & ") VALUES (" & values & ")") >= 0
+        SyncLock oplock
+            If Not ready(conn, file) Then Return False
+            Return SQL.sqlrun(conn, "INSERT INTO " & table & " (" & columns & ") VALUES (" & values & ")") >= 0
+        End SyncLock
     End Function
 End Class

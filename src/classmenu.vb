@@ -54,9 +54,6 @@ Public Class classmenu
     ''' <summary>Set by Home or a held Quit: every menu level closes back to the measurement display.</summary>
     Public quittomeasurementdisplay As Boolean
 
-    ' The rows and buttons of the screen last drawn, for picMenuUpDown.
-    Private rowpics As List(Of PictureBox)
-
     Public Sub New()
         For i As Integer = 0 To MAXITEMS - 1
             item(i) = New classmenuitem
@@ -178,7 +175,6 @@ Public Class classmenu
         b.curpos = a.curpos
         b.toppos = a.toppos
         b.action = a.action
-        b.rowpics = a.rowpics
     End Sub
 
     ''' <summary>
@@ -186,7 +182,9 @@ Public Class classmenu
     ''' </summary>
     Public Sub drawbuttons(ByVal picQuit As PictureBox, ByVal picHome As PictureBox, ByVal rows As List(Of PictureBox), ByVal top As Integer)
         If top > 0 Then toppos = top
-        rowpics = rows
+        ' A menu that set its rows without presetmenu may find the cursor of the menu before.
+        If toppos > count - VISIBLEROWS Then toppos = Math.Max(0, count - VISIBLEROWS)
+        If curpos >= count Then curpos = Math.Max(0, count - 1)
         drawiconbutton(picQuit, BUTTON_UP, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         drawiconbutton(picHome, BUTTON_UP, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         For i As Integer = 0 To rows.Count - 1

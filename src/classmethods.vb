@@ -743,7 +743,7 @@ Public Class classmethods
         ' A new id is one more than the highest stored i, and it is written back into newmethod
         ' before the insert.
         newmethod.i = SQL.Max("methods", "i", "") + 1
-        SQL.Add_To_Table("methods", "name,scale,tc,settemp,resol,stab_mode,stab_parameter,stab_value,stab_noof,limits_0_parameter,limits_0_lower,limits_0_upper,limits_1_parameter,limits_1_lower,limits_1_upper,limits_2_parameter,limits_2_lower,limits_2_upper,eqconst_0,eqconst_1,eqconst_2,eqconst_3,eqconst_4,eqconst_5,secmode,secscale,sectc,secresol,i,tubelength,range,multi,wavelength,scans,comment,resoltemp", newmethod.output(False))
+        SQL.Add_To_Table("methods", "name,scale,tc,settemp,resol,stab_mode,stab_parameter,stab_value,stab_noof,limits_0_parameter,limits_0_upper,limits_0_lower,limits_1_parameter,limits_1_upper,limits_1_lower,limits_2_parameter,limits_2_upper,limits_2_lower,eqconst_0,eqconst_1,eqconst_2,eqconst_3,eqconst_4,eqconst_5,secmode,secscale,sectc,secresol,i,tubelength,range,multi,wavelength,scans,comment,resoltemp", newmethod.output(False))
         SQL.DB_Open(False, "", "")
         methods.items.Add(newmethod)
         ' With hidenom set, the selection is moved off indices 0 and 1.

@@ -17,8 +17,6 @@ Public Class classmsgpopup
     ''' <summary>The menuicons icon drawn on each option button (0 none).</summary>
     Public softIcons(3) As Integer
     Public icon As Integer
-    ''' <summary>Set by the caller to hide Home (the start-up choices and the power-off question).</summary>
-    Public nohome As Boolean
     Public exitonrfid As Boolean
     Public exitontick As Boolean
     Public result As Integer
@@ -31,19 +29,20 @@ Public Class classmsgpopup
 
     ''' <summary>
     ''' Shows the message; captions are the option buttons separated by commas ("Yes,No").
+    ''' firstlevel is set by the start-up choices, the USB wait and the power-off question; the
+    ''' popup looks the same for them.
     ''' </summary>
-    Public Function showdialog(ByVal title As String, ByVal message As String, Optional ByVal captions As String = "", Optional ByVal icon As Integer = 0, Optional ByVal nohome As Boolean = False, Optional ByVal exitonrfid As Boolean = False, Optional ByVal exitontick As Boolean = False) As Integer
-        Return showdialogicons(title, message, captions, icon, nohome, exitonrfid, exitontick)
+    Public Function showdialog(ByVal title As String, ByVal message As String, Optional ByVal captions As String = "", Optional ByVal icon As Integer = 0, Optional ByVal firstlevel As Boolean = False, Optional ByVal exitonrfid As Boolean = False, Optional ByVal exitontick As Boolean = False) As Integer
+        Return showdialogicons(title, message, captions, icon, firstlevel, exitonrfid, exitontick)
     End Function
 
     ''' <summary>showdialog with a menu icon on each option button (25 tick, 26 cross).</summary>
-    Public Function showdialogicons(ByVal title As String, ByVal message As String, Optional ByVal captions As String = "", Optional ByVal icon As Integer = 0, Optional ByVal nohome As Boolean = False, Optional ByVal exitonrfid As Boolean = False, Optional ByVal exitontick As Boolean = False, Optional ByVal i0 As Integer = 0, Optional ByVal i1 As Integer = 0, Optional ByVal i2 As Integer = 0, Optional ByVal i3 As Integer = 0) As Integer
+    Public Function showdialogicons(ByVal title As String, ByVal message As String, Optional ByVal captions As String = "", Optional ByVal icon As Integer = 0, Optional ByVal firstlevel As Boolean = False, Optional ByVal exitonrfid As Boolean = False, Optional ByVal exitontick As Boolean = False, Optional ByVal i0 As Integer = 0, Optional ByVal i1 As Integer = 0, Optional ByVal i2 As Integer = 0, Optional ByVal i3 As Integer = 0) As Integer
         Me.title = title
         Me.message = message
         setcaptions(captions)
         softIcons = New Integer() {i0, i1, i2, i3}
         Me.icon = icon
-        Me.nohome = nohome
         Me.exitonrfid = exitonrfid
         Me.exitontick = exitontick
         result = 0

@@ -29,8 +29,8 @@ Public Class classnumin
     Public text As String = ""
     ''' <summary>Set when Select refused the text (outside the range or not a number).</summary>
     Public refused As Boolean
-    ' The start value is shown until the first key, which replaces it.
-    Private fresh As Boolean
+    ''' <summary>The start value is shown until the first key, which replaces it.</summary>
+    Public defaulttext As Boolean
     Private Const MAXTEXTLEN As Integer = 12
 
     ''' <summary>Shows the keypad with the fields as set, with no range.</summary>
@@ -72,7 +72,7 @@ Public Class classnumin
     Public Sub start()
         action = actionresults.quit
         refused = False
-        fresh = True
+        defaulttext = True
         If (dform And &H80) <> 0 Then
             text = value.ToString("0.########", CultureInfo.InvariantCulture)
         Else
@@ -81,8 +81,8 @@ Public Class classnumin
     End Sub
 
     Private Sub firstkey()
-        If fresh Then text = ""
-        fresh = False
+        If defaulttext Then text = ""
+        defaulttext = False
         refused = False
     End Sub
 

@@ -12,6 +12,20 @@ Public Class classsyslog
         LOGENTRY_FACTSAVE
         LOGENTRY_INFO
         LOGENTRY_SECURITY
+        calibration = LOGENTRY_CALIB
+        config = LOGENTRY_CONFIG
+        settings = LOGENTRY_CONFIG
+        useractivity = LOGENTRY_CONFIG
+        errors = LOGENTRY_ERROR
+        warning = LOGENTRY_ERROR
+        compl = LOGENTRY_POWER
+        system = LOGENTRY_POWER
+        information = LOGENTRY_INFO
+        data = LOGENTRY_INFO
+        SystemMessage = LOGENTRY_INFO
+        login = LOGENTRY_SECURITY
+        UserManagement = LOGENTRY_SECURITY
+        security_changes = LOGENTRY_SECURITY
     End Enum
     Public Const maxevents As Integer = 16384
 

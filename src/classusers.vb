@@ -304,7 +304,7 @@ Public Class classusers
     ''' <summary>
     ''' Checks a PIN given for member index and applies the rules: a member locked out by userlockout
     ''' (the engineer never is) is refused, an empty (reset) PIN or one older than maxage days must be
-    ''' replaced, and each wrong PIN counts towards the lockout. failedlogin is changed, not saved.
+    ''' replaced, and with userlockout on each wrong PIN counts towards the lockout. failedlogin is changed, not saved.
     ''' </summary>
     Public Function checkpin(ByVal index As Integer, ByVal pin As String) As pinresults
         If index < 1 Or index >= member.Count Then Return pinresults.refused
@@ -312,7 +312,7 @@ Public Class classusers
             If userlockout <> 0 And index <> USER_ENGINEER And .failedlogin >= MAXFAILEDLOGINS Then Return pinresults.lockedout
             If .pin = "" Then Return pinresults.reset
             If pin <> .pin Then
-                .failedlogin += 1
+                If userlockout <> 0 Then .failedlogin += 1
                 Return pinresults.refused
             End If
             .failedlogin = 0

@@ -13,7 +13,7 @@ Partial Public Class frmMenuDataSaved
     ''' result highlighted, cursorpos is 39 and listviewpos is 31.
     ''' </summary>
     Private cursorpos As Int64
-    Private listviewpos As Int64
+    Private listviewpos As Int32
     Dim maxnoofitemsshown As Byte = 32      '38 on Detta, 32 on Base (otherwise results get cut off if displaying ovality degree)
 
     ''' <summary>
@@ -94,7 +94,7 @@ Partial Public Class frmMenuDataSaved
     Private Sub frmGridViewer_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         'Local Variables
-        Dim i As Int64 = 0
+        Dim i As Int32 = 0
         Dim statusstringfont As Font
         Dim combinedcolumnswidth As Integer
         Dim lastcolumntext As String

@@ -187,7 +187,7 @@ Public Class frmMenuSetupUsersUser
         menus.item(1).value = users.member(userindex).actualname
         ' In VB, True is -1, so Math.Abs gives 1 for a paired tag. That selects lang.values(80);
         ' no tag selects 79.
-        menus.item(2).value = lang.values(79 + Math.Abs(users.member(userindex).tagid <> ""))
+        menus.item(2).value = lang.values(79 + Math.Abs(CInt(users.member(userindex).tagid <> "")))
 
         ' Items after the tag row sit one place lower, so flags for 3 and 4 land on items 4 and 5.
         valueoffset = 1

@@ -1,8 +1,224 @@
+Imports System.Text
 ''' <summary>
-''' Statistics of a run of readings (record mode measurement_results).
+''' Statistics of a run of readings (record mode measurement_results, optics.statresults). With
+''' newresult the current result joins the run. The screen lists the run with mean, standard
+''' deviation, minimum, maximum and spread of reading and temperature. Next asks the display for
+''' the next reading (nextresult), Finish prints the run or writes its PDF and ends it, Clear ends
+''' it without output, Quit keeps it.
 ''' </summary>
 Public Class frmPrintStatistics
     Inherits System.Windows.Forms.Form
     Public newresult As Boolean
     Public nextresult As Boolean
+    ''' <summary>The run's readings; statresults.count = 0 means the run was ended.</summary>
+    Private Shared readings As New List(Of classresult.classreading)
+    Private picHeader As New PictureBox
+    Private picData As New PictureBox
+    Private picNext As New PictureBox
+    Private picFinish As New PictureBox
+    Private picClear As New PictureBox
+    Private picSeparator As New PictureBox
+    Private picQuit As New PictureBox
+    Private picHome As New PictureBox
+    Private WithEvents timerUpdateHeader As New Timer
+    Private headerbitmap As New Bitmap(480, 78)
+
+    Public Sub New()
+        FormBorderStyle = Windows.Forms.FormBorderStyle.None
+        ClientSize = New Size(480, 800)
+        StartPosition = FormStartPosition.Manual
+        Location = New Point(0, 0)
+        KeyPreview = True
+        picHeader.SetBounds(0, 0, 480, 78)
+        picData.SetBounds(0, 78, 480, 525)
+        picNext.SetBounds(16, 611, 144, 76)
+        picFinish.SetBounds(168, 611, 144, 76)
+        picClear.SetBounds(320, 611, 144, 76)
+        picSeparator.SetBounds(0, 696, 480, 4)
+        picQuit.SetBounds(16, 708, 216, 76)
+        picHome.SetBounds(248, 708, 216, 76)
+        Controls.AddRange(New Control() {picHeader, picData, picNext, picFinish, picClear, picSeparator, picQuit, picHome})
+        For Each p As PictureBox In New PictureBox() {picNext, picFinish, picClear, picQuit, picHome}
+            AddHandler p.MouseDown, AddressOf buttons_MouseDown
+            AddHandler p.MouseUp, AddressOf buttons_MouseUp
+        Next
+    End Sub
+
+    Private Sub frmPrintStatistics_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        nextresult = False
+        If optics.statresults.count = 0 Then readings.Clear()
+        If newresult Then
+            If readings.Count = 0 Then
+                optics.statresults.method = New classmethods.classmethod
+                methods.copycontents(result.method, optics.statresults.method)
+            End If
+            Dim r As New classresult.classreading
+            r.time = result.average.time
+            r.vdate = result.average.vdate
+            r.reading = result.average.reading
+            r.numformat = result.average.numformat
+            r.temp(0) = result.average.temp(0)
+            readings.Add(r)
+            optics.statresults.count = readings.Count
+        End If
+        BackColor = mainbackcolour
+        picSeparator.BackColor = separatorcolor
+        For Each p As PictureBox In New PictureBox() {picNext, picFinish, picClear, picQuit, picHome}
+            drawbutton(p, 1)
+        Next
+        drawdata()
+        timerUpdateHeader_Tick(Nothing, Nothing)
+        timerUpdateHeader.Interval = 1000
+        timerUpdateHeader.Enabled = True
+    End Sub
+
+    Private Sub frmPrintStatistics_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        timerUpdateHeader.Enabled = False
+    End Sub
+
+    Private Sub timerUpdateHeader_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timerUpdateHeader.Tick
+        drawHeader(headerbitmap, lang.titles(67), False, False)
+        picHeader.Image = headerbitmap
+    End Sub
+
+    ''' <summary>Statistics of the run: reading (temperature False) or probe temperature (True).</summary>
+    Private Function runstats(ByVal temperature As Boolean) As classresult.classstat
+        Return New classresult.classstat(readings.Select(Function(r) If(temperature, CDbl(r.temp(0)), r.reading)).ToArray)
+    End Function
+
+    ''' <summary>The temperature format of the run's method: one or two decimals.</summary>
+    Private Function tempdform() As Integer
+        Return If(optics.statresults.method.resoltemp = 0, &H13, &H23)
+    End Function
+
+    Private Sub drawbutton(ByVal p As PictureBox, ByVal state As Integer)
+        Dim bm As New Bitmap(p.Width, p.Height)
+        If p Is picQuit Then
+            drawiconbutton(bm, state, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
+        ElseIf p Is picHome Then
+            drawiconbutton(bm, state, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
+        ElseIf p Is picNext Then
+            drawiconbutton(bm, state, lang.keyrefs(58), MENUICONS_GREENREAD, True, buttoncolouropt)
+        ElseIf p Is picFinish Then
+            drawiconbutton(bm, state, lang.keyrefs(59), MENUICONS_PRINT, True, buttoncolouropt)
+        Else
+            drawiconbutton(bm, state, lang.keyrefs(60), MENUICONS_REDCROSS, True, buttoncolouropt)
+        End If
+        p.Image = bm
+    End Sub
+
+    ''' <summary>The last ten readings of the run, then its statistics.</summary>
+    Private Sub drawdata()
+        Dim bm As New Bitmap(picData.Width, picData.Height)
+        Dim g As Graphics = Graphics.FromImage(bm)
+        Dim thinline As New Pen(Color.Black)
+        Dim y As Integer = 8
+        g.Clear(mainbackcolour)
+        g.DrawString(lang.names(32), ftmenuvalue, sbtextonform, 60, y)
+        g.DrawString(lang.names(17), ftmenuvalue, sbtextonform, 250, y)
+        g.DrawString(lang.names(22), ftmenuvalue, sbtextonform, 370, y)
+        g.DrawLine(thinline, 16, y + 28, 464, y + 28)
+        For i As Integer = Math.Max(0, readings.Count - 10) To readings.Count - 1
+            y += 28
+            g.DrawString((i + 1).ToString & ".", ftmenuvalue, sbtextonform, 16, y)
+            g.DrawString(readings(i).time & " " & config.datetime.datestrformat(readings(i).vdate), ftmenuvalue, sbtextonform, 60, y)
+            g.DrawString(formatreading(readings(i).reading, readings(i).numformat), ftmenuvalue, sbtextonform, 250, y)
+            g.DrawString(readings(i).temp(0).ToString(optics.statresults.method.resoltempstring), ftmenuvalue, sbtextonform, 370, y)
+        Next
+        If readings.Count > 0 Then
+            Dim sr As classresult.classstat = runstats(False)
+            Dim st As classresult.classstat = runstats(True)
+            Dim df As Integer = readings(0).numformat
+            Dim labels() As String = {lang.names(693), lang.names(117), lang.names(118), lang.names(115), lang.names(116), lang.names(124)}
+            Dim values(,) As String = {{readings.Count.ToString, ""}, _
+                {formatreading(sr.mean, df), formatreading(st.mean, tempdform)}, _
+                {If(readings.Count > 1, formatreading(sr.stddev, df + 16), "-"), If(readings.Count > 1, formatreading(st.stddev, tempdform + 16), "-")}, _
+                {formatreading(sr.min, df), formatreading(st.min, tempdform)}, _
+                {formatreading(sr.max, df), formatreading(st.max, tempdform)}, _
+                {formatreading(sr.spread, df), formatreading(st.spread, tempdform)}}
+            y = 330
+            g.DrawLine(thinline, 16, y - 6, 464, y - 6)
+            For i As Integer = 0 To labels.Length - 1
+                g.DrawString(labels(i), ftmenuvalue, sbtextonform, 16, y)
+                g.DrawString(values(i, 0), ftmenuvalue, sbtextonform, 250, y)
+                g.DrawString(values(i, 1), ftmenuvalue, sbtextonform, 370, y)
+                y += 30
+            Next
+        End If
+        g.Dispose()
+        picData.Image = bm
+    End Sub
+
+    ''' <summary>
+    ''' Prints the run (compact rows, then the statistics) or, with the PDF printer, writes it as a
+    ''' report under User\PDFs\year\month.
+    ''' </summary>
+    Private Sub outputrun()
+        Dim sr As classresult.classstat = runstats(False)
+        Dim st As classresult.classstat = runstats(True)
+        Dim df As Integer = readings(0).numformat
+        Dim scaleid As String = optics.statresults.method.scaleid
+        Dim printer As Byte = config.record.printer
+        If printer = classconfig.classrecord.printertype.pdf Then
+            Dim path As String = "\SDMemory\ADP600\User\PDFs\" & Now.Year.ToString("0000") & "\" & Now.Month.ToString("00") & "\"
+            If pdfoutput.createnewpdf(path, pdfoutput.createfilename(Now, result.batch)) Then
+                pdfoutput.outputheader(result)
+                pdfoutput.outputreadinfo(result)
+                pdfoutput.outputcompactresultheader()
+                For Each r As classresult.classreading In readings
+                    pdfoutput.outputsingleresultcompact(r.time, r.vdate, scaleid, r.reading, r.numformat, r.temp(0))
+                Next
+                pdfoutput.outputanalysis(readings.Count, New Integer() {df, tempdform}, New Double() {sr.mean, st.mean}, New Double() {sr.min, st.min}, New Double() {sr.max, st.max}, New Double() {sr.spread, st.spread}, New Double() {sr.stddev, st.stddev})
+                pdfoutput.outputfooter()
+                pdfoutput.outputfinished()
+            End If
+        ElseIf printer <> 0 Then
+            Dim sb As New StringBuilder
+            If printer = classconfig.classrecord.printertype.network Then opennetworkprinterconnection(config.record.printeripaddress)
+            print24columnheader(True, result, printer)
+            For Each r As classresult.classreading In readings
+                printoutdatacompact(sb, r.time, r.vdate, scaleid, r.reading, r.numformat, r.temp(0))
+            Next
+            printanalysisdata(printer, sb, readings.Count, "Reading (" & scaleid & ")\r\n", df, sr.mean, sr.min, sr.max, sr.spread, sr.stddev)
+            printanalysisdata(printer, sb, readings.Count, "Temp ('C)\r\n", tempdform, st.mean, st.min, st.max, st.spread, st.stddev)
+            sendformfeedtoprinter(printer)
+            If printer = classconfig.classrecord.printertype.network Then closenetworkprinterconnection()
+        End If
+    End Sub
+
+    Private Sub endrun()
+        readings.Clear()
+        optics.statresults.count = 0
+    End Sub
+
+    Private Sub buttons_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        drawbutton(sender, 2)
+    End Sub
+
+    Private Sub buttons_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        drawbutton(sender, 1)
+        If sender Is picNext Then
+            nextresult = True
+        ElseIf sender Is picFinish Then
+            If readings.Count > 0 Then outputrun()
+            endrun()
+        ElseIf sender Is picClear Then
+            If msgpopup.showdialog(lang.titles(67), lang.dialogs(688), lang.keyrefsmuli(18, 19), 7, False, False, False) <> 1 Then Exit Sub
+            endrun()
+        ElseIf sender Is picHome Then
+            menus.quittomeasurementdisplay = True
+        End If
+        DialogResult = Windows.Forms.DialogResult.OK
+    End Sub
+
+    Private Sub frmPrintStatistics_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
+        showcursor = True
+        If e.KeyCode = Keys.Escape Then drawbutton(If(e.Shift, picHome, picQuit), 2)
+        If e.KeyCode = Keys.Enter Then drawbutton(picNext, 2)
+    End Sub
+
+    Private Sub frmPrintStatistics_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyUp
+        If e.KeyCode = Keys.Escape Then buttons_MouseUp(If(e.Shift, picHome, picQuit), Nothing)
+        If e.KeyCode = Keys.Enter Then buttons_MouseUp(picNext, Nothing)
+    End Sub
 End Class

@@ -88,7 +88,7 @@ Public Class frm_UIPasswordEntry
         Dim bm As New Bitmap(picCaption.Width, picCaption.Height)
         Using g As Graphics = Graphics.FromImage(bm)
             g.Clear(mainbackcolour)
-            g.DrawString(caption, ftmenuvalue, sbenabledtext, 0, 4)
+            g.DrawString(caption, ftmenuvalue, sbtextonform, 0, 4)
         End Using
         picCaption.Image = bm
         drawvalue()

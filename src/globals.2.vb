@@ -1,5 +1,3 @@
-Imports Microsoft.WindowsCE.Forms
-
 ''' <summary>
 ''' Icons the menus, lists and headers name. back, home, settings and tick are menuicons rows;
 ''' info, stop and warning are msgpopup icons (rows of bm_msgboxicons).
@@ -52,10 +50,10 @@ Partial Module globals
     End Class
 
     ''' <summary>
-    ''' Runs first at start-up: the fonts, the blank button faces and the keyboard key faces.
+    ''' Runs at start-up after createfonts: the blank button faces and the keyboard key faces.
     ''' </summary>
     Public Sub renderbuttons()
-        setupfonts()
+        If ftmenubutton Is Nothing Then createfonts()
         setupbmbuttonsblank()
         ' Letters of each T9 key (as frm_UIAlphaEntry cycles them) and the digit or sign held
         ' on it, shown small in the corner.
@@ -73,22 +71,11 @@ Partial Module globals
         Next
     End Sub
 
-    Private Sub setupfonts()
-        ftmenubutton = CreateFont(stdfontface, stdfontsize, LogFontWeight.Bold, LogFontQuality.ClearType)
-        ftmenuvalue = CreateFont(stdfontface, stdfontsize, LogFontWeight.Regular, LogFontQuality.ClearType)
-        ftsmallnarrowfont = CreateFont(stdnarrowfontface, stdfontsize - 4, LogFontWeight.Bold, LogFontQuality.ClearType)
-        ftsmallfontnotbold = CreateFont(stdfontface, stdfontsize - 4, LogFontWeight.Regular, LogFontQuality.ClearType)
-        ftboldarial = CreateFont("Arial", stdfontsize, LogFontWeight.Bold, LogFontQuality.ClearType)
-        ftregulararial = CreateFont("Arial", stdfontsize, LogFontWeight.Regular, LogFontQuality.ClearType)
-        ftmenuwesternbutton = CreateFont(stdwestfontface, stdfontsize, LogFontWeight.Bold, LogFontQuality.ClearType)
-        ftmenuwesternvalue = CreateFont(stdwestfontface, stdfontsize, LogFontWeight.Regular, LogFontQuality.ClearType)
-    End Sub
-
     ''' <summary>
     ''' renderbuttons, if nothing has rendered the faces yet (a screen shown on its own).
     ''' </summary>
     Private Sub checkrendered()
-        If bmbuttonsblank(0, 1) Is Nothing Or ftmenubutton Is Nothing Then renderbuttons()
+        If bmbuttonsblank(0, 1) Is Nothing Then renderbuttons()
     End Sub
 
     ''' <summary>

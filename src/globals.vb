@@ -815,6 +815,9 @@ Partial Module globals
 
     Public Function GetIPv4Address() As String
 
+        ' The setting ADP600_IPADDRESS (an environment variable), e.g. 127.0.0.1, gives the address.
+        GetIPv4Address = Environment.GetEnvironmentVariable("ADP600_IPADDRESS")
+        If GetIPv4Address <> "" Then Exit Function
         Try
             Dim strHostName As String
             strHostName = System.Net.Dns.GetHostName()
@@ -833,8 +836,8 @@ Partial Module globals
     End Function
 
     Public Function EthernetConnected() As Boolean
-        Dim ipaddress As String = "127.0.0.1"
-        ' Only an exact loopback result counts as disconnected.
+        Dim ipaddress As String = If(Environment.GetEnvironmentVariable("ADP600_IPADDRESS") <> "", "", "127.0.0.1")
+        ' Only an exact loopback result counts as disconnected, unless ADP600_IPADDRESS sets the address.
         If GetIPv4Address() = ipaddress Then
             EthernetConnected = False
         Else
@@ -1189,16 +1192,16 @@ Partial Module globals
 
         If Not drawicononly Then
             If clearbackground Then
-                g.FillRectangle(New SolidBrush(backcolour), screenwidth / 2 - textsize.Width / 2 - padding, ypos - padding, textsize.Width + padding * 2, textsize.Height + padding * 2)
+                g.FillRectangle(New SolidBrush(backcolour), CSng(screenwidth / 2 - textsize.Width / 2 - padding), ypos - padding, textsize.Width + padding * 2, textsize.Height + padding * 2)
             End If
             If drawborder Then
-                g.DrawRectangle(New Pen(frontcolour), screenwidth / 2 - textsize.Width / 2 - padding, ypos - padding, textsize.Width + padding * 2, textsize.Height + padding * 2)
+                g.DrawRectangle(New Pen(frontcolour), CSng(screenwidth / 2 - textsize.Width / 2 - padding), ypos - padding, textsize.Width + padding * 2, textsize.Height + padding * 2)
             End If
 
             g.DrawString(text, f, New SolidBrush(frontcolour), screenwidth / 2 - textsize.Width / 2 + xincr, ypos)
         End If
         If icon <> "" Then
-            g.DrawImage(bmicon, screenwidth / 2 - textsize.Width / 2 - 2, ypos + 4)
+            g.DrawImage(bmicon, CSng(screenwidth / 2 - textsize.Width / 2 - 2), ypos + 4)
         End If
 
     End Sub

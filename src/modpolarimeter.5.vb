@@ -198,8 +198,8 @@ Partial Public Module modpolarimeter
                 result = "i,reading,numformat,temp_0,temp_1,temp_2,temp_3,temp_4,misc_0,misc_1,misc_2,misc_3,misc_4,batch,[user],"
                 result = result + "time,date,selectedmethod,selectedmethodname,selectedscale,selectedtc,equation,limitcount,limlo,limhi,"
                 result = result + "secreading,selectedsecscale,selectedsectc,secnumformat,tubelength,od,stabstat,"
-                result = result + "eqconsts_0,eqconsts_1,eqconsts_2,eqconsts_3,eqconsts_4,eqconsts_5,eqconsts_6,scans,"
-                result = result + "meqconsts_0,meqconsts_1,meqconsts_2,meqconsts_3,meqconsts_4,meqconsts_5,"
+                result = result + "eqconsts_0,eqconsts_1,eqconsts_2,eqconsts_3,eqconsts_4,eqconsts_5,eqconsts_6,"
+                result = result + "meqconsts_0,meqconsts_1,meqconsts_2,meqconsts_3,meqconsts_4,meqconsts_5,scans,"
                 ' Chr(48 + i) gives the digit character, so the names run from sourcetime_0 to
                 ' sourcetime_9, which makes ten scan slots.
                 For i As Byte = 0 To 9

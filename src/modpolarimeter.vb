@@ -30,6 +30,7 @@ Partial Public Module modpolarimeter
             sendm = 2
             waitingdata = 3
             collecting = 4
+            response = 4
             calculating = 5
             finished = 6
             cancelled = 7

@@ -202,7 +202,7 @@ Namespace O2S.Components.PDF4NET
                     Dim list As New List(Of KeyValuePair(Of String, XFont))
                     Dim run As String = ""
                     Dim runcjk As Boolean = False
-                    For Each c As Char In text
+                    For Each c As Char In If(text, "")
                         Dim iscjk As Boolean = cjkfamily <> "" AndAlso AscW(c) >= &H2E80 AndAlso AscW(c) <= &HFFEF
                         If iscjk <> runcjk And run <> "" Then
                             list.Add(New KeyValuePair(Of String, XFont)(run, If(runcjk, cjk, main)))
