@@ -1,5 +1,5 @@
 ''' <summary>
-''' The rights of member userindex, one row each, On or Off. Selecting a row (or Left/Right) flips
+''' The rights of member userindex, one row each, On or Off. Selecting a row flips
 ''' that right's bit in users.member(userindex).rights; the caller saves the member.
 ''' </summary>
 Public Class frmMenuSetupUsersRights
@@ -36,7 +36,7 @@ Public Class frmMenuSetupUsersRights
         menus.title = lang.titles(62) & " " & users.member(userindex).name
         For i As Integer = 0 To rowrights.Length - 1
             ' values(2) and values(3) are the Off and On labels.
-            menus.item(i).setup(lang.names(640 + i), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(If((users.member(userindex).rights And rowrights(i)) <> 0, 3, 2)), 0)
+            menus.item(i).setup(lang.names(640 + i), classmenu.menuflags.value, lang.values(If((users.member(userindex).rights And rowrights(i)) <> 0, 3, 2)), 0)
         Next
         menus.count = rowrights.Length
         globalheadericon = globalicons.settings
@@ -44,9 +44,5 @@ Public Class frmMenuSetupUsersRights
 
     Protected Overrides Sub MenuSelected(ByVal name As String)
         users.member(userindex).rights = users.member(userindex).rights Xor rowrights(menus.curpos)
-    End Sub
-
-    Protected Overrides Sub MenuLeftRight(ByVal name As String)
-        MenuSelected(name)
     End Sub
 End Class

@@ -23,7 +23,7 @@ Public Class frmMenuSetupUsersUserPairRFID
             timerRFID.Interval = 250
             timerRFID.Enabled = True
         End If
-        menus.title = lang.names(168) & " " & users.member(userindex).name
+        menus.title = lang.names(168) & ": " & users.member(userindex).name
         menus.item(0).setup(lang.dialogs(646), classmenu.menuflags.disabled, "", 0)
         menus.item(1).setup(lang.names(168), classmenu.menuflags.value Or classmenu.menuflags.disabled, lang.values(79 + Math.Abs(CInt(users.member(userindex).tagid <> ""))), 0)
         menus.count = 2

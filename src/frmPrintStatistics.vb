@@ -10,8 +10,10 @@ Public Class frmPrintStatistics
     Inherits System.Windows.Forms.Form
     Public newresult As Boolean
     Public nextresult As Boolean
-    ''' <summary>The run's readings; statresults.count = 0 means the run was ended.</summary>
-    Private Shared readings As New List(Of classresult.classreading)
+    ''' <summary>Time and date of each reading of the run (optics.statresults holds the values).</summary>
+    Private Shared stamps As New List(Of String())
+    ''' <summary>Display format (dform) of the run's readings, from its first result.</summary>
+    Private Shared runformat As Integer
     Private picHeader As New PictureBox
     Private picData As New PictureBox
     Private picNext As New PictureBox
@@ -46,20 +48,11 @@ Public Class frmPrintStatistics
 
     Private Sub frmPrintStatistics_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         nextresult = False
-        If optics.statresults.count = 0 Then readings.Clear()
+        If optics.statresults.count = 0 Then stamps.Clear()
         If newresult Then
-            If readings.Count = 0 Then
-                optics.statresults.method = New classmethods.classmethod
-                methods.copycontents(result.method, optics.statresults.method)
-            End If
-            Dim r As New classresult.classreading
-            r.time = result.average.time
-            r.vdate = result.average.vdate
-            r.reading = result.average.reading
-            r.numformat = result.average.numformat
-            r.temp(0) = result.average.temp(0)
-            readings.Add(r)
-            optics.statresults.count = readings.Count
+            If optics.statresults.count = 0 Then runformat = result.average.numformat
+            optics.statresults.add(result)
+            stamps.Add(New String() {result.average.time, result.average.vdate})
         End If
         BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
@@ -83,7 +76,7 @@ Public Class frmPrintStatistics
 
     ''' <summary>Statistics of the run: reading (temperature False) or probe temperature (True).</summary>
     Private Function runstats(ByVal temperature As Boolean) As classresult.classstat
-        Return New classresult.classstat(readings.Select(Function(r) If(temperature, CDbl(r.temp(0)), r.reading)).ToArray)
+        Return New classresult.classstat(If(temperature, optics.statresults.temps, optics.statresults.readings).ToArray)
     End Function
 
     ''' <summary>The temperature format of the run's method: one or two decimals.</summary>
@@ -118,21 +111,22 @@ Public Class frmPrintStatistics
         g.DrawString(lang.names(17), ftmenuvalue, sbtextonform, 250, y)
         g.DrawString(lang.names(22), ftmenuvalue, sbtextonform, 370, y)
         g.DrawLine(thinline, 16, y + 28, 464, y + 28)
-        For i As Integer = Math.Max(0, readings.Count - 10) To readings.Count - 1
+        Dim n As Integer = optics.statresults.count
+        For i As Integer = Math.Max(0, n - 10) To n - 1
             y += 28
             g.DrawString((i + 1).ToString & ".", ftmenuvalue, sbtextonform, 16, y)
-            g.DrawString(readings(i).time & " " & config.datetime.datestrformat(readings(i).vdate), ftmenuvalue, sbtextonform, 60, y)
-            g.DrawString(formatreading(readings(i).reading, readings(i).numformat), ftmenuvalue, sbtextonform, 250, y)
-            g.DrawString(readings(i).temp(0).ToString(optics.statresults.method.resoltempstring), ftmenuvalue, sbtextonform, 370, y)
+            g.DrawString(stamps(i)(0) & " " & config.datetime.datestrformat(stamps(i)(1)), ftmenuvalue, sbtextonform, 60, y)
+            g.DrawString(formatreading(optics.statresults.readings(i), runformat), ftmenuvalue, sbtextonform, 250, y)
+            g.DrawString(formatreading(optics.statresults.temps(i), tempdform), ftmenuvalue, sbtextonform, 370, y)
         Next
-        If readings.Count > 0 Then
+        If n > 0 Then
             Dim sr As classresult.classstat = runstats(False)
             Dim st As classresult.classstat = runstats(True)
-            Dim df As Integer = readings(0).numformat
+            Dim df As Integer = runformat
             Dim labels() As String = {lang.names(693), lang.names(117), lang.names(118), lang.names(115), lang.names(116), lang.names(124)}
-            Dim values(,) As String = {{readings.Count.ToString, ""}, _
+            Dim values(,) As String = {{n.ToString, ""}, _
                 {formatreading(sr.mean, df), formatreading(st.mean, tempdform)}, _
-                {If(readings.Count > 1, formatreading(sr.stddev, df + 16), "-"), If(readings.Count > 1, formatreading(st.stddev, tempdform + 16), "-")}, _
+                {If(n > 1, formatreading(sr.stddev, df + 16), "-"), If(n > 1, formatreading(st.stddev, tempdform + 16), "-")}, _
                 {formatreading(sr.min, df), formatreading(st.min, tempdform)}, _
                 {formatreading(sr.max, df), formatreading(st.max, tempdform)}, _
                 {formatreading(sr.spread, df), formatreading(st.spread, tempdform)}}
@@ -156,7 +150,8 @@ Public Class frmPrintStatistics
     Private Sub outputrun()
         Dim sr As classresult.classstat = runstats(False)
         Dim st As classresult.classstat = runstats(True)
-        Dim df As Integer = readings(0).numformat
+        Dim df As Integer = runformat
+        Dim n As Integer = optics.statresults.count
         Dim scaleid As String = optics.statresults.method.scaleid
         Dim printer As Byte = config.record.printer
         If printer = classconfig.classrecord.printertype.pdf Then
@@ -165,10 +160,10 @@ Public Class frmPrintStatistics
                 pdfoutput.outputheader(result)
                 pdfoutput.outputreadinfo(result)
                 pdfoutput.outputcompactresultheader()
-                For Each r As classresult.classreading In readings
-                    pdfoutput.outputsingleresultcompact(r.time, r.vdate, scaleid, r.reading, r.numformat, r.temp(0))
+                For i As Integer = 0 To n - 1
+                    pdfoutput.outputsingleresultcompact(stamps(i)(0), stamps(i)(1), scaleid, optics.statresults.readings(i), df, optics.statresults.temps(i))
                 Next
-                pdfoutput.outputanalysis(readings.Count, New Integer() {df, tempdform}, New Double() {sr.mean, st.mean}, New Double() {sr.min, st.min}, New Double() {sr.max, st.max}, New Double() {sr.spread, st.spread}, New Double() {sr.stddev, st.stddev})
+                pdfoutput.outputanalysis(n, New Integer() {df, tempdform}, New Double() {sr.mean, st.mean}, New Double() {sr.min, st.min}, New Double() {sr.max, st.max}, New Double() {sr.spread, st.spread}, New Double() {sr.stddev, st.stddev})
                 pdfoutput.outputfooter()
                 pdfoutput.outputfinished()
             End If
@@ -176,18 +171,18 @@ Public Class frmPrintStatistics
             Dim sb As New StringBuilder
             If printer = classconfig.classrecord.printertype.network Then opennetworkprinterconnection(config.record.printeripaddress)
             print24columnheader(True, result, printer)
-            For Each r As classresult.classreading In readings
-                printoutdatacompact(sb, r.time, r.vdate, scaleid, r.reading, r.numformat, r.temp(0))
+            For i As Integer = 0 To n - 1
+                printoutdatacompact(sb, stamps(i)(0), stamps(i)(1), scaleid, optics.statresults.readings(i), df, optics.statresults.temps(i))
             Next
-            printanalysisdata(printer, sb, readings.Count, "Reading (" & scaleid & ")\r\n", df, sr.mean, sr.min, sr.max, sr.spread, sr.stddev)
-            printanalysisdata(printer, sb, readings.Count, "Temp ('C)\r\n", tempdform, st.mean, st.min, st.max, st.spread, st.stddev)
+            printanalysisdata(printer, sb, n, "Reading (" & scaleid & ")\r\n", df, sr.mean, sr.min, sr.max, sr.spread, sr.stddev)
+            printanalysisdata(printer, sb, n, "Temp ('C)\r\n", tempdform, st.mean, st.min, st.max, st.spread, st.stddev)
             sendformfeedtoprinter(printer)
             If printer = classconfig.classrecord.printertype.network Then closenetworkprinterconnection()
         End If
     End Sub
 
     Private Sub endrun()
-        readings.Clear()
+        stamps.Clear()
         optics.statresults.count = 0
     End Sub
 
@@ -200,7 +195,7 @@ Public Class frmPrintStatistics
         If sender Is picNext Then
             nextresult = True
         ElseIf sender Is picFinish Then
-            If readings.Count > 0 Then outputrun()
+            If optics.statresults.count > 0 Then outputrun()
             endrun()
         ElseIf sender Is picClear Then
             If msgpopup.showdialog(lang.titles(67), lang.dialogs(688), lang.keyrefsmuli(18, 19), 7, False, False, False) <> 1 Then Exit Sub

@@ -2048,7 +2048,7 @@ Partial Module globals
             ' Rows 0-35 and columns 0-9 are used; the array's last row and column stay empty.
             For x = 0 To UBound(bmmenuicons) - 1
                 For y = 0 To 9
-                    bmmenuicons(x, y) = New Bitmap("\SDMemory\ADP600\Cache\MenuIcons\i" + x.ToString("000") + "b" + y.ToString("000") + ".png")
+                    bmmenuicons(x, y) = New Bitmap(New MemoryStream(File.ReadAllBytes("\SDMemory\ADP600\Cache\MenuIcons\i" + x.ToString("000") + "b" + y.ToString("000") + ".png")))
                 Next
             Next
 
@@ -2065,7 +2065,7 @@ Partial Module globals
                     ' The icon in array slot (x, y) is the sheet cell at column y, row x.
                     sourcerect = New Rectangle(yarrayloop * MAXUSERS, xarrayloop * MAXUSERS, MAXUSERS, MAXUSERS)
                     g.DrawImage(My.Resources.menuicons, datarect, sourcerect, GraphicsUnit.Pixel)
-                    bmmenuicons(xarrayloop, yarrayloop).Save("\SDMemory\ADP600\Cache\MenuIcons\i" + xarrayloop.ToString("000") + "b" + yarrayloop.ToString("000") + ".png", bmtype)
+                    Using fs As FileStream = File.Create("\SDMemory\ADP600\Cache\MenuIcons\i" + xarrayloop.ToString("000") + "b" + yarrayloop.ToString("000") + ".png") : bmmenuicons(xarrayloop, yarrayloop).Save(fs, bmtype) : End Using
                 Next
             Next
 

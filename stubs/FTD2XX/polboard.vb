@@ -47,6 +47,7 @@ Friend Class polboard
         Dim args() As String = body.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
         If args.Length = 0 Then Exit Sub
         Dim name As String = args(0)
+        If name.StartsWith("M") Then name = "M"
         If name.StartsWith("R") Then
             ' [R<motor> <position>]: motor 0 is the polariser, motor 1 the filter wheel.
             Dim target As Integer = CInt(args(1))
@@ -78,10 +79,11 @@ Friend Class polboard
             Case "p" : send("< " & potvalue() & ">" & EOL, 20)
             Case "C", "C1" : diagnostics(name = "C1")
             Case "M"
+                ' [M<scans> <steps> ...]
                 If bracket = "<" Then
                     ' Warm-up scan ("prime"): acknowledged, then sent as lines.
                     send("<OK>" & EOL, 20)
-                    scan(1, CInt(args(2)), EOL, 1)
+                    scan(1, CInt(args(1)), EOL, 1)
                 Else
                     Dim err As String = sample.text("error")
                     If err <> "" Then
@@ -89,7 +91,7 @@ Friend Class polboard
                     ElseIf Not lamp Then
                         send("[Error - The lamp is off]" & EOL, 300)
                     Else
-                        scan(CInt(args(1)), CInt(args(2)), EOL, 2)
+                        scan(CInt(body.Substring(1).Split(" "c)(0)), CInt(args(1)), EOL, 2)
                     End If
                 End If
         End Select
@@ -108,7 +110,7 @@ Friend Class polboard
     Private Function intensity(ByVal x As Integer, ByVal n As Integer, ByVal angle As Double) As Integer
         Dim rad As Double = Math.PI / 180 / STEPSPERDEGREE
         Dim s As Double = Math.Sin((x - angle * STEPSPERDEGREE) * rad) / Math.Sin(n / 2 * rad)
-        Return CInt(Math.Round(200 + 3000 * s * s))
+        Return CInt(Math.Min(4095, Math.Round(200 + 3000 * s * s)))
     End Function
 
     Private Sub scan(ByVal scans As Integer, ByVal n As Integer, ByVal eol As String, ByVal mspoint As Double)
