@@ -5,6 +5,8 @@ cd "$(dirname "$0")"
 dotnet build tests/ADP600.Tests/ADP600.Tests.vbproj
 mkdir -p ~/.mono/registry && cp -rn src/Registry/. ~/.mono/registry/
 export MONO_IOMAP=all MONO_REGISTRY_PATH=~/.mono/registry LANG=en_GB.UTF-8
+# This machine's settings (see README): the instrument's own address and the CSV broadcast stay on loopback.
+export ADP600_IPADDRESS=${ADP600_IPADDRESS:-127.0.0.1} ADP600_CSVADDRESS=${ADP600_CSVADDRESS:-127.0.0.1}
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 set +e
 run="xvfb-run -a -s '-screen 0 480x800x24' mono $runner tests/ADP600.Tests/bin/Debug/net48/ADP600.Tests.dll -noshadow -xml /tmp/adp600-tests.xml"

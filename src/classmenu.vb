@@ -233,7 +233,7 @@ Public Class classmenu
             Dim s As String = it.value
             trimstring(g, ftmenuvalue, s, "...", w)
             Dim size As SizeF = g.MeasureString(s, ftmenuvalue)
-            drawStringGlow(g, s, ftmenuvalue, brush, CInt(x0 + (w - size.Width) / 2), CInt((bm.Height - size.Height) / 2), face)
+            drawStringGlow(g, s, ftmenuvalue, brush, CInt(x0 + (w - size.Width) / 2), CInt((bm.Height - size.Height) / 2), glowcolour(face), False)
         End If
         ' The keyboard cursor.
         If showcursor And id = curpos Then

@@ -302,15 +302,16 @@ Public Class classusers
 
 #Region "PINs and login"
     ''' <summary>
-    ''' Checks a PIN given for member index and applies the rules: a member locked out by userlockout
-    ''' (the engineer never is) is refused, an empty (reset) PIN or one older than maxage days must be
-    ''' replaced, and with userlockout on each wrong PIN counts towards the lockout. failedlogin is changed, not saved.
+    ''' Checks a PIN given for member index and applies the rules: an empty (reset) PIN must be replaced
+    ''' (which also ends a lockout), a member locked out by userlockout (the engineer never is) is
+    ''' refused, a PIN older than maxage days must be replaced, and with userlockout on each wrong
+    ''' PIN counts towards the lockout. failedlogin is changed, not saved.
     ''' </summary>
     Public Function checkpin(ByVal index As Integer, ByVal pin As String) As pinresults
         If index < 1 Or index >= member.Count Then Return pinresults.refused
         With member(index)
-            If userlockout <> 0 And index <> USER_ENGINEER And .failedlogin >= MAXFAILEDLOGINS Then Return pinresults.lockedout
             If .pin = "" Then Return pinresults.reset
+            If userlockout <> 0 And index <> USER_ENGINEER And .failedlogin >= MAXFAILEDLOGINS Then Return pinresults.lockedout
             If pin <> .pin Then
                 If userlockout <> 0 Then .failedlogin += 1
                 Return pinresults.refused

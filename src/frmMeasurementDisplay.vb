@@ -2186,7 +2186,7 @@ Public Class frmMeasurementDisplay
             destination(1) = 255
             destination(2) = 255
             destination(3) = 255
-            Dim IPaddy As Net.IPAddress = New Net.IPAddress(destination)
+            Dim IPaddy As Net.IPAddress = csvaddress(destination)
             Dim sndedtext As Byte()
             Dim udpClient As Net.Sockets.UdpClient = New Net.Sockets.UdpClient()
             udpClient.Connect(IPaddy, 11000)

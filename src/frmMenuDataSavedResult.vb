@@ -70,7 +70,7 @@ Public Class frmMenuDataSavedResult
         Dim r As classresult = frmMenuDataSaved.loadedresult
         Dim bm As New Bitmap(picResult.Width, picResult.Height)
         Dim g As Graphics = Graphics.FromImage(bm)
-        Dim labels() As String = {lang.names(136), lang.names(17) & ":", lang.names(22) & ":", lang.dialogs(81), lang.names(102), lang.names(244), lang.names(70) & ":", lang.names(71) & ":"}
+        Dim labels() As String = {lang.names(136), lang.names(17) & ":", lang.names(22) & ":", lang.dialogs(81), lang.names(102), lang.names(244), lang.names(70), lang.names(71)}
         Dim values() As String = {config.datetime.datestrformat(r.average.vdate) & " " & r.average.time, _
             formatreading(r.average.reading, r.average.numformat) & " " & r.method.scaleid, _
             r.average.temp(0).ToString(r.method.resoltempstring) & " °C", r.method.name, r.method.scale, _

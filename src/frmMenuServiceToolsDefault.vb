@@ -72,7 +72,8 @@ Public Class frmMenuServiceToolsDefault
         syslog.add(classsyslog.types.LOGENTRY_INFO, "Diagnostics: " & galravelDiagnotic.status.ToString & " (" & galravelDiagnotic.result.ToString & ").")
         If msgpopup.showdialog(lang.names(804), message, lang.keyrefs(71), If(galravelDiagnotic.status = classThreadPolDiagnostics.STATUSES.passed, 3, 7)) = 1 Then
             If pdfoutput.createnewpdf("", instrument.serialno & "_" & Now.ToString("yyMMdd_HHmmss") & "_DiagnosticReport.pdf") Then
-                pdfoutput.outputheader(result)
+                ' A new result carries the instrument's serial number and software for the header (no reading needed).
+                pdfoutput.outputheader(New classresult)
                 pdfoutput.outputdiagnosticdata()
                 pdfoutput.outputfooter()
                 pdfoutput.outputfinished()

@@ -29,7 +29,8 @@ Public Class frmMenuServiceToolsInspection
         Else
             If initials = "" AndAlso Not frmMenuServiceToolsDefault.entertext(lang.names(819), initials, 4) Then Exit Sub
             If pdfoutput.createnewpdf("", instrument.serialno & "_" & Now.ToString("yyMMdd_HHmmss") & "_InspectionReport.pdf") Then
-                pdfoutput.outputheader(result)
+                ' A new result carries the instrument's serial number and software for the header (no reading needed).
+                pdfoutput.outputheader(New classresult)
                 pdfoutput.outputInspectionCheckReport(initials, status)
                 pdfoutput.outputfinished()
                 syslog.add(classsyslog.types.LOGENTRY_INFO, "Inspection check by " & initials & ": " & If(status = &H1FF, "PASS", "FAIL") & ".")

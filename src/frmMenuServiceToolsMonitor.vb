@@ -55,7 +55,7 @@ Public Class frmMenuServiceToolsMonitor
         RedrawMenu()
     End Sub
 
-    Protected Overrides Sub MenuClosing()
+    Private Sub frmMenuServiceToolsMonitor_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerValues.Enabled = False
         If polalign IsNot Nothing Then polalign.finish = True
         If potalign IsNot Nothing Then potalign.finish = True

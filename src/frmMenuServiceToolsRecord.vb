@@ -25,7 +25,7 @@ Public Class frmMenuServiceToolsRecord
             menus.item(i).setup(lang.names(captions(i)), classmenu.menuflags.value, fields(i), 0)
         Next
         menus.item(4).setup(lang.names(824), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(252 + authorisation), 0)
-        menus.item(5).setup(lang.names(295), classmenu.menuflags.value, maintenance.serviceinspection.recommendedfrequencystring(99, False), 0)
+        menus.item(5).setup(lang.names(295), classmenu.menuflags.value, maintenance.serviceinspection.recommendedfrequencystring(99, True), 0)
         menus.item(6).setup(lang.names(825), 0, "", 0)
         menus.count = 7
         globalheadericon = globalicons.settings

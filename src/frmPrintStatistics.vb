@@ -123,7 +123,7 @@ Public Class frmPrintStatistics
             Dim sr As classresult.classstat = runstats(False)
             Dim st As classresult.classstat = runstats(True)
             Dim df As Integer = runformat
-            Dim labels() As String = {lang.names(693), lang.names(117), lang.names(118), lang.names(115), lang.names(116), lang.names(124)}
+            Dim labels() As String = {lang.names(693), lang.names(695), lang.names(118), lang.names(115), lang.names(116), lang.names(124)}
             Dim values(,) As String = {{n.ToString, ""}, _
                 {formatreading(sr.mean, df), formatreading(st.mean, tempdform)}, _
                 {If(n > 1, formatreading(sr.stddev, df + 16), "-"), If(n > 1, formatreading(st.stddev, tempdform + 16), "-")}, _

@@ -10,15 +10,21 @@ Public Class frm_UINumericEntry
     Private pad As New List(Of PictureBox)
     Private WithEvents timerBackHeld As New Timer
     Private pressedkey As PictureBox
-    ' The keys row by row, four to a row: B is Back, S Select (two columns wide), - the sign key.
-    Private Shared ReadOnly padkeys() As String = {"7", "8", "9", "B", "4", "5", "6", "E", "1", "2", "3", "-", "0", ".", "S"}
+    ' The pad row by row, four columns; a key repeated spans those columns (B Back, S Select,
+    ' - the sign key).
+    Private Shared ReadOnly padkeys() As String = {"7", "8", "9", "E", "4", "5", "6", "-", "1", "2", "3", ".", "0", "0", "0", "", "B", "B", "S", "S"}
 
     Public Sub New()
         picValue.SetBounds(193, 124, 271, 56)
         Controls.Add(picValue)
         For i As Integer = 0 To padkeys.Length - 1
+            If padkeys(i) = "" Or (i Mod 4 > 0 AndAlso padkeys(i) = padkeys(i - 1)) Then Continue For
+            Dim cols As Integer = 1
+            Do While i + cols < padkeys.Length AndAlso (i + cols) Mod 4 > 0 AndAlso padkeys(i + cols) = padkeys(i)
+                cols += 1
+            Loop
             Dim p As New PictureBox
-            p.SetBounds(16 + 114 * (i Mod 4), 276 + 84 * (i \ 4), If(padkeys(i) = "S", 220, 106), 76)
+            p.SetBounds(16 + 114 * (i Mod 4), 276 + 84 * (i \ 4), 114 * cols - 8, 76)
             p.Tag = padkeys(i)
             AddHandler p.MouseDown, AddressOf key_MouseDown
             AddHandler p.MouseUp, AddressOf key_MouseUp
@@ -58,10 +64,13 @@ Public Class frm_UINumericEntry
         Dim k As String = p.Tag
         If Not allowed(k) Then buttonstate = BUTTON_DISABLED
         Select Case k
-            Case "B" : drawiconbutton(p, buttonstate, "", MENUICONS_BACKSPACE, False, buttoncolouropt)
-            Case "S"
+            Case "B", "S"
                 Dim bm As New Bitmap(p.Width, p.Height)
-                drawbuttonwithimageright(bm, lang.keyrefs(8), MENUICONS_GREENTICK, buttonstate, True)
+                If k = "B" Then
+                    drawbuttonwithimageright(bm, lang.keyrefs(15), MENUICONS_BACKSPACE, buttonstate, True)
+                Else
+                    drawbuttonwithimageright(bm, lang.keyrefs(8), MENUICONS_GREENTICK, buttonstate, True)
+                End If
                 p.Image = bm
             Case "-" : drawiconbutton(p, buttonstate, "+/-", 0, True, buttoncolouropt)
             Case Else : drawiconbutton(p, buttonstate, k, 0, True, buttoncolouropt)

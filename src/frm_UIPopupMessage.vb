@@ -104,7 +104,7 @@ Public Class frm_UIPopupMessage
             picIcon.Visible = True
             Dim tmpbm As New Bitmap(73, 73)
             Dim tmpg As Graphics = Graphics.FromImage(tmpbm)
-            tmpg.DrawImage(My.Resources.bm_msgboxicons, New Rectangle(0, 0, 73, 73), New Rectangle(0, 73 * (msgpopup.icon - 1), 73, 73), GraphicsUnit.World)
+            tmpg.DrawImage(My.Resources.bm_msgboxicons, New Rectangle(0, 0, 73, 73), New Rectangle(0, 73 * (msgpopup.icon - 1), 73, 73), GraphicsUnit.Pixel)
 
             picIcon.Image = tmpbm
         Else

@@ -21,6 +21,16 @@ Partial Module globals
     ''' </summary>
     Public ComPort1 As New System.IO.Ports.SerialPort(If(Environment.GetEnvironmentVariable("ADP600_SERIALPORT"), "COM1"), 9600)
 
+    ''' <summary>
+    ''' Where the UDP CSV output goes: the broadcast address given, unless the setting
+    ''' ADP600_CSVADDRESS names another (this machine, for runs and tests).
+    ''' </summary>
+    Public Function csvaddress(ByVal broadcast() As Byte) As Net.IPAddress
+        Dim setting As String = Environment.GetEnvironmentVariable("ADP600_CSVADDRESS")
+        If setting <> "" Then Return Net.IPAddress.Parse(setting)
+        Return New Net.IPAddress(broadcast)
+    End Function
+
     Public Sub createfonts()
         ftmenubutton = CreateFont(stdfontface, stdfontsize, LogFontWeight.Bold, LogFontQuality.ClearType)
         ftmenuvalue = CreateFont(stdfontface, stdfontsize, LogFontWeight.Normal, LogFontQuality.ClearType)

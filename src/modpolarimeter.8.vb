@@ -58,7 +58,7 @@ Partial Module modpolarimeter
         ''' <summary>The error that made the read fail (shown while homing).</summary>
         Public errors As String = ""
         ''' <summary>Seconds the lamp warms up after it was switched on.</summary>
-        Public warmupsecs As Integer = 10
+        Private Const WARMUPSECS As Integer = 10
         Private updatesource As Boolean
 
         ''' <summary>Starts a read; returns at once with busy set and stage opening.</summary>
@@ -85,7 +85,7 @@ Partial Module modpolarimeter
                 If galravel.lampstatus <> 1 And Not cancel Then
                     stage = stages.lightsourcewarming
                     If galravel.LampOffOn(1) Then
-                        For s As Integer = warmupsecs To 1 Step -1
+                        For s As Integer = WARMUPSECS To 1 Step -1
                             If cancel Then Exit For
                             status = s.ToString & " s"
                             Thread.Sleep(1000)
@@ -240,7 +240,7 @@ Partial Module modpolarimeter
             optics.autozero = optics.autozero And Not optics.classoptics.autozerobits.at1
         End Sub
 
-        ''' <summary>Stops any read and the Peltier, then fans and lamp off.</summary>
+        ''' <summary>Stops any read and the Peltier, switches fans and lamp off and closes the devices.</summary>
         Public Sub poweroff()
             optics.autozero = optics.autozero Or optics.classoptics.autozerobits.at1
             If galravelfullread.busy Then
@@ -261,6 +261,8 @@ Partial Module modpolarimeter
                 galravel.FansOffOn(0)
                 galravel.status = classGalraVel.statuses.notready
             End If
+            FT_Close(ftdi_pol_handle) : FT_Close(ftdi_tec_handle) : FT_Close(ftdi_rfid_handle)
+            ftdi_pol_handle = 0 : ftdi_tec_handle = 0 : ftdi_rfid_handle = 0
         End Sub
 
         Private Sub ThreadTaskAutozero()

@@ -38,7 +38,10 @@ Public Module optics
     Public Sub autozerocheck()
         If autozero = 0 Or galravelfullread.busy Or (autozero And classoptics.autozerobits.at1) <> 0 Then Exit Sub
         If (autozero And classoptics.autozerobits.machineoff) <> 0 Then
+            ' busy keeps the display's vital-signs check off the board meanwhile.
+            galravelfullread.busy = True
             galravelfullread.changefilter(methods.items(methods.selected).wavelength, True)
+            galravelfullread.busy = False
             autozero = autozero And Not classoptics.autozerobits.machineoff
         End If
         If (autozero And autozeroitems.hit_tempchange) <> 0 Then
@@ -105,7 +108,7 @@ Public Module optics
     ''' span 1.
     ''' </summary>
     Public Class classcalib
-        Public items As New List(Of classcalibwavelen)
+        Private ReadOnly items As New List(Of classcalibwavelen)
         Private Const DB As String = "\SDMemory\ADP600\Databases\sensor.sdf"
         Private Const COLUMNS As String = "wavelength, zero_const, zero_date, zero_user, zero_batch, span_const, span_date, span_user, span_batch, span_details"
 

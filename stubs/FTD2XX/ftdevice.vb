@@ -13,7 +13,7 @@ Friend MustInherit Class ftdevice
     ''' <summary>Queues text to be sent delayms after the previous part (or after now).</summary>
     Protected Sub send(ByVal text As String, Optional ByVal delayms As Double = 0)
         SyncLock lock
-            If lastdue < Now Then lastdue = Now
+            If lastdue < Date.UtcNow Then lastdue = Date.UtcNow
             lastdue = lastdue.AddMilliseconds(delayms)
             pending.Enqueue(New KeyValuePair(Of Date, Byte())(lastdue, System.Text.Encoding.ASCII.GetBytes(text)))
         End SyncLock
@@ -23,7 +23,7 @@ Friend MustInherit Class ftdevice
     Protected Sub dropunsent()
         SyncLock lock
             pending.Clear()
-            lastdue = Now
+            lastdue = Date.UtcNow
         End SyncLock
     End Sub
 
@@ -35,7 +35,7 @@ Friend MustInherit Class ftdevice
 
     Public Overridable Function available() As Integer
         SyncLock lock
-            Do While pending.Count > 0 AndAlso pending.Peek.Key <= Now
+            Do While pending.Count > 0 AndAlso pending.Peek.Key <= Date.UtcNow
                 For Each b As Byte In pending.Dequeue.Value
                     ready.Enqueue(b)
                 Next
@@ -61,7 +61,7 @@ Friend MustInherit Class ftdevice
         SyncLock lock
             ready.Clear()
             pending.Clear()
-            lastdue = Now
+            lastdue = Date.UtcNow
         End SyncLock
     End Sub
 End Class

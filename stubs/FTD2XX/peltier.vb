@@ -24,10 +24,10 @@ Friend Class peltier
     Private Shared Sub update()
         SyncLock model
             Dim ambient As Double = sample.number("temperature", 20)
-            If Double.IsNaN(tplate) Then tplate = ambient : tsample = ambient : lastupdate = Now
+            If Double.IsNaN(tplate) Then tplate = ambient : tsample = ambient : lastupdate = Date.UtcNow
             If ambient <> lastambient Then lastambient = ambient : tsample = ambient
-            Dim dt As Double = Now.Subtract(lastupdate).TotalSeconds
-            lastupdate = Now
+            Dim dt As Double = Date.UtcNow.Subtract(lastupdate).TotalSeconds
+            lastupdate = Date.UtcNow
             If registers("2d") = 1 Then
                 tplate += (registers("1c") / 100 - tplate) * (1 - Math.Exp(-dt / 2))
                 tsample += (tplate + 1.65 - tsample) * (1 - Math.Exp(-dt / 10))

@@ -1,10 +1,10 @@
 ' Part of the FTDI D2XX stand-in: the RFID reader. When a tag is held to it (the sample file's
-' tag= takes a new, non-empty value) it sends the tag's id as ASCII text ended by CR. It takes no
-' commands.
+' tag= changes to a new, non-empty value while the reader is open) it sends the tag's id as ASCII
+' text ended by CR. It takes no commands.
 Friend Class rfidreader
     Inherits ftdevice
 
-    Private lasttag As String = ""
+    Private lasttag As String = sample.text("tag")
 
     Public Overrides Sub receive(ByVal b As Byte)
     End Sub

@@ -7,13 +7,14 @@ Imports System.Globalization
 ' the sample between reads:
 '   angle=12.345        optical rotation of the sample in the tube, degrees (a blank is 0)
 '   temperature=20.0    temperature of the sample as put in, 'C (and of the room)
-'   tag=                RFID tag held to the reader (presented each time the value changes)
+'   tag=                RFID tag held to the reader (presented when the value changes)
 '   offset=0.05         the polariser's own zero offset of this instrument, degrees
 '   error=              text of a board error for every read, e.g. Sample too dark
 '   diag9=6.5           diagnostics: value of line 9 (0-28) instead of the one the board measures
 '   absent=             devices not connected: any of polarimeter, peltier, rfid
 Friend Module sample
     Private values As New Dictionary(Of String, String)
+    Private ReadOnly lock As New Object
     Private lastwrite As Date = Date.MinValue
     Private lastcheck As Date = Date.MinValue
 
@@ -26,7 +27,7 @@ Friend Module sample
 
     ''' <summary>Reads the file again when it changed (checked at most every 200 ms).</summary>
     Public Sub refresh()
-        SyncLock values
+        SyncLock lock
             If Now.Subtract(lastcheck).TotalMilliseconds < 200 Then Exit Sub
             lastcheck = Now
             Try
@@ -51,7 +52,7 @@ Friend Module sample
 
     Public Function text(ByVal key As String) As String
         refresh()
-        SyncLock values
+        SyncLock lock
             If values.ContainsKey(key) Then Return values(key)
         End SyncLock
         Return ""

@@ -44,39 +44,55 @@ Public Class InstrumentTests
         Assert.Equal(1, CInt(galravel.lampstatus))
         Assert.Equal(0, CInt(optics.autozero))
         Assert.True(galravelstartup.status >= 1)
+
+        ' A tag held to the RFID reader comes in once.
+        Dim tag As String = ""
+        ftdi.PurgeRFID(ftdi_rfid_handle)
+        setsample("angle=0;temperature=20.0;offset=0.05;tag=04A1B2C3")
+        Dim sw As Stopwatch = Stopwatch.StartNew
+        Do Until ftdi.ReadRFID(ftdi_rfid_handle, tag) Or sw.Elapsed.TotalSeconds > 5
+            Thread.Sleep(100)
+        Loop
+        Assert.Equal("04A1B2C3", tag)
+        Assert.False(ftdi.ReadRFID(ftdi_rfid_handle, tag))
     End Sub
 
     <Fact>
     Public Sub ZeroThenSamplesAtTwoAnglesReadBackInBothScales()
         switchedon()
         Dim m As classmethods.classmethod = methods.items(methods.selected)
-        m.scale = "angular (°a)" : m.tc = "none" : m.scans = 2 : m.multi = 1 : m.range = 3
-        m.stability.mode = classmethods.classmethod.classstability.STABNONE
+        Dim keep As New classmethods.classmethod
+        methods.copycontents(m, keep)
+        Try
+            m.scale = "angular (°a)" : m.tc = "none" : m.scans = 2 : m.multi = 1 : m.range = 3
+            m.stability.mode = classmethods.classmethod.classstability.STABNONE
 
-        ' Zero against a blank: the instrument's own offset of 0.05° goes into the zero constant.
-        setsample("angle=0;temperature=20.0;offset=0.05")
-        Dim before As Double = optics.newcalib.returncalibwavelen(m.wavelength).current_zero_const
-        read(classThreadFullRead.readtypes.zero)
-        Dim calib As optics.classcalib.classcalibwavelen = optics.newcalib.returncalibwavelen(m.wavelength)
-        Assert.Equal(-0.05, calib.current_zero_const, 4)
-        Assert.NotEqual(before, calib.current_zero_const)
-        Assert.Equal(0.0, result.average.reading, 3)
+            ' Zero against a blank: the instrument's own offset of 0.05° goes into the zero constant.
+            setsample("angle=0;temperature=20.0;offset=0.05")
+            Dim before As Double = optics.newcalib.returncalibwavelen(m.wavelength).current_zero_const
+            read(classThreadFullRead.readtypes.zero)
+            Dim calib As optics.classcalib.classcalibwavelen = optics.newcalib.returncalibwavelen(m.wavelength)
+            Assert.Equal(-0.05, calib.current_zero_const, 4)
+            Assert.NotEqual(before, calib.current_zero_const)
+            Assert.Equal(0.0, result.average.reading, 3)
 
-        For Each angle As Double In New Double() {12.345, -45.678}
-            setsample("angle=" & angle.ToString(Globalization.CultureInfo.InvariantCulture) & ";temperature=20.0;offset=0.05")
-            m.scale = "angular (°a)"
-            read(classThreadFullRead.readtypes.measurement)
-            Assert.Equal(classresult.actions.valid, CType(result.saved, classresult.actions))
-            Assert.Equal(2, result.source.Count)
-            Assert.Equal(angle, result.average.reading, 3)
-            Assert.Equal(20.0, result.average.temp(0), 1)
+            For Each angle As Double In New Double() {12.345, -45.678}
+                setsample("angle=" & angle.ToString(Globalization.CultureInfo.InvariantCulture) & ";temperature=20.0;offset=0.05")
+                m.scale = "angular (°a)"
+                read(classThreadFullRead.readtypes.measurement)
+                Assert.Equal(classresult.actions.valid, CType(result.saved, classresult.actions))
+                Assert.Equal(2, result.source.Count)
+                Assert.Equal(angle, result.average.reading, 3)
+                Assert.Equal(20.0, result.average.temp(0), 1)
 
-            ' The sugar scale: 100 °Z is the rotation of the normal quartz, 34.626 °A at 589.44 nm.
-            m.scale = "iss (°z)"
-            read(classThreadFullRead.readtypes.measurement)
-            Assert.InRange(result.average.reading, angle * 100 / 34.626 - 0.02, angle * 100 / 34.626 + 0.02)
-        Next
-        m.scale = "angular (°a)"
+                ' The sugar scale: 100 °Z is the rotation of the normal quartz, 34.626 °A at 589.44 nm.
+                m.scale = "iss (°z)"
+                read(classThreadFullRead.readtypes.measurement)
+                Assert.InRange(result.average.reading, angle * 100 / 34.626 - 0.02, angle * 100 / 34.626 + 0.02)
+            Next
+        Finally
+            methods.copycontents(keep, m)
+        End Try
     End Sub
 
     <Fact>
