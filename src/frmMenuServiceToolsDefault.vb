@@ -8,6 +8,8 @@ Public Class frmMenuServiceToolsDefault
     Inherits frm_UIMenuTemplate
 
     Protected Overrides Sub SetupMenuItems(ByVal init As Boolean)
+        ' The tools open from the loader, before power-on: the devices are opened here.
+        If init Then galravelstartup.opendevices()
         menus.title = lang.titles(85)
         For i As Integer = 0 To 8
             menus.item(i).setup(lang.names(800 + i), 0, "", 0)

@@ -11,7 +11,8 @@ Public Class frmMenuSetupMethodItem
     ''' changed), 2 opened by holding a button on the display.</summary>
     Public titletype As Integer
     Public allowdelete As Boolean
-    Public allowadvanced As Boolean
+    ''' <summary>Shows the row to the further pages; Setup leaves it as it is, the display sets it.</summary>
+    Public allowadvanced As Boolean = True
     ''' <summary>True while the button that opened the editor may still be held down.</summary>
     Public buttonheld As Boolean
     ''' <summary>Set when the operator confirmed Delete; the caller removes the method.</summary>
@@ -64,7 +65,7 @@ Public Class frmMenuSetupMethodItem
             Case 4
                 menus.title = lang.names(748)
                 For Each c As Double() In constants()
-                    addrow(lang.names(CInt(c(1))), 1, m.eqconsts(CInt(c(0))).ToString("0.0000"))
+                    addrow(lang.names(CInt(c(1))).TrimEnd(":"c), 1, m.eqconsts(CInt(c(0))).ToString("0.0000"))
                 Next
             Case 5
                 menus.title = lang.names(760)
@@ -109,6 +110,8 @@ Public Class frmMenuSetupMethodItem
             f.page = p
             f.ShowDialog()
         End Using
+        ' Quit there leaves this page open; Home (quittomeasurementdisplay) closes it as well.
+        menus.action = classmenu.menuaction.none
     End Sub
 
     Protected Overrides Sub MenuSelected(ByVal name As String)
@@ -171,7 +174,7 @@ Public Class frmMenuSetupMethodItem
             Case Else
                 If page = 4 Then
                     For Each c As Double() In constants()
-                        If name = lang.names(CInt(c(1))) Then entervalue(name, m.eqconsts(CInt(c(0))), c(2), c(3))
+                        If name = lang.names(CInt(c(1))).TrimEnd(":"c) Then entervalue(name, m.eqconsts(CInt(c(0))), c(2), c(3))
                     Next
                 Else
                     MenuLeftRight(name)

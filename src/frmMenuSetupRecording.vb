@@ -52,6 +52,7 @@ Public Class frmMenuSetupRecording
                 f.page = 1
                 f.ShowDialog()
             End Using
+            menus.action = classmenu.menuaction.none
             Exit Sub
         Else
             MenuLeftRight(name)

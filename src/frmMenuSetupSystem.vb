@@ -17,6 +17,7 @@ Public Class frmMenuSetupSystem
     Protected Overrides Sub MenuSelected(ByVal name As String)
         If name = lang.names(734) Then
             frmMenuSetupSystemTime.ShowDialog()
+            menus.action = classmenu.menuaction.none
         Else
             MenuLeftRight(name)
         End If

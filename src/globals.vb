@@ -375,6 +375,7 @@ Partial Module globals
             poweron()
             frmMeasDisp = New frmMeasurementDisplay
             frmMeasDisp.ShowDialog()
+            galravelstartup.poweroff()
             frmBlankScreen.standby()
         Loop
 
@@ -2796,9 +2797,9 @@ Partial Module globals
         Dim g As Integer
         Dim b As Integer
 
-        r = (colourA.R + colourB.R) / 2
-        g = (colourA.G + colourB.G) / 2
-        b = (colourA.B + colourB.B) / 2
+        r = (CInt(colourA.R) + colourB.R) / 2
+        g = (CInt(colourA.G) + colourB.G) / 2
+        b = (CInt(colourA.B) + colourB.B) / 2
         If r > 255 Then r = 255
         If g > 255 Then g = 255
         If b > 255 Then b = 255
@@ -2812,9 +2813,9 @@ Partial Module globals
         Dim g As Integer
         Dim b As Integer
 
-        r = colourA.R + colourB.R
-        g = colourA.G + colourB.G
-        b = colourA.B + colourB.B
+        r = CInt(colourA.R) + colourB.R
+        g = CInt(colourA.G) + colourB.G
+        b = CInt(colourA.B) + colourB.B
         If r > 255 Then r = 255
         If g > 255 Then g = 255
         If b > 255 Then b = 255
@@ -2828,9 +2829,9 @@ Partial Module globals
         Dim g As Integer
         Dim b As Integer
 
-        r = colourA.R - colourB.R
-        g = colourA.G - colourB.G
-        b = colourA.B - colourB.B
+        r = CInt(colourA.R) - colourB.R
+        g = CInt(colourA.G) - colourB.G
+        b = CInt(colourA.B) - colourB.B
         If r < 0 Then r = 0
         If g < 0 Then g = 0
         If b < 0 Then b = 0

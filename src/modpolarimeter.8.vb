@@ -205,9 +205,7 @@ Partial Module modpolarimeter
             Dim reply As String = ""
             optics.autozero = optics.autozero Or optics.classoptics.autozerobits.at1
             status = 0
-            If ftdi_pol_handle = 0 Then FT_OpenEx(FT_DESC_POLARIMETER, FT_OPEN_BY_DESCRIPTION, ftdi_pol_handle)
-            If ftdi_tec_handle = 0 Then FT_OpenEx(FT_DESC_PELTIER, FT_OPEN_BY_DESCRIPTION, ftdi_tec_handle)
-            If ftdi_rfid_handle = 0 Then FT_OpenEx(FT_DESC_RFID, FT_OPEN_BY_DESCRIPTION, ftdi_rfid_handle)
+            opendevices()
 
             If ftdi_tec_handle <> 0 AndAlso digitec.IsAnyBodyThere() Then
                 digitec.SetPOWERONOFF(1)
@@ -238,6 +236,13 @@ Partial Module modpolarimeter
                 autozerothread.Start()
             End If
             optics.autozero = optics.autozero And Not optics.classoptics.autozerobits.at1
+        End Sub
+
+        ''' <summary>Opens the devices not open yet (also for the service tools, which run before power-on).</summary>
+        Public Sub opendevices()
+            If ftdi_pol_handle = 0 Then FT_OpenEx("ADP600 Polarimeter", FT_OPEN_BY_DESCRIPTION, ftdi_pol_handle)
+            If ftdi_tec_handle = 0 Then FT_OpenEx("ADP600 Peltier", FT_OPEN_BY_DESCRIPTION, ftdi_tec_handle)
+            If ftdi_rfid_handle = 0 Then FT_OpenEx("ADP600 RFID", FT_OPEN_BY_DESCRIPTION, ftdi_rfid_handle)
         End Sub
 
         ''' <summary>Stops any read and the Peltier, switches fans and lamp off and closes the devices.</summary>

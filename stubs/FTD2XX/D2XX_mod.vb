@@ -19,21 +19,19 @@ Public Module D2XX_mod
     Public Const FT_PURGE_TX As Integer = 2
     Public Const FT_OPEN_BY_DESCRIPTION As Integer = 2
 
-    ' The descriptions the instrument's devices report; FT_OpenEx finds a device by them.
-    Public Const FT_DESC_POLARIMETER As String = "ADP600 Polarimeter"
-    Public Const FT_DESC_PELTIER As String = "ADP600 Peltier"
-    Public Const FT_DESC_RFID As String = "ADP600 RFID"
-
     Private ReadOnly opened As New Dictionary(Of Integer, ftdevice)
     Private lasthandle As Integer = 0
 
-    ''' <summary>Opens a device by its description; handle stays 0 when no such device is there.</summary>
+    ''' <summary>
+    ''' Opens a device by the description it reports ("ADP600 Polarimeter", "ADP600 Peltier",
+    ''' "ADP600 RFID"); handle stays 0 when no such device is there.
+    ''' </summary>
     Public Function FT_OpenEx(ByVal description As String, ByVal flags As Integer, ByRef handle As Integer) As FT_STATUS
         Dim dev As ftdevice
         Select Case description
-            Case FT_DESC_POLARIMETER : dev = New polboard
-            Case FT_DESC_PELTIER : dev = New peltier
-            Case FT_DESC_RFID : dev = New rfidreader
+            Case "ADP600 Polarimeter" : dev = New polboard
+            Case "ADP600 Peltier" : dev = New peltier
+            Case "ADP600 RFID" : dev = New rfidreader
             Case Else : handle = 0 : Return FT_STATUS.FT_DEVICE_NOT_FOUND
         End Select
         If Not sample.present(description) Then handle = 0 : Return FT_STATUS.FT_DEVICE_NOT_FOUND
