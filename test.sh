@@ -3,6 +3,7 @@
 set -eo pipefail
 cd "$(dirname "$0")"
 dotnet build tests/ADP600.Tests/ADP600.Tests.vbproj
+for p in stubs/RFMRefractometer stubs/NetworkPrinter; do dotnet build $p; done
 mkdir -p ~/.mono/registry && cp -rn src/Registry/. ~/.mono/registry/
 export MONO_IOMAP=all MONO_REGISTRY_PATH=~/.mono/registry LANG=en_GB.UTF-8
 # This machine's settings (see README): the instrument's own address and the CSV broadcast stay on loopback.

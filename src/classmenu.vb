@@ -206,34 +206,40 @@ Public Class classmenu
         Dim it As classmenuitem = item(id)
         If (it.flags And menuflags.disabled) <> 0 Then state = BUTTON_DISABLED
         Dim bm As New Bitmap(pic.Width, pic.Height)
-        Dim valuewidth As Integer = 0
-        If (it.flags And menuflags.showoptions) <> 0 Then
-            valuewidth = VALUEAREAWIDTH
-        ElseIf (it.flags And menuflags.value) <> 0 And it.value <> "" Then
-            valuewidth = 190
+        Dim arrows As Boolean = (it.flags And menuflags.showoptions) <> 0
+        If Not arrows And ((it.flags And menuflags.value) = 0 Or it.value = "") Then
+            drawmenuiconbutton(bm, it.icon, buttoncolouropt, state, it.name, id + 1, ftmenubutton, 20)
+        Else
+            ' A row with a value: the name on the upper line, the value on the lower line at the
+            ' right, between the arrows on a row with flag 2.
+            drawmenuiconbutton(bm, it.icon, buttoncolouropt, state, "", id + 1, ftmenubutton, 20)
         End If
-        drawmenuiconbutton(bm, it.icon, buttoncolouropt, state, it.name, id + 1, ftmenubutton, 20)
         Dim g As Graphics = Graphics.FromImage(bm)
-        If valuewidth > 0 Then
+        If arrows Or ((it.flags And menuflags.value) <> 0 And it.value <> "") Then
             Dim face As Color = buttoncolours(buttoncolouropt, state, buttonpart.face)
-            ' The value area covers the end of a long name.
-            g.FillRectangle(New SolidBrush(face), bm.Width - valuewidth, 4, valuewidth - 4, bm.Height - 8)
             Dim brush As SolidBrush = If(state = BUTTON_DISABLED, sbdisabledtext, sbenabledtext)
-            Dim x0 As Integer = bm.Width - valuewidth
-            Dim w As Integer = valuewidth - 16
-            If (it.flags And menuflags.showoptions) <> 0 Then
+            Dim x As Integer = 26 + CInt(g.MeasureString("0.", ftmenubutton).Width)
+            If it.icon > 0 AndAlso Not bmmenuicons(it.icon, 1) Is Nothing Then x += bmmenuicons(it.icon, 1).Width + 8
+            Dim s As String = it.name
+            trimstring(g, ftmenubutton, s, "...", bm.Width - x - 16)
+            drawStringGlow(g, s, ftmenubutton, brush, x, 6, glowcolour(face), False)
+            Dim y As Integer = bm.Height - CInt(g.MeasureString("Ty", ftmenuvalue).Height) - 6
+            Dim x0 As Integer = x
+            Dim w As Integer = bm.Width - x - 20
+            If arrows Then
                 Dim col As Integer = menuiconcolumn(buttoncolouropt, state)
                 If Not bmmenuicons(MENUICONS_LEFT, col) Is Nothing Then
-                    g.DrawImage(bmmenuicons(MENUICONS_LEFT, col), x0, (bm.Height - 50) \ 2)
-                    g.DrawImage(bmmenuicons(MENUICONS_RIGHT, col), bm.Width - 58, (bm.Height - 50) \ 2)
+                    g.DrawImage(bmmenuicons(MENUICONS_LEFT, col), New Rectangle(bm.Width - VALUEAREAWIDTH, bm.Height - 40, 34, 34))
+                    g.DrawImage(bmmenuicons(MENUICONS_RIGHT, col), New Rectangle(bm.Width - 50, bm.Height - 40, 34, 34))
                 End If
-                x0 += 50
-                w = valuewidth - 108
+                x0 = bm.Width - VALUEAREAWIDTH + 40
+                w = VALUEAREAWIDTH - 94
             End If
-            Dim s As String = it.value
+            s = it.value
             trimstring(g, ftmenuvalue, s, "...", w)
             Dim size As SizeF = g.MeasureString(s, ftmenuvalue)
-            drawStringGlow(g, s, ftmenuvalue, brush, CInt(x0 + (w - size.Width) / 2), CInt((bm.Height - size.Height) / 2), glowcolour(face), False)
+            ' Centred between the arrows, else ending at the right.
+            drawStringGlow(g, s, ftmenuvalue, brush, CInt(If(arrows, x0 + (w - size.Width) / 2, x0 + w - size.Width)), y, glowcolour(face), False)
         End If
         ' The keyboard cursor.
         If showcursor And id = curpos Then

@@ -141,7 +141,11 @@ Public Class classnumin
         If Not refused And limited Then
             refused = v < min Or v > max Or (nonzero And v = 0)
         End If
-        If refused Then Return False
+        ' A refused value stays on show, and the next key replaces it.
+        If refused Then
+            defaulttext = True
+            Return False
+        End If
         value = v
         action = actionresults.entered
         Return True

@@ -91,11 +91,11 @@ Public Class frmPrintStatistics
         ElseIf p Is picHome Then
             drawiconbutton(bm, state, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         ElseIf p Is picNext Then
-            drawiconbutton(bm, state, lang.keyrefs(58), MENUICONS_GREENREAD, True, buttoncolouropt)
+            drawiconbutton(bm, state, lang.keyrefs(58), MENUICONS_NONE, True, buttoncolouropt)
         ElseIf p Is picFinish Then
-            drawiconbutton(bm, state, lang.keyrefs(59), MENUICONS_PRINT, True, buttoncolouropt)
+            drawiconbutton(bm, state, lang.keyrefs(59), MENUICONS_NONE, True, buttoncolouropt)
         Else
-            drawiconbutton(bm, state, lang.keyrefs(60), MENUICONS_REDCROSS, True, buttoncolouropt)
+            drawiconbutton(bm, state, lang.keyrefs(60), MENUICONS_NONE, True, buttoncolouropt)
         End If
         p.Image = bm
     End Sub
@@ -107,17 +107,17 @@ Public Class frmPrintStatistics
         Dim thinline As New Pen(Color.Black)
         Dim y As Integer = 8
         g.Clear(mainbackcolour)
-        g.DrawString(lang.names(32), ftmenuvalue, sbtextonform, 60, y)
-        g.DrawString(lang.names(17), ftmenuvalue, sbtextonform, 250, y)
-        g.DrawString(lang.names(22), ftmenuvalue, sbtextonform, 370, y)
+        g.DrawString(lang.names(32), ftmenuvalue, sbtextonform, 50, y)
+        g.DrawString(lang.names(17), ftmenuvalue, sbtextonform, 280, y)
+        g.DrawString("°C", ftmenuvalue, sbtextonform, 390, y)
         g.DrawLine(thinline, 16, y + 28, 464, y + 28)
         Dim n As Integer = optics.statresults.count
         For i As Integer = Math.Max(0, n - 10) To n - 1
             y += 28
             g.DrawString((i + 1).ToString & ".", ftmenuvalue, sbtextonform, 16, y)
-            g.DrawString(stamps(i)(0) & " " & config.datetime.datestrformat(stamps(i)(1)), ftmenuvalue, sbtextonform, 60, y)
-            g.DrawString(formatreading(optics.statresults.readings(i), runformat), ftmenuvalue, sbtextonform, 250, y)
-            g.DrawString(formatreading(optics.statresults.temps(i), tempdform), ftmenuvalue, sbtextonform, 370, y)
+            g.DrawString(stamps(i)(0) & " " & config.datetime.datestrformat(stamps(i)(1)), ftmenuvalue, sbtextonform, 50, y)
+            g.DrawString(formatreading(optics.statresults.readings(i), runformat), ftmenuvalue, sbtextonform, 280, y)
+            g.DrawString(formatreading(optics.statresults.temps(i), tempdform), ftmenuvalue, sbtextonform, 390, y)
         Next
         If n > 0 Then
             Dim sr As classresult.classstat = runstats(False)
@@ -134,8 +134,8 @@ Public Class frmPrintStatistics
             g.DrawLine(thinline, 16, y - 6, 464, y - 6)
             For i As Integer = 0 To labels.Length - 1
                 g.DrawString(labels(i), ftmenuvalue, sbtextonform, 16, y)
-                g.DrawString(values(i, 0), ftmenuvalue, sbtextonform, 250, y)
-                g.DrawString(values(i, 1), ftmenuvalue, sbtextonform, 370, y)
+                g.DrawString(values(i, 0), ftmenuvalue, sbtextonform, 280, y)
+                g.DrawString(values(i, 1), ftmenuvalue, sbtextonform, 390, y)
                 y += 30
             Next
         End If
