@@ -221,7 +221,7 @@ Public Class classmenu
             Dim x As Integer = 26 + CInt(g.MeasureString("0.", ftmenubutton).Width)
             If it.icon > 0 AndAlso Not bmmenuicons(it.icon, 1) Is Nothing Then x += bmmenuicons(it.icon, 1).Width + 8
             Dim s As String = it.name
-            trimstring(g, ftmenubutton, s, "...", bm.Width - x - 16)
+            s = fittext(g, ftmenubutton, s, bm.Width - x - 16)
             drawStringGlow(g, s, ftmenubutton, brush, x, 6, glowcolour(face), False)
             Dim y As Integer = bm.Height - CInt(g.MeasureString("Ty", ftmenuvalue).Height) - 6
             Dim x0 As Integer = x
@@ -236,7 +236,7 @@ Public Class classmenu
                 w = VALUEAREAWIDTH - 94
             End If
             s = it.value
-            trimstring(g, ftmenuvalue, s, "...", w)
+            s = fittext(g, ftmenuvalue, s, w)
             Dim size As SizeF = g.MeasureString(s, ftmenuvalue)
             ' Centred between the arrows, else ending at the right.
             drawStringGlow(g, s, ftmenuvalue, brush, CInt(If(arrows, x0 + (w - size.Width) / 2, x0 + w - size.Width)), y, glowcolour(face), False)

@@ -57,7 +57,7 @@ Partial Public Module colourandconnect
         Dim infox As Integer = bm.Width - headerinfobitmap.Width
         Dim t As String = If(title, "")
         If Not ftmenubutton Is Nothing Then
-            trimstring(g, ftmenubutton, t, "...", infox - x - 8)
+            t = fittext(g, ftmenubutton, t, infox - x - 8)
             drawStringGlow(g, t, ftmenubutton, brushwhite, x, CInt((bm.Height - g.MeasureString("Ty", ftmenubutton).Height) / 2), glowcolour(globalheadercolour), False)
         End If
         g.DrawImage(headerinfobitmap, infox, 0)

@@ -108,25 +108,23 @@ Partial Module globals
         drawblankbutton(bm, bmbuttonsblank(buttoncolour, buttonstate))
         Dim g As Graphics = Graphics.FromImage(bm)
         Dim face As Color = bmbuttonsblank(buttoncolour, buttonstate).GetPixel(13, 13)
-        Dim tx As Integer = 8
-        Dim tw As Integer = bm.Width - 16
         Dim icon As Bitmap = menuicon(buttonicon, buttoncolour, buttonstate)
+        Dim iconwidth As Integer = If(icon Is Nothing, 0, icon.Width + 4)
+        ' Text that does not fit beside the icon is left out (the icon alone, centred).
+        Dim s As String = fittext(g, ftmenubutton, If(buttontext, ""), bm.Width - 16 - iconwidth)
+        Dim tx As Integer = If(iconleft, 8 + iconwidth, 8)
         If Not icon Is Nothing Then
-            If If(buttontext, "") = "" Then
+            If s = "" Then
                 g.DrawImage(icon, (bm.Width - icon.Width) \ 2, (bm.Height - icon.Height) \ 2)
             ElseIf iconleft Then
                 g.DrawImage(icon, 8, (bm.Height - icon.Height) \ 2)
-                tx = 8 + icon.Width + 4
             Else
                 g.DrawImage(icon, bm.Width - icon.Width - 8, (bm.Height - icon.Height) \ 2)
             End If
-            tw = bm.Width - 20 - icon.Width
         End If
-        Dim s As String = If(buttontext, "")
         If s <> "" Then
-            trimstring(g, ftmenubutton, s, "...", tw)
             Dim size As SizeF = g.MeasureString(s, ftmenubutton)
-            drawStringGlow(g, s, ftmenubutton, If(buttonstate = BUTTON_DISABLED, sbdisabledtext, sbenabledtext), CInt(tx + (tw - size.Width) / 2), CInt((bm.Height - size.Height) / 2), glowcolour(face), False)
+            drawStringGlow(g, s, ftmenubutton, If(buttonstate = BUTTON_DISABLED, sbdisabledtext, sbenabledtext), CInt(tx + (bm.Width - 16 - iconwidth - size.Width) / 2), CInt((bm.Height - size.Height) / 2), glowcolour(face), False)
         End If
         g.Dispose()
     End Sub
@@ -160,7 +158,7 @@ Partial Module globals
             x += icon.Width + 8
         End If
         Dim s As String = If(text, "")
-        trimstring(g, f, s, "...", bmtarget.Width - x - padding)
+        s = fittext(g, f, s, bmtarget.Width - x - padding)
         drawStringGlow(g, s, f, brush, x, (bmtarget.Height - th) \ 2, glowcolour(face), False)
         g.Dispose()
     End Sub
@@ -180,10 +178,10 @@ Partial Module globals
             w -= icon.Width + 8
         End If
         Dim s As String = If(methodtype, "")
-        trimstring(g, ftsmallnarrowfont, s, "...", w)
+        s = fittext(g, ftsmallnarrowfont, s, w)
         drawStringGlow(g, s, ftsmallnarrowfont, sbenabledtext, 12, 8, glowcolour(face), False)
         s = If(methodname, "")
-        trimstring(g, ftmenubutton, s, "...", w)
+        s = fittext(g, ftmenubutton, s, w)
         drawStringGlow(g, s, ftmenubutton, sbenabledtext, 12, bm.Height \ 2 - 4, glowcolour(face), False)
         g.Dispose()
     End Sub
@@ -194,6 +192,16 @@ Partial Module globals
     Public Sub drawmethodbutton(ByRef bm As Bitmap, ByVal colour As Integer, ByVal buttonstate As Integer, ByVal methodname As String, ByVal selected As Boolean)
         drawmenuiconbutton(bm, If(selected, MENUICONS_OPTON, MENUICONS_OPTOFF), colour, buttonstate, methodname, "", ftmenubutton, 8)
     End Sub
+
+    ''' <summary>
+    ''' s shortened with "..." to fit width; "" when not even that fits.
+    ''' </summary>
+    Public Function fittext(ByVal g As Graphics, ByVal f As Font, ByVal s As String, ByVal width As Integer) As String
+        If s = "" Or g.MeasureString(s, f).Width <= width Then Return s
+        If g.MeasureString("W...", f).Width > width Then Return ""
+        trimstring(g, f, s, "...", width)
+        Return s
+    End Function
 
     ''' <summary>
     ''' The colour halfway between two colours.

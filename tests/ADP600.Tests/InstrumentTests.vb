@@ -7,35 +7,6 @@ Imports System.Threading
 ''' scale, and the board's self-test.
 ''' </summary>
 Public Class InstrumentTests
-    Private Shared ReadOnly samplefile As String = Path.Combine(Path.GetTempPath(), "adp600-test-sample.txt")
-
-    Private Shared Sub setsample(ByVal text As String)
-        Environment.SetEnvironmentVariable("ADP600_SAMPLE", samplefile)
-        File.WriteAllText(samplefile, text.Replace(";", vbLf))
-        File.SetLastWriteTimeUtc(samplefile, Date.UtcNow)
-        Thread.Sleep(300)
-    End Sub
-
-    Private Shared Sub switchedon()
-        StartProgram()
-        If ftdi_pol_handle = 0 Then
-            setsample("angle=0;temperature=20.0;offset=0.05")
-            galravelstartup.poweron()
-        End If
-        Assert.NotEqual(0, ftdi_pol_handle)
-        Assert.NotEqual(0, ftdi_tec_handle)
-    End Sub
-
-    Private Shared Sub read(ByVal rt As classThreadFullRead.readtypes)
-        galravelfullread.Start(rt, False)
-        Dim sw As Stopwatch = Stopwatch.StartNew
-        Do While galravelfullread.busy And sw.Elapsed.TotalSeconds < 60
-            Thread.Sleep(100)
-        Loop
-        Assert.Equal(classThreadFullRead.stages.finished, galravelfullread.stage)
-        Assert.Equal("", galravelfullread.errors)
-    End Sub
-
     <Fact>
     Public Sub PowerOnReadsBoardVersionAndHomes()
         switchedon()

@@ -1,4 +1,5 @@
 Imports System.Globalization
+Imports System.IO
 Imports System.Threading
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -23,5 +24,44 @@ Public Module TestStart
         createpeltiericons()
         Dim loader As New frmPowerUpLoading
         loader.ShowDialog()
+    End Sub
+
+    Private ReadOnly samplefile As String = Path.Combine(Path.GetTempPath(), "adp600-test-sample.txt")
+
+    ''' <summary>Puts a sample into the device stand-ins (key=value pairs separated by ";").</summary>
+    Public Sub setsample(ByVal text As String)
+        Environment.SetEnvironmentVariable("ADP600_SAMPLE", samplefile)
+        File.WriteAllText(samplefile, text.Replace(";", vbLf))
+        File.SetLastWriteTimeUtc(samplefile, Date.UtcNow)
+        Thread.Sleep(300)
+    End Sub
+
+    ''' <summary>The loader, then the instrument switched on as the start does.</summary>
+    Public Sub switchedon()
+        StartProgram()
+        If ftdi_pol_handle = 0 Then
+            setsample("angle=0;temperature=20.0;offset=0.05")
+            galravelstartup.poweron()
+        End If
+        Assert.NotEqual(0, ftdi_pol_handle)
+        Assert.NotEqual(0, ftdi_tec_handle)
+    End Sub
+
+    ''' <summary>A whole read (measurement, zero or span) as the remote command starts it.</summary>
+    Public Sub read(ByVal rt As classThreadFullRead.readtypes)
+        galravelfullread.Start(rt, False)
+        Dim sw As Stopwatch = Stopwatch.StartNew
+        Do While galravelfullread.busy And sw.Elapsed.TotalSeconds < 60
+            Thread.Sleep(100)
+        Loop
+        Assert.Equal(classThreadFullRead.stages.finished, galravelfullread.stage)
+        Assert.Equal("", galravelfullread.errors)
+    End Sub
+
+    ''' <summary>Measures a sample at the given angle with the selected method.</summary>
+    Public Sub measure(ByVal angle As Double)
+        switchedon()
+        setsample("angle=" & angle.ToString(CultureInfo.InvariantCulture) & ";temperature=20.0;offset=0.05")
+        read(classThreadFullRead.readtypes.measurement)
     End Sub
 End Module
