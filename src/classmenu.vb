@@ -212,7 +212,7 @@ Public Class classmenu
         Else
             ' A row with a value: the name on the upper line, the value on the lower line at the
             ' right, between the arrows on a row with flag 2.
-            drawmenuiconbutton(bm, it.icon, buttoncolouropt, state, "", id + 1, ftmenubutton, 20)
+            drawmenuiconbutton(bm, it.icon, buttoncolouropt, state, "", "", ftmenubutton, 20)
         End If
         Dim g As Graphics = Graphics.FromImage(bm)
         If arrows Or ((it.flags And menuflags.value) <> 0 And it.value <> "") Then
@@ -220,8 +220,8 @@ Public Class classmenu
             Dim brush As SolidBrush = If(state = BUTTON_DISABLED, sbdisabledtext, sbenabledtext)
             Dim x As Integer = 26 + CInt(g.MeasureString("0.", ftmenubutton).Width)
             If it.icon > 0 AndAlso Not bmmenuicons(it.icon, 1) Is Nothing Then x += bmmenuicons(it.icon, 1).Width + 8
-            Dim s As String = it.name
-            s = fittext(g, ftmenubutton, s, bm.Width - x - 16)
+            If id < 10 Then drawStringGlow(g, ((id + 1) Mod 10).ToString & ".", ftmenubutton, brush, 20, 6, glowcolour(face), False)
+            Dim s As String = fittext(g, ftmenubutton, it.name, bm.Width - x - 16)
             drawStringGlow(g, s, ftmenubutton, brush, x, 6, glowcolour(face), False)
             Dim y As Integer = bm.Height - CInt(g.MeasureString("Ty", ftmenuvalue).Height) - 6
             Dim x0 As Integer = x

@@ -57,9 +57,4 @@ Public Class classmsgpopup
             softCaptions(i) = If(i < s.Length, s(i).Trim, "")
         Next
     End Sub
-
-    ''' <summary>The answer for option n (0-2) as showdialog returns it.</summary>
-    Public Shared Function optionresult(ByVal n As Integer) As Integer
-        Return 1 << n
-    End Function
 End Class

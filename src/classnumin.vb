@@ -33,13 +33,6 @@ Public Class classnumin
     Public defaulttext As Boolean
     Private Const MAXTEXTLEN As Integer = 12
 
-    ''' <summary>Shows the keypad with the fields as set, with no range.</summary>
-    Public Function showdialog() As DialogResult
-        limited = False
-        nonzero = False
-        Return frm_UINumericEntry.ShowDialog()
-    End Function
-
     ''' <summary>
     ''' Shows the keypad with the fields as set; a value outside min..max (or 0 when nonzero) is
     ''' refused and the keypad stays open.

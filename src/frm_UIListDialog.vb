@@ -201,7 +201,10 @@ Public Class frm_UIListDialog
         ' The entry current when the list opened has its radio icon on.
         If alist.showprevcurpos And index = alist.prevcurpos And icon = MENUICONS_OPTOFF Then icon = MENUICONS_OPTON
         Dim bm As New Bitmap(rows(slot).Width, rows(slot).Height)
-        drawmenuiconbutton(bm, icon, it.colour, buttonstate, it.value, slot + 1, ftmenuvalue, 20, it.idbitmap)
+        Dim text As String = it.value
+        ' The text stops short of the id picture at the right.
+        If Not it.idbitmap Is Nothing Then text = fittext(Graphics.FromImage(bm), ftmenuvalue, text, bm.Width - 90 - If(icon > 0, 58, 0) - it.idbitmap.Width)
+        drawmenuiconbutton(bm, icon, it.colour, buttonstate, text, slot + 1, ftmenuvalue, 20, it.idbitmap)
         If showcursor And index = alist.curpos Then
             Dim g As Graphics = Graphics.FromImage(bm)
             g.DrawRectangle(New Pen(COLOUR_HEADER_WARNING, 4), 2, 2, bm.Width - 5, bm.Height - 5)

@@ -15,7 +15,7 @@ Imports System.Globalization
 Friend Module sample
     Private values As New Dictionary(Of String, String)
     Private ReadOnly lock As New Object
-    Private lastwrite As Date = Date.MinValue
+    Private lastcontent As String = Nothing
     Private lastcheck As Date = Date.MinValue
 
     Public Function path() As String
@@ -36,15 +36,15 @@ Friend Module sample
                     If Not Directory.Exists(IO.Path.GetDirectoryName(p)) Then Exit Sub
                     File.WriteAllText(p, "# The sample in the instrument (read by the device stand-ins)" & vbLf & "angle=0" & vbLf & "temperature=20.0" & vbLf & "tag=" & vbLf)
                 End If
-                Dim t As Date = File.GetLastWriteTimeUtc(p)
-                If t = lastwrite Then Exit Sub
+                Dim content As String = File.ReadAllText(p)
+                If content = lastcontent Then Exit Sub
                 Dim newvalues As New Dictionary(Of String, String)
-                For Each line As String In File.ReadAllLines(p)
+                For Each line As String In content.Split(ControlChars.Lf)
                     Dim i As Integer = line.IndexOf("="c)
                     If Not line.TrimStart.StartsWith("#") AndAlso i > 0 Then newvalues(line.Substring(0, i).Trim.ToLower) = line.Substring(i + 1).Trim
                 Next
                 values = newvalues
-                lastwrite = t
+                lastcontent = content
             Catch ex As IOException
             End Try
         End SyncLock

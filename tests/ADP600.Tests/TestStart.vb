@@ -32,7 +32,6 @@ Public Module TestStart
     Public Sub setsample(ByVal text As String)
         Environment.SetEnvironmentVariable("ADP600_SAMPLE", samplefile)
         File.WriteAllText(samplefile, text.Replace(";", vbLf))
-        File.SetLastWriteTimeUtc(samplefile, Date.UtcNow)
         Thread.Sleep(300)
     End Sub
 
