@@ -321,6 +321,7 @@ Public Class classmethods
             dest.wavelength = Me.wavelength
             dest.scans = Me.scans
             dest.resoltemp = Me.resoltemp
+            dest.comment = Me.comment
         End Sub
 
         ''' <summary>
@@ -813,6 +814,7 @@ Public Class classmethods
         destination.settemp = source.settemp
         destination.scans = source.scans
         destination.resoltemp = source.resoltemp
+        destination.comment = source.comment
     End Sub
 
     ''' <summary>

@@ -19,6 +19,8 @@ Public Class frmMenuSetupMethodItem
     Public deletemethod As Boolean
     Public page As Integer
     Dim openedat As DateTime
+    ''' <summary>The name stored for the method, which a rename here does not change until saved.</summary>
+    Dim openedname As String
 
     Private Sub addrow(ByVal name As String, ByVal flags As Integer, ByVal value As String)
         menus.item(menus.count).setup(name, flags, value, 0)
@@ -27,7 +29,7 @@ Public Class frmMenuSetupMethodItem
 
     Protected Overrides Sub SetupMenuItems(ByVal init As Boolean)
         Dim m As classmethods.classmethod = methodtoedit
-        If init Then openedat = Now
+        If init Then openedat = Now : openedname = m.name
         menus.count = 0
         Select Case page
             Case 0
@@ -120,7 +122,7 @@ Public Class frmMenuSetupMethodItem
         If buttonheld And (Now - openedat).TotalMilliseconds < 1000 Then Exit Sub
         Select Case name
             Case lang.names(741)
-                frmMenuSetup.requestProfileName(m, 1, methods.findindex(m.name))
+                frmMenuSetup.requestProfileName(m, 1, methods.findindex(openedname))
             Case lang.names(29) : selectscale()
             Case lang.names(51) : selecttc()
             Case lang.names(52) : selectsettemp()
@@ -134,6 +136,7 @@ Public Class frmMenuSetupMethodItem
             Case lang.names(743)
                 If msgpopup.showdialog(lang.dialogs(9), lang.dialogs(720) & vbCrLf & m.name, lang.keyrefsmuli(18, 19), globalicons.warning) = 1 Then
                     deletemethod = True
+                    m.name = openedname
                     menus.action = classmenu.menuaction.quit
                 End If
             Case lang.names(749)

@@ -238,6 +238,8 @@ Public Class frm_UIMenuTemplate
             menus.action = classmenu.menuaction.quit
             MenuClosing()
             Me.DialogResult = Windows.Forms.DialogResult.OK
+            ' Quit closes this screen only; Home (quittomeasurementdisplay) closes every level.
+            If Not menus.quittomeasurementdisplay Then menus.action = classmenu.menuaction.none
             Exit Sub
         End If
         menus.action = classmenu.menuaction.none

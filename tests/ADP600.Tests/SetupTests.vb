@@ -76,5 +76,8 @@ Public Class SetupTests
         config.loadfromdatabase()
         Assert.Equal(mode + 1, CInt(config.record.mode))
         Assert.Equal(afterread, CInt(config.record.recordafterread))
+        config.record.mode = mode
+        config.record.recordafterread = If(afterread = 0, 1, 0)
+        config.record.save()
     End Sub
 End Class
