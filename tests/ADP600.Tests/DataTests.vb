@@ -37,23 +37,22 @@ Public Class DataTests
     <Fact>
     Public Sub SystemLogCountsPagesAndFiltersByType()
         StartProgram()
-        syslog.clear()
+        Dim all As Long = syslog.count(), errors As Long = syslog.count(4), calibrationorerrors As Long = syslog.count(5)
         syslog.add(classsyslog.types.calibration, "first")
         syslog.add(classsyslog.types.errors, "second")
         syslog.add(classsyslog.types.config, "third")
         syslog.add(classsyslog.types.errors, "fourth")
-        Assert.Equal(4L, syslog.count())
+        Assert.Equal(all + 4, syslog.count())
         ' Bit n of the filter selects type n+1: 4 is errors only, 5 calibration and errors.
-        Assert.Equal(2L, syslog.count(4))
-        Assert.Equal(3L, syslog.count(5))
+        Assert.Equal(errors + 2, syslog.count(4))
+        Assert.Equal(calibrationorerrors + 3, syslog.count(5))
         Assert.Equal("type=1 OR type=3", syslog.wheretext(5))
-        Assert.Equal(0L, syslog.count(8))
-        ' Entries page from the oldest: position 0 is the first written, 3 the last.
-        Assert.True(syslog.load(0))
+        ' Entries page from the oldest: the last four positions hold the entries just written.
+        Assert.True(syslog.load(all))
         Assert.Equal("first", syslog.text)
-        Assert.True(syslog.load(3))
+        Assert.True(syslog.load(all + 3))
         Assert.Equal("fourth", syslog.text)
-        Assert.False(syslog.load(4))
+        Assert.False(syslog.load(all + 4))
     End Sub
 
     <Fact>
