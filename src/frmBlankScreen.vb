@@ -62,8 +62,8 @@ Public Class frmBlankScreen
         Dim bm As New Bitmap(picStandby.Width, picStandby.Height)
         Dim g As Graphics = Graphics.FromImage(bm)
         g.Clear(Color.Black)
-        DrawStringCenterAlign(g, Now.ToString("HH:mm"), ftmenubutton, brushwhite, New RectangleF(0, 300, 480, 40))
-        DrawStringCenterAlign(g, Now.ToString(config.datetime.currentdateformat), ftmenuvalue, brushwhite, New RectangleF(0, 340, 480, 40))
+        DrawStringCenterAlign(g, Now.ToString("HH:mm"), ftmenubutton, brushwhite, New RectangleF(240, 300, 480, 40))
+        DrawStringCenterAlign(g, Now.ToString(config.datetime.currentdateformat), ftmenuvalue, brushwhite, New RectangleF(240, 340, 480, 40))
         g.DrawImage(My.Resources.bm_standbyicon, New Rectangle(234, 400, 12, 13), New Rectangle(0, 0, 12, 13), GraphicsUnit.Pixel)
         picStandby.Image = bm
     End Sub

@@ -54,4 +54,14 @@ Partial Module globals
         frmBlankScreen.timerDrawInfoHeader.Enabled = True
     End Sub
 
+    ''' <summary>
+    ''' Switches the instrument off after the display closed: the devices, the remote-command
+    ''' server (the loader starts it again at the next power-on) and the serial port.
+    ''' </summary>
+    Public Sub poweroff()
+        galravelstartup.poweroff()
+        TCPServerStop()
+        If ComPort1.IsOpen Then ComPort1.Close()
+    End Sub
+
 End Module

@@ -375,7 +375,7 @@ Partial Module globals
             poweron()
             frmMeasDisp = New frmMeasurementDisplay
             frmMeasDisp.ShowDialog()
-            galravelstartup.poweroff()
+            poweroff()
             frmBlankScreen.standby()
         Loop
 
