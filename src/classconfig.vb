@@ -253,7 +253,20 @@ Public Class classconfig
         End Sub
     End Class
 
+    ''' <summary>The General setup screen's settings: the language and the button colour.</summary>
+    Public Class classgeneral
+        Inherits classgroup
+        Protected Overrides ReadOnly Property group As String
+            Get
+                Return "general"
+            End Get
+        End Property
+        Public language As String = "ENGLISH"
+        Public buttoncolour As Integer = BUTTONCOLOUR_GREY
+    End Class
+
     Public record As New classrecord
+    Public general As New classgeneral
     Public datetime As New classdatetime
     Public glp As New classglp
     Public calib As New classcalib
@@ -264,9 +277,12 @@ Public Class classconfig
     ''' <summary>Reads every group from CONFIG.SDF.</summary>
     Public Function loadfromdatabase() As Boolean
         If Not SQL.DB_Open(True, CONFIGFILE, "") Then Return False
-        For Each g As classgroup In New classgroup() {record, datetime, glp, calib, temp, read, service}
+        For Each g As classgroup In New classgroup() {record, general, datetime, glp, calib, temp, read, service}
             g.load()
         Next
+        ' The loader reads the English texts first; a language chosen in General replaces them.
+        buttoncolouropt = general.buttoncolour
+        If general.language.ToLower <> lang.loaded Then lang.loadlanguage(general.language)
         Return SQL.DB_Open(False, "", "")
     End Function
 

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Setup > General: the language, chosen from the languages found by lang.loadavailable and loaded
-''' at once, and the colour of the buttons (buttoncolouropt).
+''' at once, and the colour of the buttons (buttoncolouropt); both are kept in config.general.
 ''' </summary>
 Public Class frmMenuSetupWizard
     Inherits frm_UIMenuTemplate
@@ -24,6 +24,12 @@ Public Class frmMenuSetupWizard
         ElseIf name = lang.names(721) Then
             alist.autolist(buttoncolouropt, name, 190, 8)
         End If
+    End Sub
+
+    Protected Overrides Sub MenuClosing()
+        config.general.language = lang.loaded.ToUpper
+        config.general.buttoncolour = buttoncolouropt
+        config.general.save()
     End Sub
 
     Protected Overrides Sub MenuLeftRight(ByVal name As String)
