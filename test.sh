@@ -11,11 +11,12 @@ export ADP600_IPADDRESS=${ADP600_IPADDRESS:-127.0.0.1} ADP600_CSVADDRESS=${ADP60
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 set +e
 run="xvfb-run -a -s '-screen 0 480x800x24' mono $runner tests/ADP600.Tests/bin/Debug/net48/ADP600.Tests.dll -noshadow -xml /tmp/adp600-tests.xml"
-# The tests start from an empty data folder. Where a private mount namespace can be had, /SDMemory is
-# a fresh tmpfs there, so the machine's own /SDMemory is left alone; elsewhere the tests empty it.
+# The tests start from an empty data folder. Where private mount and network namespaces can be had,
+# /SDMemory is a fresh tmpfs there and the loopback (the remote-command port 23, the printer) is the
+# run's own, so the machine's /SDMemory and ports are left alone; elsewhere the tests empty /SDMemory.
 mkdir -p /SDMemory
-if unshare -m true 2>/dev/null; then
-  unshare -m sh -c "mount -t tmpfs tmpfs /SDMemory && $run" | tee /tmp/adp600-tests.log
+if unshare -mn true 2>/dev/null; then
+  unshare -mn sh -c "ip link set lo up && mount -t tmpfs tmpfs /SDMemory && $run" | tee /tmp/adp600-tests.log
 else
   sh -c "$run" | tee /tmp/adp600-tests.log
 fi

@@ -8,15 +8,11 @@ Imports System.Net.Sockets
 ''' DialogResult.OK; Quit cancels, Retry asks again after a failure.
 ''' </summary>
 Public Class frmCollectRFMData
-    Inherits System.Windows.Forms.Form
+    Inherits frm_UIDialogBase
 
-    Private WithEvents picHeader As New PictureBox
     Private WithEvents picMessage As New PictureBox
-    Private WithEvents picSeparator As New PictureBox
-    Private WithEvents picQuit As New PictureBox
     Private WithEvents picRetry As New PictureBox
     Private WithEvents timerPoll As New System.Windows.Forms.Timer
-    Private headerbitmap As New Bitmap(480, 78)
 
     Private Enum stages
         connecting
@@ -31,28 +27,20 @@ Public Class frmCollectRFMData
     Private Const TIMEOUTSECS As Integer = 5
 
     Public Sub New()
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
-        Me.ClientSize = New System.Drawing.Size(480, 800)
-        Me.ControlBox = False
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
-        Me.StartPosition = FormStartPosition.Manual
-        Me.Location = New Point(0, 0)
-        Me.KeyPreview = True
-        picHeader.SetBounds(0, 0, 480, 78)
         picMessage.SetBounds(16, 110, 448, 300)
-        picSeparator.SetBounds(0, 696, 480, 4)
-        picQuit.SetBounds(16, 708, 216, 76)
+        ' Retry takes Home's place: this screen has no Home (Shift+Escape only quits).
+        picHome.Visible = False
+        quitheldhome = False
         picRetry.SetBounds(248, 708, 216, 76)
-        Me.Controls.AddRange(New Control() {picHeader, picMessage, picSeparator, picQuit, picRetry})
+        Me.Controls.AddRange(New Control() {picMessage, picRetry})
         timerPoll.Interval = 200
     End Sub
 
-    Private Sub frmCollectRFMData_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Me.BackColor = mainbackcolour
-        picSeparator.BackColor = separatorcolor
-        drawHeader(headerbitmap, lang.names(194), False, False)
-        picHeader.Image = headerbitmap
-        updateQuit(1)
+    Protected Overrides Function headertitle() As String
+        Return lang.names(194)
+    End Function
+
+    Protected Overrides Sub startdialog()
         startrequest()
     End Sub
 
@@ -132,24 +120,10 @@ Public Class frmCollectRFMData
         picMessage.Image = bm
     End Sub
 
-    Private Sub updateQuit(ByVal buttonstate As Integer)
-        Dim bm As New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bm, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
-        picQuit.Image = bm
-    End Sub
-
     Private Sub updateRetry(ByVal buttonstate As Integer)
         Dim bm As New Bitmap(picRetry.Width, picRetry.Height)
         drawiconbutton(bm, buttonstate, lang.keyrefs(70), globalicons.tick, True, buttoncolouropt)
         picRetry.Image = bm
-    End Sub
-
-    Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
-        updateQuit(2)
-    End Sub
-
-    Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp
-        DialogResult = Windows.Forms.DialogResult.Cancel
     End Sub
 
     Private Sub picRetry_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picRetry.MouseDown
@@ -161,11 +135,7 @@ Public Class frmCollectRFMData
     End Sub
 
     Private Sub frmCollectRFMData_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
-        If e.KeyCode = Keys.Escape Then
-            picQuit_MouseUp(Nothing, Nothing)
-        ElseIf e.KeyCode = Keys.Enter And stage = stages.failed Then
-            startrequest()
-        End If
+        If e.KeyCode = Keys.Enter And stage = stages.failed Then startrequest()
     End Sub
 
 End Class

@@ -3,67 +3,33 @@
 ''' temperature, method, batch, user and the scans; Print prints it or writes its PDF.
 ''' </summary>
 Public Class frmMenuDataSavedResult
-    Inherits System.Windows.Forms.Form
-    Private picHeader As New PictureBox
+    Inherits frm_UIDialogBase
     Private picResult As New PictureBox
-    Private picPrint As New PictureBox
-    Private picSeparator As New PictureBox
-    Private picQuit As New PictureBox
-    Private picHome As New PictureBox
-    Private WithEvents timerUpdateHeader As New Timer
-    Private headerbitmap As New Bitmap(480, 78)
+    Private WithEvents picPrint As New PictureBox
 
     Public Sub New()
-        FormBorderStyle = Windows.Forms.FormBorderStyle.None
-        ClientSize = New Size(480, 800)
-        StartPosition = FormStartPosition.Manual
-        Location = New Point(0, 0)
-        KeyPreview = True
-        picHeader.SetBounds(0, 0, 480, 78)
+        quitheldhome = False
         picResult.SetBounds(0, 78, 480, 525)
         picPrint.SetBounds(248, 611, 216, 76)
-        picSeparator.SetBounds(0, 696, 480, 4)
-        picQuit.SetBounds(16, 708, 216, 76)
-        picHome.SetBounds(248, 708, 216, 76)
-        Controls.AddRange(New Control() {picHeader, picResult, picPrint, picSeparator, picQuit, picHome})
-        For Each p As PictureBox In New PictureBox() {picPrint, picQuit, picHome}
-            AddHandler p.MouseDown, AddressOf buttons_MouseDown
-            AddHandler p.MouseUp, AddressOf buttons_MouseUp
-        Next
+        Controls.AddRange(New Control() {picResult, picPrint})
     End Sub
 
-    Private Sub frmMenuDataSavedResult_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
-        BackColor = mainbackcolour
-        picSeparator.BackColor = separatorcolor
-        For Each p As PictureBox In New PictureBox() {picPrint, picQuit, picHome}
-            drawbutton(p, 1)
-        Next
+    Protected Overrides Function headertitle() As String
+        Return lang.titles(68)
+    End Function
+
+    Protected Overrides Sub startdialog()
+        drawprint(1)
         drawresult()
-        timerUpdateHeader_Tick(Nothing, Nothing)
-        timerUpdateHeader.Interval = 1000
-        timerUpdateHeader.Enabled = True
     End Sub
 
-    Private Sub frmMenuDataSavedResult_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        timerUpdateHeader.Enabled = False
+    Protected Overrides Sub quit(ByVal home As Boolean)
+        If home Then menus.quittomeasurementdisplay = True
     End Sub
 
-    Private Sub timerUpdateHeader_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timerUpdateHeader.Tick
-        drawHeader(headerbitmap, lang.titles(68), False, False)
-        picHeader.Image = headerbitmap
-    End Sub
-
-    ''' <summary>State 2 draws a button pressed, 1 released; Print is disabled without a printer.</summary>
-    Private Sub drawbutton(ByVal p As PictureBox, ByVal state As Integer)
-        Dim bm As New Bitmap(p.Width, p.Height)
-        If p Is picQuit Then
-            drawiconbutton(bm, state, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
-        ElseIf p Is picHome Then
-            drawiconbutton(bm, state, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
-        Else
-            drawiconbutton(bm, If(config.record.printer = 0, 0, state), lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
-        End If
-        p.Image = bm
+    ''' <summary>State 2 draws Print pressed, 1 released; it is disabled without a printer.</summary>
+    Private Sub drawprint(ByVal state As Integer)
+        drawiconbutton(picPrint, If(config.record.printer = 0, 0, state), lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
     End Sub
 
     Private Sub drawresult()
@@ -96,29 +62,21 @@ Public Class frmMenuDataSavedResult
         msgpopup.showdialog(lang.names(13), lang.dialogs(431), lang.keyrefs(16), 2, False, False, False)
     End Sub
 
-    Private Sub buttons_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
-        drawbutton(sender, 2)
+    Private Sub picPrint_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picPrint.MouseDown
+        drawprint(2)
     End Sub
 
-    Private Sub buttons_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
-        drawbutton(sender, 1)
-        If sender Is picPrint Then
-            printresult()
-            If Not menus.quittomeasurementdisplay Then Exit Sub
-        ElseIf sender Is picHome Then
-            menus.quittomeasurementdisplay = True
-        End If
-        DialogResult = Windows.Forms.DialogResult.OK
+    Private Sub picPrint_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picPrint.MouseUp
+        drawprint(1)
+        printresult()
+        If menus.quittomeasurementdisplay Then DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
     Private Sub frmMenuDataSavedResult_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
-        showcursor = True
-        If e.KeyCode = Keys.Escape Then drawbutton(If(e.Shift, picHome, picQuit), 2)
-        If e.KeyCode = Keys.Enter Then drawbutton(picPrint, 2)
+        If e.KeyCode = Keys.Enter Then drawprint(2)
     End Sub
 
     Private Sub frmMenuDataSavedResult_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyUp
-        If e.KeyCode = Keys.Escape Then buttons_MouseUp(If(e.Shift, picHome, picQuit), Nothing)
-        If e.KeyCode = Keys.Enter Then buttons_MouseUp(picPrint, Nothing)
+        If e.KeyCode = Keys.Enter Then picPrint_MouseUp(Nothing, Nothing)
     End Sub
 End Class

@@ -7,46 +7,36 @@ Imports System.Text
 ''' it without output, Quit keeps it.
 ''' </summary>
 Public Class frmPrintStatistics
-    Inherits System.Windows.Forms.Form
+    Inherits frm_UIDialogBase
     Public newresult As Boolean
     Public nextresult As Boolean
     ''' <summary>Time and date of each reading of the run (optics.statresults holds the values).</summary>
     Private Shared stamps As New List(Of String())
     ''' <summary>Display format (dform) of the run's readings, from its first result.</summary>
     Private Shared runformat As Integer
-    Private picHeader As New PictureBox
     Private picData As New PictureBox
     Private picNext As New PictureBox
     Private picFinish As New PictureBox
     Private picClear As New PictureBox
-    Private picSeparator As New PictureBox
-    Private picQuit As New PictureBox
-    Private picHome As New PictureBox
-    Private WithEvents timerUpdateHeader As New Timer
-    Private headerbitmap As New Bitmap(480, 78)
 
     Public Sub New()
-        FormBorderStyle = Windows.Forms.FormBorderStyle.None
-        ClientSize = New Size(480, 800)
-        StartPosition = FormStartPosition.Manual
-        Location = New Point(0, 0)
-        KeyPreview = True
-        picHeader.SetBounds(0, 0, 480, 78)
+        quitheldhome = False
         picData.SetBounds(0, 78, 480, 525)
         picNext.SetBounds(16, 611, 144, 76)
         picFinish.SetBounds(168, 611, 144, 76)
         picClear.SetBounds(320, 611, 144, 76)
-        picSeparator.SetBounds(0, 696, 480, 4)
-        picQuit.SetBounds(16, 708, 216, 76)
-        picHome.SetBounds(248, 708, 216, 76)
-        Controls.AddRange(New Control() {picHeader, picData, picNext, picFinish, picClear, picSeparator, picQuit, picHome})
-        For Each p As PictureBox In New PictureBox() {picNext, picFinish, picClear, picQuit, picHome}
+        Controls.AddRange(New Control() {picData, picNext, picFinish, picClear})
+        For Each p As PictureBox In New PictureBox() {picNext, picFinish, picClear}
             AddHandler p.MouseDown, AddressOf buttons_MouseDown
             AddHandler p.MouseUp, AddressOf buttons_MouseUp
         Next
     End Sub
 
-    Private Sub frmPrintStatistics_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+    Protected Overrides Function headertitle() As String
+        Return lang.titles(67)
+    End Function
+
+    Protected Overrides Sub startdialog()
         nextresult = False
         If optics.statresults.count = 0 Then stamps.Clear()
         If newresult Then
@@ -54,24 +44,14 @@ Public Class frmPrintStatistics
             optics.statresults.add(result)
             stamps.Add(New String() {result.average.time, result.average.vdate})
         End If
-        BackColor = mainbackcolour
-        picSeparator.BackColor = separatorcolor
-        For Each p As PictureBox In New PictureBox() {picNext, picFinish, picClear, picQuit, picHome}
+        For Each p As PictureBox In New PictureBox() {picNext, picFinish, picClear}
             drawbutton(p, 1)
         Next
         drawdata()
-        timerUpdateHeader_Tick(Nothing, Nothing)
-        timerUpdateHeader.Interval = 1000
-        timerUpdateHeader.Enabled = True
     End Sub
 
-    Private Sub frmPrintStatistics_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        timerUpdateHeader.Enabled = False
-    End Sub
-
-    Private Sub timerUpdateHeader_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timerUpdateHeader.Tick
-        drawHeader(headerbitmap, lang.titles(67), False, False)
-        picHeader.Image = headerbitmap
+    Protected Overrides Sub quit(ByVal home As Boolean)
+        If home Then menus.quittomeasurementdisplay = True
     End Sub
 
     ''' <summary>Statistics of the run: reading (temperature False) or probe temperature (True).</summary>
@@ -84,20 +64,9 @@ Public Class frmPrintStatistics
         Return If(optics.statresults.method.resoltemp = 0, &H13, &H23)
     End Function
 
+    ''' <summary>Next, Finish or Clear: state 2 pressed, 1 released.</summary>
     Private Sub drawbutton(ByVal p As PictureBox, ByVal state As Integer)
-        Dim bm As New Bitmap(p.Width, p.Height)
-        If p Is picQuit Then
-            drawiconbutton(bm, state, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
-        ElseIf p Is picHome Then
-            drawiconbutton(bm, state, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
-        ElseIf p Is picNext Then
-            drawiconbutton(bm, state, lang.keyrefs(58), MENUICONS_NONE, True, buttoncolouropt)
-        ElseIf p Is picFinish Then
-            drawiconbutton(bm, state, lang.keyrefs(59), MENUICONS_NONE, True, buttoncolouropt)
-        Else
-            drawiconbutton(bm, state, lang.keyrefs(60), MENUICONS_NONE, True, buttoncolouropt)
-        End If
-        p.Image = bm
+        drawiconbutton(p, state, lang.keyrefs(If(p Is picNext, 58, If(p Is picFinish, 59, 60))), MENUICONS_NONE, True, buttoncolouropt)
     End Sub
 
     ''' <summary>The last ten readings of the run, then its statistics.</summary>
@@ -200,20 +169,15 @@ Public Class frmPrintStatistics
         ElseIf sender Is picClear Then
             If msgpopup.showdialog(lang.titles(67), lang.dialogs(688), lang.keyrefsmuli(18, 19), 7, False, False, False) <> 1 Then Exit Sub
             endrun()
-        ElseIf sender Is picHome Then
-            menus.quittomeasurementdisplay = True
         End If
         DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
     Private Sub frmPrintStatistics_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
-        showcursor = True
-        If e.KeyCode = Keys.Escape Then drawbutton(If(e.Shift, picHome, picQuit), 2)
         If e.KeyCode = Keys.Enter Then drawbutton(picNext, 2)
     End Sub
 
     Private Sub frmPrintStatistics_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyUp
-        If e.KeyCode = Keys.Escape Then buttons_MouseUp(If(e.Shift, picHome, picQuit), Nothing)
         If e.KeyCode = Keys.Enter Then buttons_MouseUp(picNext, Nothing)
     End Sub
 End Class

@@ -15,6 +15,8 @@ Public Class frm_UIDialogBase
     Private headerbitmap As New Bitmap(480, 78)
     ' The Quit or Home press in progress (a release elsewhere does nothing).
     Private pressed As Object
+    ''' <summary>False where a held Quit is only Quit, taken at its release.</summary>
+    Protected quitheldhome As Boolean = True
 
     Public Sub New()
         FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
@@ -80,7 +82,7 @@ Public Class frm_UIDialogBase
     Private Sub quithome_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picQuit.MouseDown, picHome.MouseDown
         pressed = sender
         drawquithome(sender, 2)
-        timerQuitHeld.Enabled = sender Is picQuit
+        timerQuitHeld.Enabled = sender Is picQuit And quitheldhome
     End Sub
 
     Private Sub quithome_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picQuit.MouseUp, picHome.MouseUp

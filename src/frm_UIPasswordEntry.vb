@@ -4,7 +4,7 @@
 ''' allowrfid and allowoverride are set (as frm_UIAlphaEntry.timerRFID_Tick does).
 ''' </summary>
 Public Class frm_UIPasswordEntry
-    Inherits Form
+    Inherits frm_UIDialogBase
 
     Public Enum passwordentryresult
         quit = PASSWORDENTRY_QUIT
@@ -28,32 +28,18 @@ Public Class frm_UIPasswordEntry
     Private Const KEYBACK As Integer = 10
     Private Const KEYENTER As Integer = 11
     Private Const KEYCHANGE As Integer = 12
-    Private Const KEYQUIT As Integer = 13
-    Private Const KEYHOME As Integer = 14
-    Private picHeader As New PictureBox
     Private picCaption As New PictureBox
     Private picValue As New PictureBox
-    Private picSeparator As New PictureBox
-    Private pads(KEYHOME) As PictureBox
+    Private pads(KEYCHANGE) As PictureBox
     Private pressed As Integer = -1
-    Private headerbitmap As New Bitmap(480, 78)
-    Private WithEvents timerUpdateHeader As New Timer
     Private WithEvents timerRFID As New Timer
 
     Public Sub New()
-        AutoScaleMode = Windows.Forms.AutoScaleMode.None
-        ClientSize = New Size(480, 800)
-        ControlBox = False
-        FormBorderStyle = Windows.Forms.FormBorderStyle.None
-        StartPosition = FormStartPosition.Manual
-        Location = New Point(0, 0)
-        KeyPreview = True
-        picHeader.SetBounds(0, 0, 480, 78)
+        quitheldhome = False
         picCaption.SetBounds(16, 90, 448, 44)
         picValue.SetBounds(16, 138, 448, 76)
-        picSeparator.SetBounds(0, 696, 480, 4)
         ' Keys 1-9 in three rows, then Back, 0 and Enter; each 144 x 76 with 8 pixel gaps.
-        For i As Integer = 0 To KEYHOME
+        For i As Integer = 0 To KEYCHANGE
             pads(i) = New PictureBox
             pads(i).Tag = i
             AddHandler pads(i).MouseDown, AddressOf key_MouseDown
@@ -67,22 +53,21 @@ Public Class frm_UIPasswordEntry
         pads(0).SetBounds(168, 482, 144, 76)
         pads(KEYENTER).SetBounds(320, 482, 144, 76)
         pads(KEYCHANGE).SetBounds(16, 590, 448, 76)
-        pads(KEYQUIT).SetBounds(16, 708, 216, 76)
-        pads(KEYHOME).SetBounds(248, 708, 216, 76)
-        Controls.AddRange(New Control() {picHeader, picCaption, picValue, picSeparator})
+        Controls.AddRange(New Control() {picCaption, picValue})
         timerRFID.Interval = 250
-        timerUpdateHeader.Interval = 1000
     End Sub
 
-    Private Sub frm_UIPasswordEntry_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
-        BackColor = mainbackcolour
-        picSeparator.BackColor = separatorcolor
+    Protected Overrides Function headertitle() As String
+        Return title
+    End Function
+
+    Protected Overrides Sub startdialog()
         result = passwordentryresult.quit
         loggedinrfid = False
         enteredpin = ""
         pressed = -1
         pads(KEYCHANGE).Visible = showchange
-        For i As Integer = 0 To KEYHOME
+        For i As Integer = 0 To KEYCHANGE
             drawkey(i, 1)
         Next
         Dim bm As New Bitmap(picCaption.Width, picCaption.Height)
@@ -92,13 +77,15 @@ Public Class frm_UIPasswordEntry
         End Using
         picCaption.Image = bm
         drawvalue()
-        timerUpdateHeader_Tick(Nothing, Nothing)
-        timerUpdateHeader.Enabled = True
         timerRFID.Enabled = allowrfid And allowoverride
     End Sub
 
+    ''' <summary>Quit and Home leave result quit; Home also closes every level.</summary>
+    Protected Overrides Sub quit(ByVal home As Boolean)
+        If home Then menus.quittomeasurementdisplay = True
+    End Sub
+
     Private Sub frm_UIPasswordEntry_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        timerUpdateHeader.Enabled = False
         timerRFID.Enabled = False
     End Sub
 
@@ -118,10 +105,6 @@ Public Class frm_UIPasswordEntry
                 drawbuttonwithimageright(bm, lang.keyrefs(54), 25, state, True)
             Case KEYCHANGE
                 drawiconbutton(bm, state, lang.keyrefs(53), globalicons.settings, True, buttoncolouropt)
-            Case KEYQUIT
-                drawiconbutton(bm, state, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
-            Case KEYHOME
-                drawiconbutton(bm, state, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         End Select
         pads(index).Image = bm
     End Sub
@@ -165,11 +148,6 @@ Public Class frm_UIPasswordEntry
                 drawvalue()
             Case KEYENTER, KEYCHANGE
                 If enteredpin <> "" Then finish(If(index = KEYENTER, passwordentryresult.enter, passwordentryresult.change))
-            Case KEYQUIT
-                finish(passwordentryresult.quit)
-            Case KEYHOME
-                menus.quittomeasurementdisplay = True
-                finish(passwordentryresult.quit)
         End Select
     End Sub
 
@@ -188,14 +166,7 @@ Public Class frm_UIPasswordEntry
                 keyaction(KEYBACK)
             Case Windows.Forms.Keys.Enter
                 keyaction(KEYENTER)
-            Case Windows.Forms.Keys.Escape
-                keyaction(If(e.Shift, KEYHOME, KEYQUIT))
         End Select
-    End Sub
-
-    Private Sub timerUpdateHeader_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timerUpdateHeader.Tick
-        drawHeader(headerbitmap, title, False, False)
-        picHeader.Image = headerbitmap
     End Sub
 
     Private Sub timerRFID_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timerRFID.Tick

@@ -425,7 +425,6 @@ Partial Module globals
         picprogress.Image = b
         picprogress.Refresh()
         g.Dispose()
-        b.Dispose()
 
     End Sub
 
