@@ -33,11 +33,11 @@ Public Class frmMenuSetupSystem
                 TCPServerStop()
             End If
             config.service.save()
-            syslog.add(classsyslog.types.system, "Network remote commands " & If(config.service.networkcomms <> 0, "ENABLED", "DISABLED") & ".")
+            syslog.add(classsyslog.types.settings, "Network remote commands " & If(config.service.networkcomms <> 0, "ENABLED", "DISABLED") & ".")
         ElseIf name = lang.names(736) Then
             config.service.activesyncenabled = If(config.service.activesyncenabled <> 0, 0, 1)
             config.service.activesyncenableupdateregistry()
-            syslog.add(classsyslog.types.system, "ActiveSync " & If(config.service.activesyncenabled <> 0, "ENABLED", "DISABLED") & ".")
+            syslog.add(classsyslog.types.settings, "ActiveSync " & If(config.service.activesyncenabled <> 0, "ENABLED", "DISABLED") & ".")
         End If
     End Sub
 End Class
