@@ -220,9 +220,9 @@ Public Class classmenu
             Dim brush As SolidBrush = If(state = BUTTON_DISABLED, sbdisabledtext, sbenabledtext)
             Dim x As Integer = 26 + CInt(g.MeasureString("0.", ftmenubutton).Width)
             If it.icon > 0 AndAlso Not bmmenuicons(it.icon, 1) Is Nothing Then x += bmmenuicons(it.icon, 1).Width + 8
-            If id < 10 Then drawStringGlow(g, ((id + 1) Mod 10).ToString & ".", ftmenubutton, brush, 20, 6, glowcolour(face), False)
+            If id < 10 Then drawStringGlow(g, ((id + 1) Mod 10).ToString & ".", ftmenubutton, brush, 20, 6, face)
             Dim s As String = fittext(g, ftmenubutton, it.name, bm.Width - x - 16)
-            drawStringGlow(g, s, ftmenubutton, brush, x, 6, glowcolour(face), False)
+            drawStringGlow(g, s, ftmenubutton, brush, x, 6, face)
             Dim y As Integer = bm.Height - CInt(g.MeasureString("Ty", ftmenuvalue).Height) - 6
             Dim x0 As Integer = x
             Dim w As Integer = bm.Width - x - 20
@@ -239,7 +239,7 @@ Public Class classmenu
             s = fittext(g, ftmenuvalue, s, w)
             Dim size As SizeF = g.MeasureString(s, ftmenuvalue)
             ' Centred between the arrows, else ending at the right.
-            drawStringGlow(g, s, ftmenuvalue, brush, CInt(If(arrows, x0 + (w - size.Width) / 2, x0 + w - size.Width)), y, glowcolour(face), False)
+            drawStringGlow(g, s, ftmenuvalue, brush, CInt(If(arrows, x0 + (w - size.Width) / 2, x0 + w - size.Width)), y, face)
         End If
         ' The keyboard cursor.
         If showcursor And id = curpos Then

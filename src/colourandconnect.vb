@@ -58,7 +58,7 @@ Partial Public Module colourandconnect
         Dim t As String = If(title, "")
         If Not ftmenubutton Is Nothing Then
             t = fittext(g, ftmenubutton, t, infox - x - 8)
-            drawStringGlow(g, t, ftmenubutton, brushwhite, x, CInt((bm.Height - g.MeasureString("Ty", ftmenubutton).Height) / 2), glowcolour(globalheadercolour), False)
+            drawStringGlow(g, t, ftmenubutton, brushwhite, x, CInt((bm.Height - g.MeasureString("Ty", ftmenubutton).Height) / 2), globalheadercolour)
         End If
         g.DrawImage(headerinfobitmap, infox, 0)
         If showlogout Then

@@ -44,25 +44,17 @@ Public Class frmMenu
                 frmMenuMaintenanceService.standbymode = False
                 frmMenuMaintenanceService.ShowDialog()
             Case lang.names(687)
-                If allowed(classusers.enumrights.power, name) Then poweroff()
+                If allowed(classusers.enumrights.power, name) Then switchoff()
         End Select
     End Sub
 
     ''' <summary>
     ''' Switches the instrument off as holding Menu on the display does: after the confirmation the
-    ''' read is stopped, TEC and fans are switched off and the display closes.
+    ''' display closes, and the start's poweroff stops the read and switches TEC, lamp and fans off.
     ''' </summary>
-    Private Sub poweroff()
+    Private Sub switchoff()
         If msgpopup.showdialogicons(lang.dialogs(10), lang.dialogsnext(31), lang.keyrefsmuli(18, 19), 5, True, , , 25, 26) = 1 Then
             syslog.add(classsyslog.types.system, "Instrument switched OFF.")
-            If galravelfullread.busy Then
-                galravelfullread.cancel = True
-                Do
-                    Threading.Thread.Sleep(100)
-                Loop While galravelfullread.busy
-            End If
-            digitec.SetPOWERONOFF(0)
-            galravel.FansOffOn(0)
             menus.quittomeasurementdisplay = True
             ' The display closes as soon as its Menu handler returns, as at the end of a held Menu.
             frmMeasDisp.DialogResult = Windows.Forms.DialogResult.OK

@@ -124,7 +124,7 @@ Partial Module globals
         End If
         If s <> "" Then
             Dim size As SizeF = g.MeasureString(s, ftmenubutton)
-            drawStringGlow(g, s, ftmenubutton, If(buttonstate = BUTTON_DISABLED, sbdisabledtext, sbenabledtext), CInt(tx + (bm.Width - 16 - iconwidth - size.Width) / 2), CInt((bm.Height - size.Height) / 2), glowcolour(face), False)
+            drawStringGlow(g, s, ftmenubutton, If(buttonstate = BUTTON_DISABLED, sbdisabledtext, sbenabledtext), CInt(tx + (bm.Width - 16 - iconwidth - size.Width) / 2), CInt((bm.Height - size.Height) / 2), face)
         End If
         g.Dispose()
     End Sub
@@ -149,7 +149,7 @@ Partial Module globals
         Dim th As Integer = CInt(g.MeasureString("Ty", f).Height)
         Dim x As Integer = padding
         If indextext <> "" Then
-            drawStringGlow(g, indextext, f, brush, x, (bmtarget.Height - th) \ 2, glowcolour(face), False)
+            drawStringGlow(g, indextext, f, brush, x, (bmtarget.Height - th) \ 2, face)
             x += CInt(g.MeasureString("0.", f).Width) + 6
         End If
         Dim icon As Bitmap = menuicon(buttonicon, colour, buttonstate)
@@ -159,7 +159,7 @@ Partial Module globals
         End If
         Dim s As String = If(text, "")
         s = fittext(g, f, s, bmtarget.Width - x - padding)
-        drawStringGlow(g, s, f, brush, x, (bmtarget.Height - th) \ 2, glowcolour(face), False)
+        drawStringGlow(g, s, f, brush, x, (bmtarget.Height - th) \ 2, face)
         g.Dispose()
     End Sub
 
@@ -179,10 +179,10 @@ Partial Module globals
         End If
         Dim s As String = If(methodtype, "")
         s = fittext(g, ftsmallnarrowfont, s, w)
-        drawStringGlow(g, s, ftsmallnarrowfont, sbenabledtext, 12, 8, glowcolour(face), False)
+        drawStringGlow(g, s, ftsmallnarrowfont, sbenabledtext, 12, 8, face)
         s = If(methodname, "")
         s = fittext(g, ftmenubutton, s, w)
-        drawStringGlow(g, s, ftmenubutton, sbenabledtext, 12, bm.Height \ 2 - 4, glowcolour(face), False)
+        drawStringGlow(g, s, ftmenubutton, sbenabledtext, 12, bm.Height \ 2 - 4, face)
         g.Dispose()
     End Sub
 
@@ -207,14 +207,7 @@ Partial Module globals
     ''' The colour halfway between two colours.
     ''' </summary>
     Public Function colourblend(ByVal colourA As Color, ByVal colourB As Color) As Color
-        Return Color.FromArgb((CInt(colourA.R) + colourB.R) \ 2, (CInt(colourA.G) + colourB.G) \ 2, (CInt(colourA.B) + colourB.B) \ 2)
-    End Function
-
-    ''' <summary>
-    ''' The outline colour drawStringGlow gives text on this background: 80 darker, kept at 0.
-    ''' </summary>
-    Public Function glowcolour(ByVal c As Color) As Color
-        Return Color.FromArgb(Math.Max(0, c.R - 80), Math.Max(0, c.G - 80), Math.Max(0, c.B - 80))
+        Return averagecolours(colourA, colourB)
     End Function
 
     ''' <summary>
