@@ -65,13 +65,19 @@ Public Module SQL
         Return conn
     End Function
 
+    ''' <summary>A command on conn with values as its parameters @p0, @p1, ...</summary>
+    Private Function sqlcommand(ByVal conn As SqlCeConnection, ByVal text As String, ByVal values() As Object) As SqlCeCommand
+        Dim cmd As New SqlCeCommand(text, conn)
+        For i As Integer = 0 To values.Length - 1
+            cmd.Parameters.AddWithValue("@p" & i.ToString, values(i))
+        Next
+        Return cmd
+    End Function
+
     ''' <summary>Runs a statement on conn; returns the rows changed, or -1 when it failed.</summary>
     Friend Function sqlrun(ByVal conn As SqlCeConnection, ByVal text As String, ByVal ParamArray values() As Object) As Integer
         Try
-            Using cmd As New SqlCeCommand(text, conn)
-                For i As Integer = 0 To values.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i.ToString, values(i))
-                Next
+            Using cmd As SqlCeCommand = sqlcommand(conn, text, values)
                 Return cmd.ExecuteNonQuery()
             End Using
         Catch ex As Exception
@@ -87,10 +93,7 @@ Public Module SQL
     Friend Function sqlrows(ByVal conn As SqlCeConnection, ByVal text As String, ByVal maxrows As Integer, ByVal ParamArray values() As Object) As List(Of String())
         Dim rows As New List(Of String())
         Try
-            Using cmd As New SqlCeCommand(text, conn)
-                For i As Integer = 0 To values.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i.ToString, values(i))
-                Next
+            Using cmd As SqlCeCommand = sqlcommand(conn, text, values)
                 Using reader As Common.DbDataReader = cmd.ExecuteReader()
                     While rows.Count < maxrows AndAlso reader.Read()
                         Dim row(reader.FieldCount - 1) As String
@@ -122,6 +125,13 @@ Public Module SQL
     Public Function SQL_Query(ByVal text As String, ByVal ParamArray values() As Object) As List(Of String())
         Return sqlrows(SQL_Connection, text, Integer.MaxValue, values)
     End Function
+
+    ''' <summary>Sets value under lookup in a lookup/value table of the open database, adding the row when there is none.</summary>
+    Friend Sub setlookup(ByVal table As String, ByVal lookup As String, ByVal value As String)
+        If SQL_Execute("UPDATE " & table & " SET value=@p0 WHERE lookup=@p1", value, lookup) < 1 Then
+            SQL_Execute("INSERT INTO " & table & " (lookup, value) VALUES (@p1, @p0)", value, lookup)
+        End If
+    End Sub
 
     ''' <summary>Text made fit for a '...' literal: quotes doubled, Nothing becomes "".</summary>
     Public Function FormatString(ByVal s As String) As String

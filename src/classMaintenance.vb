@@ -3,7 +3,7 @@
 ''' service), and the recommended interval between them (lookup servicefrequency, in months).
 ''' </summary>
 Public Class classMaintenance
-    Public Const INSTRUMENTFILE As String = "\SDMemory\ADP600\Databases\instrument.sdf"
+    Public Const INSTRUMENTFILE As String = dbPath & "instrument.sdf"
 
     Public Class classServiceInspection
         Public Class classEvent
@@ -83,9 +83,7 @@ Public Class classMaintenance
                                     "SELECT COALESCE(MAX(i), -1) + 1, @p0, @p1, @p2, @p3, @p4, @p5 FROM service", values)
                 End If
             End With
-            If SQL.SQL_Execute("UPDATE instrument SET value=@p0 WHERE lookup='servicefrequency'", recommendedfrequency.ToString) < 1 Then
-                SQL.SQL_Execute("INSERT INTO instrument (lookup, value) VALUES ('servicefrequency', @p0)", recommendedfrequency.ToString)
-            End If
+            SQL.setlookup("instrument", "servicefrequency", recommendedfrequency.ToString)
             Return SQL.DB_Open(False, "", "")
         End Function
     End Class

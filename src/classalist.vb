@@ -82,12 +82,7 @@ Public Class classalist
 
     Private Sub setlist(ByVal title As String, ByVal tabitems As String, ByVal newlist As Boolean, ByVal showcurrent As Boolean)
         If title <> "" Then Me.title = title
-        If tabitems <> "" Then
-            items.Clear()
-            For Each s As String In tabitems.Split(vbTab)
-                items.Add(New classitem(s, buttoncolouropt, If(showcurrent, MENUICONS_OPTOFF, 0)))
-            Next
-        End If
+        If tabitems <> "" Then fill(tabitems.Split(vbTab), showcurrent)
         If newlist Then
             curpos = 0
             topitem = 0
@@ -112,10 +107,7 @@ Public Class classalist
     ''' long press return held; showcurrent marks sel.
     ''' </summary>
     Public Sub autolistfromarray(ByRef sel As Integer, ByVal title As String, ByVal list() As String, ByVal hold As Boolean, ByVal showcurrent As Boolean)
-        items.Clear()
-        For Each s As String In list
-            items.Add(New classitem(s, buttoncolouropt, If(showcurrent, MENUICONS_OPTOFF, 0)))
-        Next
+        fill(list, showcurrent)
         Me.title = title
         curpos = sel
         topitem = 0
@@ -123,6 +115,14 @@ Public Class classalist
         showprevcurpos = showcurrent
         frm_UIListDialog.ShowDialog()
         If action = actionresult.selected Then sel = curpos
+    End Sub
+
+    ''' <summary>The items replaced by the strings given, with the radio icon when showcurrent.</summary>
+    Private Sub fill(ByVal list() As String, ByVal showcurrent As Boolean)
+        items.Clear()
+        For Each s As String In list
+            items.Add(New classitem(s, buttoncolouropt, If(showcurrent, MENUICONS_OPTOFF, 0)))
+        Next
     End Sub
 
 #Region "Input (fed by the list dialogs)"

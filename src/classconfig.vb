@@ -24,7 +24,7 @@ End Enum
 ''' one row per field, under the key [group]_[field]; a field without a row keeps its default.
 ''' </summary>
 Public Class classconfig
-    Public Const CONFIGFILE As String = "\SDMemory\ADP600\Databases\CONFIG.SDF"
+    Public Const CONFIGFILE As String = dbPath & "CONFIG.SDF"
 
     ''' <summary>
     ''' A group of settings: every public field is stored (run-time state is kept in properties).
@@ -67,11 +67,7 @@ Public Class classconfig
         Public Function save() As Boolean
             If Not SQL.DB_Open(True, CONFIGFILE, "") Then Return False
             For Each f As FieldInfo In fields()
-                Dim key As String = group & "_" & f.Name
-                Dim value As String = totext(f.GetValue(Me))
-                If SQL.SQL_Execute("UPDATE config SET value=@p0 WHERE lookup=@p1", value, key) < 1 Then
-                    SQL.SQL_Execute("INSERT INTO config (lookup, value) VALUES (@p1, @p0)", value, key)
-                End If
+                SQL.setlookup("config", group & "_" & f.Name, totext(f.GetValue(Me)))
             Next
             Return SQL.DB_Open(False, "", "")
         End Function

@@ -93,9 +93,7 @@ Public Class classinstrument
     Public Function save() As Boolean
         If Not SQL.DB_Open(True, classMaintenance.INSTRUMENTFILE, "") Then Return False
         For Each item As String() In New String()() {New String() {"model", model}, New String() {"serialno", serialno}, New String() {"chassis", chassis}, New String() {"modlist", modlist}}
-            If SQL.SQL_Execute("UPDATE instrument SET value=@p1 WHERE lookup=@p0", item(0), item(1)) < 1 Then
-                SQL.SQL_Execute("INSERT INTO instrument (lookup, value) VALUES (@p0, @p1)", item(0), item(1))
-            End If
+            SQL.setlookup("instrument", item(0), item(1))
         Next
         Return SQL.DB_Open(False, "", "")
     End Function

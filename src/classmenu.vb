@@ -207,7 +207,8 @@ Public Class classmenu
         If (it.flags And menuflags.disabled) <> 0 Then state = BUTTON_DISABLED
         Dim bm As New Bitmap(pic.Width, pic.Height)
         Dim arrows As Boolean = (it.flags And menuflags.showoptions) <> 0
-        If Not arrows And ((it.flags And menuflags.value) = 0 Or it.value = "") Then
+        Dim withvalue As Boolean = arrows Or ((it.flags And menuflags.value) <> 0 And it.value <> "")
+        If Not withvalue Then
             drawmenuiconbutton(bm, it.icon, buttoncolouropt, state, it.name, id + 1, ftmenubutton, 20)
         Else
             ' A row with a value: the name on the upper line, the value on the lower line at the
@@ -215,7 +216,7 @@ Public Class classmenu
             drawmenuiconbutton(bm, it.icon, buttoncolouropt, state, "", "", ftmenubutton, 20)
         End If
         Dim g As Graphics = Graphics.FromImage(bm)
-        If arrows Or ((it.flags And menuflags.value) <> 0 And it.value <> "") Then
+        If withvalue Then
             Dim face As Color = buttoncolours(buttoncolouropt, state, buttonpart.face)
             Dim brush As SolidBrush = If(state = BUTTON_DISABLED, sbdisabledtext, sbenabledtext)
             Dim x As Integer = 26 + CInt(g.MeasureString("0.", ftmenubutton).Width)
@@ -235,8 +236,7 @@ Public Class classmenu
                 x0 = bm.Width - VALUEAREAWIDTH + 40
                 w = VALUEAREAWIDTH - 94
             End If
-            s = it.value
-            s = fittext(g, ftmenuvalue, s, w)
+            s = fittext(g, ftmenuvalue, it.value, w)
             Dim size As SizeF = g.MeasureString(s, ftmenuvalue)
             ' Centred between the arrows, else ending at the right.
             drawStringGlow(g, s, ftmenuvalue, brush, CInt(If(arrows, x0 + (w - size.Width) / 2, x0 + w - size.Width)), y, face)

@@ -22,9 +22,7 @@ Public Class classmsgpopup
     Public result As Integer
 
     Public Sub New()
-        For i As Integer = 0 To 3
-            softCaptions(i) = ""
-        Next
+        setcaptions("")
     End Sub
 
     ''' <summary>

@@ -38,7 +38,7 @@ Public Class classusers
         reset
     End Enum
 
-    Friend Const CONFIGDB As String = "\SDMemory\ADP600\Databases\CONFIG.SDF"
+    Friend Const CONFIGDB As String = classconfig.CONFIGFILE
     ''' <summary>Wrong PINs in a row that lock a member out while userlockout is on.</summary>
     Public Const MAXFAILEDLOGINS As Integer = 3
 

@@ -83,7 +83,7 @@ Partial Public Module colourandconnect
         ''' </summary>
         Public Shared Function backupmemory(ByVal name As String) As Boolean
             Dim diskroot As String = ""
-            If noofusbdisks(True) <> 1 OrElse Not singleusbdiskname(diskroot) Then Return False
+            If Not singleusbdiskname(diskroot) Then Return False
             Try
                 Dim dest As DirectoryInfo = Directory.CreateDirectory(Path.Combine(diskroot, instrument.serialno, "Backups", name))
                 For Each f As FileInfo In New DirectoryInfo(real(dbPath)).GetFiles()

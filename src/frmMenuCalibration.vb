@@ -134,9 +134,7 @@ Public Class frmMenuCalibration
         End Sub
 
         Private Sub drawcancel(ByVal state As Integer)
-            Dim bm As New Bitmap(picCancel.Width, picCancel.Height)
-            drawiconbutton(bm, If(cancelled, 0, state), lang.keyrefs(17), MENUICONS_REDCROSS, True, buttoncolouropt)
-            picCancel.Image = bm
+            drawiconbutton(picCancel, If(cancelled, 0, state), lang.keyrefs(17), MENUICONS_REDCROSS, True, buttoncolouropt)
         End Sub
 
         Private Sub cancelread()

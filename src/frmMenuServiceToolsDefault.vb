@@ -43,14 +43,13 @@ Public Class frmMenuServiceToolsDefault
     ''' (every other method is deleted), after a confirmation.
     ''' </summary>
     Private Sub restoredefaults()
-        If msgpopup.showdialog(lang.names(800), lang.dialogs(783), lang.keyrefsmuli(18, 19), 7) <> 1 Then Exit Sub
+        If msgpopup.showdialog(lang.names(800), lang.dialogs(783), lang.keyrefsmuli(18, 19), globalicons.warning) <> 1 Then Exit Sub
         galravel.filters.initialise()
         linearisation.initialise()
+        ' initialise also resets the selection and methods to off, with span matching normal.
         methods.initialise()
-        methods.initselectedmethod()
-        setupzerospanmethods()
         syslog.add(classsyslog.types.LOGENTRY_CONFIG, "Default methods, filters and linearisation restored.")
-        msgpopup.showdialog(lang.names(800), lang.dialogs(784), "", 3)
+        msgpopup.showdialog(lang.names(800), lang.dialogs(784), "", globalicons.info)
     End Sub
 
     ''' <summary>
@@ -72,14 +71,14 @@ Public Class frmMenuServiceToolsDefault
             message = String.Format(lang.dialogs(787), galravelDiagnotic.result)
         End If
         syslog.add(classsyslog.types.LOGENTRY_INFO, "Diagnostics: " & galravelDiagnotic.status.ToString & " (" & galravelDiagnotic.result.ToString & ").")
-        If msgpopup.showdialog(lang.names(804), message, lang.keyrefs(71), If(galravelDiagnotic.status = classThreadPolDiagnostics.STATUSES.passed, 3, 7)) = 1 Then
+        If msgpopup.showdialog(lang.names(804), message, lang.keyrefs(71), If(galravelDiagnotic.status = classThreadPolDiagnostics.STATUSES.passed, globalicons.info, globalicons.warning)) = 1 Then
             If pdfoutput.createnewpdf("", instrument.serialno & "_" & Now.ToString("yyMMdd_HHmmss") & "_DiagnosticReport.pdf") Then
                 ' A new result carries the instrument's serial number and software for the header (no reading needed).
                 pdfoutput.outputheader(New classresult)
                 pdfoutput.outputdiagnosticdata()
                 pdfoutput.outputfooter()
                 pdfoutput.outputfinished()
-                msgpopup.showdialog(lang.names(804), lang.dialogs(788) & vbCrLf & pdfoutput.filename, "", 3)
+                msgpopup.showdialog(lang.names(804), lang.dialogs(788) & vbCrLf & pdfoutput.filename, "", globalicons.info)
             End If
         End If
     End Sub

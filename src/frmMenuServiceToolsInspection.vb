@@ -34,7 +34,7 @@ Public Class frmMenuServiceToolsInspection
                 pdfoutput.outputInspectionCheckReport(initials, status)
                 pdfoutput.outputfinished()
                 syslog.add(classsyslog.types.LOGENTRY_INFO, "Inspection check by " & initials & ": " & If(status = &H1FF, "PASS", "FAIL") & ".")
-                msgpopup.showdialog(lang.names(805), lang.dialogs(788) & vbCrLf & pdfoutput.filename, "", 3)
+                msgpopup.showdialog(lang.names(805), lang.dialogs(788) & vbCrLf & pdfoutput.filename, "", globalicons.info)
             End If
         End If
     End Sub

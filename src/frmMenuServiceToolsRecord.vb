@@ -45,7 +45,7 @@ Public Class frmMenuServiceToolsRecord
                     intervalchanged = True
                 End If
             Case 6
-                If msgpopup.showdialog(lang.names(825), lang.dialogs(789), lang.keyrefsmuli(18, 19), 7) = 1 Then
+                If msgpopup.showdialog(lang.names(825), lang.dialogs(789), lang.keyrefsmuli(18, 19), globalicons.warning) = 1 Then
                     With maintenance.serviceinspection.lastservice
                         .timedate = Now
                         .reportno = fields(0)
@@ -57,7 +57,7 @@ Public Class frmMenuServiceToolsRecord
                     maintenance.serviceinspection.save()
                     intervalchanged = False
                     syslog.add(classsyslog.types.LOGENTRY_INFO, "Service recorded: report " & fields(0) & " by " & fields(1) & ".")
-                    msgpopup.showdialog(lang.names(825), lang.dialogs(790), "", 3)
+                    msgpopup.showdialog(lang.names(825), lang.dialogs(790), "", globalicons.info)
                 End If
         End Select
     End Sub

@@ -10,8 +10,8 @@ Public Class frmMenuSetupMethodSettings
         ' The other rows only matter while methods are in use.
         Dim f As Integer = If(methods.usemethods <> 0, 3, 7)
         menus.title = lang.titles(75)
-        menus.item(0).setup(lang.names(737), 3, lang.values(2 + Math.Abs(CInt(methods.usemethods <> 0))), 0)
-        menus.item(1).setup(lang.names(738), f, lang.values(2 + Math.Abs(CInt(methods.hidenom <> 0))), 0)
+        menus.item(0).setup(lang.names(737), 3, lang.values(If(methods.usemethods <> 0, 3, 2)), 0)
+        menus.item(1).setup(lang.names(738), f, lang.values(If(methods.hidenom <> 0, 3, 2)), 0)
         menus.item(2).setup(lang.names(739), f, lang.values(220 + Math.Min(CInt(methods.selectmeth), 1)), 0)
         menus.item(3).setup(lang.names(740), f And 4, "", 0)
         menus.count = 4

@@ -14,7 +14,7 @@ Public Class frmMenuSetupReading
         menus.item(0).setup(lang.names(731), 3, lang.values(2 + config.read.recurrence), 0)
         ' Port 0 means no refractometer is linked, and purity constants are typed in.
         menus.item(1).setup(lang.names(732), 1, If(config.read.rfmport > 0, config.read.rfmport.ToString, lang.values(2)), 0)
-        menus.item(2).setup(lang.names(733), 3, lang.values(2 + Math.Abs(CInt(config.temp.mode <> 0))), 0)
+        menus.item(2).setup(lang.names(733), 3, lang.values(If(config.temp.mode <> 0, 3, 2)), 0)
         menus.count = 3
         globalheadericon = globalicons.settings
     End Sub

@@ -19,7 +19,7 @@ Public Class frmMenuSetupRecording
             If config.record.printer = 4 Then p = config.record.printeripaddress.ToString
             menus.item(1).setup(lang.names(723), 1, p, 0)
             menus.item(2).setup(lang.names(724), 3, lang.values(204 + config.record.csv), 0)
-            menus.item(3).setup(lang.names(725), 3, lang.values(2 + Math.Abs(CInt(config.record.recordafterread <> 0))), 0)
+            menus.item(3).setup(lang.names(725), 3, lang.values(If(config.record.recordafterread <> 0, 3, 2)), 0)
             menus.item(4).setup(lang.names(730), 0, "", 0)
             menus.count = 5
         Else
@@ -27,7 +27,7 @@ Public Class frmMenuSetupRecording
             menus.item(0).setup(lang.names(726), 3, lang.values(208 + config.glp.loguser), 0)
             menus.item(1).setup(lang.names(727), 3, lang.values(212 + config.glp.batch), 0)
             ' Auto-increment only acts on numbered batches.
-            menus.item(2).setup(lang.names(728), If(config.glp.batch = 1, 3, 7), lang.values(2 + Math.Abs(CInt(config.glp.autoincr <> 0))), 0)
+            menus.item(2).setup(lang.names(728), If(config.glp.batch = 1, 3, 7), lang.values(If(config.glp.autoincr <> 0, 3, 2)), 0)
             menus.item(3).setup(lang.names(729), 3, lang.values(216 + config.glp.rememberlast), 0)
             menus.count = 4
         End If

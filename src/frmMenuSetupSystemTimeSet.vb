@@ -29,9 +29,14 @@ Public Class frmMenuSetupSystemTimeSet
         Return -1
     End Function
 
+    ''' <summary>The fields day, month, year, hour and minute of the new time.</summary>
+    Private Function parts() As Integer()
+        Return New Integer() {newtime.Day, newtime.Month, newtime.Year, newtime.Hour, newtime.Minute}
+    End Function
+
     ''' <summary>Puts v into field f, keeping the day within the month.</summary>
     Private Sub setfield(ByVal f As Integer, ByVal v As Integer)
-        Dim d() As Integer = {newtime.Day, newtime.Month, newtime.Year, newtime.Hour, newtime.Minute}
+        Dim d() As Integer = parts()
         d(f) = v
         d(2) = Math.Min(Math.Max(d(2), 2000), 2099)
         d(1) = (d(1) + 11) Mod 12 + 1
@@ -46,17 +51,15 @@ Public Class frmMenuSetupSystemTimeSet
 
     Protected Overrides Sub MenuLeftRight(ByVal name As String)
         Dim f As Integer = field(name)
-        Dim d() As Integer = {newtime.Day, newtime.Month, newtime.Year, newtime.Hour, newtime.Minute}
-        If f >= 0 Then setfield(f, d(f) + If(menus.action = classmenu.menuaction.left, -1, 1))
+        If f >= 0 Then setfield(f, parts()(f) + If(menus.action = classmenu.menuaction.left, -1, 1))
     End Sub
 
     Protected Overrides Sub MenuSelected(ByVal name As String)
         Dim f As Integer = field(name)
         If f >= 0 Then
-            Dim d() As Integer = {newtime.Day, newtime.Month, newtime.Year, newtime.Hour, newtime.Minute}
             Dim mins() As Integer = {1, 1, 2000, 0, 0}
             Dim maxs() As Integer = {31, 12, 2099, 23, 59}
-            Dim v As Double = d(f)
+            Dim v As Double = parts()(f)
             numin.showdialoglimitedrange(lang.names(38), name, v, 128, "", False, False, False, mins(f), maxs(f))
             If numin.action = classnumin.actionresults.entered Then setfield(f, CInt(v))
         ElseIf name = lang.names(767) Then
@@ -91,7 +94,7 @@ Public Class frmMenuSetupSystemTimeSet
             frmBlankScreen.timerDrawHeaderInfo_Tick(Nothing, Nothing)
             menus.action = classmenu.menuaction.quit
         Else
-            msgpopup.showdialogicons(lang.dialogs(9), lang.dialogsnext(19, 1), "", classmsgpopup.icontype.warning, False, False, False, 0, 0, 0, 0)
+            msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(19, 1), "", classmsgpopup.icontype.warning)
         End If
     End Sub
 End Class

@@ -38,7 +38,7 @@ Public Class frmMenuSetupUsersUserPairRFID
         Dim tag As String = ""
         Dim holder As Integer = 0
         timerRFID.Enabled = False
-        If ftdi.ReadRFID(ftdi_rfid_handle, tag) AndAlso tag <> "" Then
+        If ftdi.ReadRFID(ftdi_rfid_handle, tag) Then
             users.findtagid(tag, holder)
             If holder > 0 And holder - 1 <> userindex Then
                 result = results.notunique

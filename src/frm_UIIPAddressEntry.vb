@@ -35,7 +35,6 @@ Public Class frm_UIIPAddressEntry
     End Function
 
     Protected Overrides Sub clearvalue()
-        ipaddressin.start()
         ipaddressin.octet = 0
         ipaddressin.octets = New String() {"", "", "", ""}
     End Sub

@@ -64,14 +64,8 @@ Public Class frm_UINumericEntry
         Dim k As String = p.Tag
         If Not allowed(k) Then buttonstate = BUTTON_DISABLED
         Select Case k
-            Case "B", "S"
-                Dim bm As New Bitmap(p.Width, p.Height)
-                If k = "B" Then
-                    drawbuttonwithimageright(bm, lang.keyrefs(15), MENUICONS_BACKSPACE, buttonstate, True)
-                Else
-                    drawbuttonwithimageright(bm, lang.keyrefs(8), MENUICONS_GREENTICK, buttonstate, True)
-                End If
-                p.Image = bm
+            Case "B" : drawiconbutton(p, buttonstate, lang.keyrefs(15), MENUICONS_BACKSPACE, False, buttoncolouropt)
+            Case "S" : drawiconbutton(p, buttonstate, lang.keyrefs(8), MENUICONS_GREENTICK, False, buttoncolouropt)
             Case "-" : drawiconbutton(p, buttonstate, "+/-", 0, True, buttoncolouropt)
             Case Else : drawiconbutton(p, buttonstate, k, 0, True, buttoncolouropt)
         End Select

@@ -157,8 +157,7 @@ Partial Module globals
             g.DrawImage(icon, x, (bmtarget.Height - icon.Height) \ 2)
             x += icon.Width + 8
         End If
-        Dim s As String = If(text, "")
-        s = fittext(g, f, s, bmtarget.Width - x - padding)
+        Dim s As String = fittext(g, f, If(text, ""), bmtarget.Width - x - padding)
         drawStringGlow(g, s, f, brush, x, (bmtarget.Height - th) \ 2, face)
         g.Dispose()
     End Sub
@@ -177,11 +176,9 @@ Partial Module globals
             g.DrawImage(icon, bm.Width - icon.Width - 12, (bm.Height - icon.Height) \ 2)
             w -= icon.Width + 8
         End If
-        Dim s As String = If(methodtype, "")
-        s = fittext(g, ftsmallnarrowfont, s, w)
+        Dim s As String = fittext(g, ftsmallnarrowfont, If(methodtype, ""), w)
         drawStringGlow(g, s, ftsmallnarrowfont, sbenabledtext, 12, 8, face)
-        s = If(methodname, "")
-        s = fittext(g, ftmenubutton, s, w)
+        s = fittext(g, ftmenubutton, If(methodname, ""), w)
         drawStringGlow(g, s, ftmenubutton, sbenabledtext, 12, bm.Height \ 2 - 4, face)
         g.Dispose()
     End Sub

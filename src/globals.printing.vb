@@ -10,7 +10,7 @@ Partial Module globals
 
     Public Sub opennetworkprinterconnection(ByVal ipaddress As IPAddress)
 
-        Dim port As Integer = 9100
+        Dim port As Integer
         Integer.TryParse(Environment.GetEnvironmentVariable("ADP600_PRINTERPORT"), port)
         If port = 0 Then port = 9100
         ' A printer that does not answer within 3 s leaves the socket unconnected, so

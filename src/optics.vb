@@ -109,7 +109,7 @@ Public Module optics
     ''' </summary>
     Public Class classcalib
         Private ReadOnly items As New List(Of classcalibwavelen)
-        Private Const DB As String = "\SDMemory\ADP600\Databases\sensor.sdf"
+        Private Const DB As String = dbPath & "sensor.sdf"
         Private Const COLUMNS As String = "wavelength, zero_const, zero_date, zero_user, zero_batch, span_const, span_date, span_user, span_batch, span_details"
 
         Public Class classcalibwavelen

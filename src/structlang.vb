@@ -114,11 +114,7 @@ Public Class structlang
 
     ' dialogs(i) to dialogs(i + n), one a line.
     Public Function dialogsnext(ByVal i As Integer, Optional ByVal n As Integer = 1) As String
-        Dim lines As New List(Of String)
-        For j As Integer = i To i + n
-            lines.Add(dialogs(j))
-        Next
-        Return String.Join(vbCrLf, lines.ToArray)
+        Return dialogsmulti(Enumerable.Range(i, n + 1).ToArray)
     End Function
 
     ' The dialogs listed, in the order given, one a line.

@@ -7,7 +7,6 @@ Public Module D2XX_mod
         FT_OK = 0
         FT_INVALID_HANDLE = 1
         FT_DEVICE_NOT_FOUND = 2
-        FT_DEVICE_NOT_OPENED = 3
         FT_IO_ERROR = 4
         FT_OTHER_ERROR = 18
     End Enum

@@ -60,8 +60,7 @@ Friend MustInherit Class ftdevice
     Public Sub purge()
         SyncLock lock
             ready.Clear()
-            pending.Clear()
-            lastdue = Date.UtcNow
+            dropunsent()
         End SyncLock
     End Sub
 End Class

@@ -16,7 +16,6 @@ Friend Module sample
     Private values As New Dictionary(Of String, String)
     Private ReadOnly lock As New Object
     Private lastcontent As String = Nothing
-    Private lastcheck As Date = Date.MinValue
 
     Public Function path() As String
         Dim p As String = Environment.GetEnvironmentVariable("ADP600_SAMPLE")
@@ -25,11 +24,9 @@ Friend Module sample
         Return p
     End Function
 
-    ''' <summary>Reads the file again when it changed (checked at most every 200 ms).</summary>
+    ''' <summary>Reads the file again when its content changed.</summary>
     Public Sub refresh()
         SyncLock lock
-            If Now.Subtract(lastcheck).TotalMilliseconds < 200 Then Exit Sub
-            lastcheck = Now
             Try
                 Dim p As String = path()
                 If Not File.Exists(p) Then

@@ -18,28 +18,15 @@ Namespace Microsoft.WindowsCE.Forms
         Public FaceName As String
     End Class
     Public Enum LogFontWeight
-        DontCare = 0
-        Thin = 100
-        ExtraLight = 200
-        Light = 300
         Normal = 400
         Regular = 400
-        Medium = 500
         SemiBold = 600
         Bold = 700
-        ExtraBold = 800
-        Heavy = 900
     End Enum
     Public Enum LogFontQuality
-        [Default] = 0
-        Draft = 1
-        Proof = 2
-        NonAntiAliased = 3
-        AntiAliased = 4
         ClearType = 5
     End Enum
     Public Enum LogFontCharSet
-        ANSI = 0
         [Default] = 1
     End Enum
     Public Enum LogFontPrecision

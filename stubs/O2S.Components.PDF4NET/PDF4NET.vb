@@ -116,14 +116,12 @@ Namespace O2S.Components.PDF4NET
     End Class
 
     Public NotInheritable Class Graphics
-        Private drawing As System.Drawing.Graphics
-
         Public Shared Function FromImage(ByVal image As System.Drawing.Image) As System.Drawing.Graphics
             Return System.Drawing.Graphics.FromImage(image)
         End Function
 
         Public Shared Widening Operator CType(ByVal g As System.Drawing.Graphics) As Graphics
-            Return New Graphics With {.drawing = g}
+            Return New Graphics
         End Operator
 
         Public Enum PDFTextAlign

@@ -12,24 +12,15 @@ Namespace System.Data.SqlServerCe
     Public Class SqlCeConnection
         Implements IDisposable
         Friend inner As SqliteConnection
+        ''' <summary>"Data Source=file;Password=..." as for SQL Server Compact.</summary>
         Private connstr As String = ""
 
         Public Sub New()
         End Sub
 
         Public Sub New(ByVal connectionString As String)
-            Me.ConnectionString = connectionString
+            connstr = connectionString
         End Sub
-
-        ''' <summary>"Data Source=file;Password=..." as for SQL Server Compact.</summary>
-        Public Property ConnectionString As String
-            Get
-                Return connstr
-            End Get
-            Set(ByVal value As String)
-                connstr = value
-            End Set
-        End Property
 
         ''' <summary>The real path of the database file named by the connection string.</summary>
         Public ReadOnly Property DataSource As String
@@ -39,7 +30,7 @@ Namespace System.Data.SqlServerCe
             End Get
         End Property
 
-        Public Shared Function realpath(ByVal path As String) As String
+        Private Shared Function realpath(ByVal path As String) As String
             If IO.Path.DirectorySeparatorChar = "/"c Then path = path.Replace("\", "/")
             Return path
         End Function
@@ -101,12 +92,6 @@ Namespace System.Data.SqlServerCe
             End Using
         End Function
 
-        Public Function ExecuteScalar() As Object
-            Using c As SqliteCommand = build()
-                Return c.ExecuteScalar()
-            End Using
-        End Function
-
         Public Function ExecuteReader() As DbDataReader
             Return build().ExecuteReader()
         End Function
@@ -120,10 +105,6 @@ Namespace System.Data.SqlServerCe
 
         Public Sub AddWithValue(ByVal name As String, ByVal value As Object)
             items.Add(New KeyValuePair(Of String, Object)(name, value))
-        End Sub
-
-        Public Sub Clear()
-            items.Clear()
         End Sub
     End Class
 End Namespace
