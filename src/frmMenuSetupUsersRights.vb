@@ -9,27 +9,19 @@ Public Class frmMenuSetupUsersRights
     ''' <summary>The rights in row order; row i is captioned lang.names(640 + i).</summary>
     Private Shared ReadOnly rowrights() As classusers.enumrights = {classusers.enumrights.changeprod, classusers.enumrights.zero, classusers.enumrights.cal, classusers.enumrights.method, classusers.enumrights.data, classusers.enumrights.power, classusers.enumrights.setup, classusers.enumrights.users}
 
-    Private WithEvents picMenu7 As New PictureBox
+    Private picMenu7 As New PictureBox
 
     ''' <summary>Eight rights need eight rows: here they are 68 pixels high and 74 apart, so all fit above Quit.</summary>
     Public Sub New()
         picMenu7.Tag = 7
+        AddHandler picMenu7.MouseDown, AddressOf picMenuItems_MouseDown
+        AddHandler picMenu7.MouseUp, AddressOf picMenuItems_MouseUp
+        AddHandler picMenu7.Click, AddressOf picMenuItems_Click
         picMenuItems.Add(picMenu7)
         Controls.Add(picMenu7)
         For i As Integer = 0 To picMenuItems.Count - 1
             picMenuItems(i).SetBounds(16, 94 + 74 * i, 448, 68)
         Next
-    End Sub
-
-    Private Sub picMenu7_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picMenu7.MouseDown
-        menus.picMenuUpDown(sender, 2)
-    End Sub
-
-    Private Sub picMenu7_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picMenu7.MouseUp
-        menus.picMenuUpDown(sender, 1)
-        menus.curpos = menus.buttonid(sender)
-        menus.action = classmenu.menuaction.selected
-        MenuActions()
     End Sub
 
     Protected Overrides Sub SetupMenuItems(ByVal init As Boolean)

@@ -119,7 +119,7 @@ Public Class frm_UIMenuTemplate
 #End Region
 
 #Region "Mouse Input"
-    Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Protected Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Dim buttonid As Integer = menus.buttonid(sender)
         noclickevent = False
         If buttonid >= 0 And buttonid <> 99 Then
@@ -134,7 +134,7 @@ Public Class frm_UIMenuTemplate
             updateHomeButton(2)
         End If
     End Sub
-    Private Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim buttonid As Integer = menus.buttonid(sender)
         If buttonid >= 0 And buttonid <> 99 Then
             menus.picMenuUpDown(sender, 1)
@@ -144,7 +144,7 @@ Public Class frm_UIMenuTemplate
             updateHomeButton(1)
         End If
     End Sub
-    Private Sub picMenuItems_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub picMenuItems_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         If noclickevent Then
             Exit Sub
         End If
