@@ -25,7 +25,11 @@ Public Module SQL
         If open Then
             ' Another thread's open database is waited for, but not for ever.
             If Not Monitor.IsEntered(dblock) Then Monitor.TryEnter(dblock, 10000)
-            If SQL_Connection.State = ConnectionState.Open Then Return True
+            If SQL_Connection.State = ConnectionState.Open Then
+                ' The open database serves only a request for the same file.
+                If String.Equals(file, SQL_Database_Filename, StringComparison.OrdinalIgnoreCase) Then Return True
+                SQL_Connection.Close()
+            End If
             Try
                 SQL_Connection = sqlconnect(file)
                 SQL_Database_Filename = file
@@ -46,22 +50,30 @@ Public Module SQL
         End If
     End Function
 
+    Private ReadOnly createlock As New Object
+
     ''' <summary>Opens file, first creating it from its scripts when it does not exist.</summary>
     Friend Function sqlconnect(ByVal file As String) As SqlCeConnection
         Dim conn As New SqlCeConnection("Data Source=" & file)
-        Dim create As Boolean = Not System.IO.File.Exists(conn.DataSource)
-        If create Then Directory.CreateDirectory(Path.GetDirectoryName(conn.DataSource))
-        conn.Open()
-        If create Then
-            Dim scripts As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Databases")
-            If Directory.Exists(scripts) Then
-                Dim names() As String = Directory.GetFiles(scripts, Path.GetFileName(conn.DataSource) & "*.sql")
-                Array.Sort(names, StringComparer.Ordinal)
-                For Each script As String In names
-                    sqlrun(conn, System.IO.File.ReadAllText(script))
-                Next
+        ' One thread at a time, so no other open finds a new database before its tables exist.
+        SyncLock createlock
+            Dim create As Boolean = Not System.IO.File.Exists(conn.DataSource)
+            If create Then
+                Directory.CreateDirectory(Path.GetDirectoryName(conn.DataSource))
+                Call New SqlCeEngine("Data Source=" & file).CreateDatabase()
             End If
-        End If
+            conn.Open()
+            If create Then
+                Dim scripts As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Databases")
+                If Directory.Exists(scripts) Then
+                    Dim names() As String = Directory.GetFiles(scripts, Path.GetFileName(conn.DataSource) & "*.sql")
+                    Array.Sort(names, StringComparer.Ordinal)
+                    For Each script As String In names
+                        sqlrun(conn, System.IO.File.ReadAllText(script))
+                    Next
+                End If
+            End If
+        End SyncLock
         Return conn
     End Function
 

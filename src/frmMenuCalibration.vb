@@ -49,9 +49,8 @@ Public Class frmMenuCalibration
     ''' <summary>
     ''' Span with the span method: operator and batch, the aim value, then a span read. When the
     ''' operator accepts the result, the span constant of the wavelength becomes old x aim / read,
-    ''' the reading is recalculated with it and the display shows it in span mode (the display
-    ''' deselects the span method again, autodeselectspanmethod). Otherwise the previous method is
-    ''' selected again.
+    ''' the reading is recalculated with it and the display shows it in span mode. Either way the
+    ''' previous method is selected again.
     ''' </summary>
     Private Sub span()
         Dim aim As Double = spanaim
@@ -91,8 +90,8 @@ Public Class frmMenuCalibration
         Else
             msgpopup.showdialog(lang.names(694), lang.dialogs(683), lang.keyrefs(16), 7, False, False, False)
         End If
+        methods.selected = methods.previousselected
         If Not accepted Then
-            methods.selected = methods.previousselected
             methods.spanmode = False
             result.clear()
         End If

@@ -252,11 +252,11 @@ Partial Public Class frmMenuDataSaved
             'Determine required ResultID
             If filterdate = "" And filteruser = "" Then
                 filterstring = ""
-            ElseIf filteruser <> "" Then
+            ElseIf filterdate = "" Then
                 ' Single quotes are doubled so a name containing an apostrophe stays one SQL
                 ' string literal. user is bracketed because it is a reserved word in SQL Server.
                 filterstring = "[user]='" & filteruser.Replace("'", "''") & "'"
-            ElseIf filterdate <> "" Then
+            ElseIf filteruser = "" Then
                 filterstring = "date='" & filterdate.Replace("'", "''") & "'"
             Else
                 filterstring = "date='" & filterdate.Replace("'", "''") & "'" & " AND " & "[user]='" & filteruser.Replace("'", "''") & "'"
@@ -511,9 +511,9 @@ Partial Public Class frmMenuDataSaved
                     filter = ""
                     If filterdate = "" And filteruser = "" Then
                         filter = ""
-                    ElseIf filteruser <> "" Then
+                    ElseIf filterdate = "" Then
                         filter = "[user]='" & filteruser.Replace("'", "''") & "'"
-                    ElseIf filterdate <> "" Then
+                    ElseIf filteruser = "" Then
                         filter = "date='" & filterdate.Replace("'", "''") & "'"
                     Else
                         filter = "date='" & filterdate.Replace("'", "''") & "'" & " AND " & "[user]='" & filteruser.Replace("'", "''") & "'"
@@ -603,9 +603,9 @@ Partial Public Class frmMenuDataSaved
                     filter = ""
                     If filterdate = "" And filteruser = "" Then
                         filter = ""
-                    ElseIf filteruser <> "" Then
+                    ElseIf filterdate = "" Then
                         filter = "[user]='" & filteruser.Replace("'", "''") & "'"
-                    ElseIf filterdate <> "" Then
+                    ElseIf filteruser = "" Then
                         filter = "date='" & filterdate.Replace("'", "''") & "'"
                     Else
                         filter = "date='" & filterdate.Replace("'", "''") & "'" & " AND " & "[user]='" & filteruser.Replace("'", "''") & "'"

@@ -85,8 +85,9 @@ Public Class frmMenuDataSavedOptions
             ' Quit and home close with OK as well; callers tell the outcomes apart by the flags
             ' and quittomeasurementdisplay.
             Me.DialogResult = Windows.Forms.DialogResult.OK
-        End If
-        If menus.action <> classmenu.menuaction.quit Then
+            ' Quit closes this screen only; Home (quittomeasurementdisplay) closes every level.
+            If Not menus.quittomeasurementdisplay Then menus.action = classmenu.menuaction.none
+        Else
             menus.action = classmenu.menuaction.none
             menus.restorefrom(backupmenus)
             Call SetupMenuItems()

@@ -90,8 +90,9 @@ Public Class frmMenuDataSyslogOptions
         If globals.menus.action = classmenu.menuaction.quit Or globals.menus.quittomeasurementdisplay Or exporttousb Then
             globals.menus.action = classmenu.menuaction.quit
             DialogResult = Windows.Forms.DialogResult.OK
-        End If
-        If globals.menus.action <> classmenu.menuaction.quit Then
+            ' Quit closes this screen only; Home (quittomeasurementdisplay) closes every level.
+            If Not globals.menus.quittomeasurementdisplay Then globals.menus.action = classmenu.menuaction.none
+        Else
             globals.menus.action = classmenu.menuaction.none
             ' The restore comes before SetupMenuItems, so this screen's items overwrite whatever
             ' the nested dialog left in globals.menus.

@@ -38,10 +38,10 @@ Public Class frmMenuServiceToolsRecord
             Case 4
                 MenuLeftRight(name)
             Case 5
-                Dim days As Double = maintenance.serviceinspection.recommendedfrequency
-                numin.showdialoglimitedrange(name, lang.names(826), days, 128, "", False, False, False, 0, 1095)
+                Dim months As Double = maintenance.serviceinspection.recommendedfrequency
+                numin.showdialoglimitedrange(name, lang.names(826), months, 128, "", False, False, False, 0, 36)
                 If numin.action = classnumin.actionresults.entered Then
-                    maintenance.serviceinspection.recommendedfrequency = CInt(days)
+                    maintenance.serviceinspection.recommendedfrequency = CInt(months)
                     intervalchanged = True
                 End If
             Case 6

@@ -365,6 +365,8 @@ Partial Module globals
         setupmenuicons()
         init7segbitmaps()
         createpeltiericons()
+        ' The data folder that the loader's settings backups list, made on the very first start.
+        Directory.CreateDirectory(dbPath)
         frmBlankScreen.Show()
 
         ' This loop has no exit, so main never returns. Each pass is one power-on: the loader, the

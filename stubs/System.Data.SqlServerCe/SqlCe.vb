@@ -42,7 +42,9 @@ Namespace System.Data.SqlServerCe
             End Get
         End Property
 
+        ''' <summary>As SQL Server Compact, refuses a database file that is not there.</summary>
         Public Sub Open()
+            If Not IO.File.Exists(DataSource) Then Throw New IO.FileNotFoundException("The database file cannot be found.", DataSource)
             If inner IsNot Nothing Then inner.Dispose()
             inner = New SqliteConnection("Data Source=" & DataSource & ";Version=3;Default Timeout=10")
             inner.Open()
@@ -57,6 +59,20 @@ Namespace System.Data.SqlServerCe
 
         Public Sub Dispose() Implements IDisposable.Dispose
             Close()
+        End Sub
+    End Class
+
+    ''' <summary>Makes a new, empty database file.</summary>
+    Public Class SqlCeEngine
+        Private ReadOnly conn As SqlCeConnection
+
+        Public Sub New(ByVal connectionString As String)
+            conn = New SqlCeConnection(connectionString)
+        End Sub
+
+        Public Sub CreateDatabase()
+            If IO.File.Exists(conn.DataSource) Then Throw New IO.IOException("The database file already exists: " & conn.DataSource)
+            SqliteConnection.CreateFile(conn.DataSource)
         End Sub
     End Class
 
