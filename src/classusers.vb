@@ -408,8 +408,9 @@ Public Class classusers
             alphain.allowcase = False
             alphain.maxtextlen = 14
             alphain.text = ""
-            If rememberlastuser > 0 And lastloggedin > 1 And lastloggedin < member.Count Then
-                If Now < timeloggedin.AddMinutes(rememberlastuser) Then alphain.text = member(lastloggedin).name
+            If lastloggedin > 1 And lastloggedin < member.Count Then
+                ' 0 remembers the last user indefinitely.
+                If rememberlastuser = 0 OrElse Now < timeloggedin.AddMinutes(rememberlastuser) Then alphain.text = member(lastloggedin).name
             End If
             alphain.allowrfid = True
             alphain.showdialog()

@@ -48,6 +48,7 @@ Partial Class frmMenuDataSyslog
         Me.listviewEvents.Enabled = False
         Me.listviewEvents.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular)
         Me.listviewEvents.FullRowSelect = True
+        Me.listviewEvents.MultiSelect = False
         Me.listviewEvents.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
         Me.listviewEvents.Location = New System.Drawing.Point(0, 77)
         Me.listviewEvents.Name = "listviewEvents"

@@ -91,9 +91,7 @@ Public Class frmMenuMaintenanceService
                 sendstringtoprinter(sb.ToString, config.record.printer)
                 ' The builder is emptied and reused for the next line.
                 sb.Length = 0
-                ' Substring(3) drops the first three characters of the model, so the model must be
-                ' at least three characters long or this throws.
-                sb.AppendFormat("RFM{0} Serial {1}\r\n", instrument.model.Substring(3), instrument.serialno)
+                sb.AppendFormat("{0} Serial {1}\r\n", instrument.model, instrument.serialno)
                 sendstringtoprinter(sb.ToString, config.record.printer)
                 sb.Length = 0
                 sendstringtoprinter("Last Service/Inspection\r\n", config.record.printer)

@@ -2768,7 +2768,10 @@ Partial Module globals
         l.Quality = quality
         l.PitchAndFamily = LogFontPitchAndFamily.Default
         l.FaceName = family
-        Return New Font(l.FaceName, l.Height, If(l.Weight >= LogFontWeight.SemiBold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Pixel)
+        Dim style As FontStyle = If(l.Weight >= LogFontWeight.SemiBold, FontStyle.Bold, FontStyle.Regular)
+        ' A Font's size is its em height: the cell height less the family's internal leading.
+        Dim ff As FontFamily = New Font(l.FaceName, l.Height, style, GraphicsUnit.Pixel).FontFamily
+        Return New Font(ff, CSng(l.Height * ff.GetEmHeight(style) / (ff.GetCellAscent(style) + ff.GetCellDescent(style))), style, GraphicsUnit.Pixel)
 
     End Function
 
