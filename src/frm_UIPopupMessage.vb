@@ -119,8 +119,9 @@ Public Class frm_UIPopupMessage
             ' The 448 pixels between margins 16 and 464 are split into equal buttons with 6-pixel
             ' gaps. With three options that is (448-12)/3 = 145.33, rounded to 145.
             x = CInt((448 - (noofoptions - 1) * 6) / noofoptions)
-            ' The buttons sit 64 pixels below the measured bottom of the message text.
-            y = wrappedtextheight(msgpopup.message, 356, ftmenuvalue) + picIcon.Top + 8
+            ' The buttons sit 64 pixels below the measured bottom of the message text, measured in
+            ' the font that Paint draws it in.
+            y = wrappedtextheight(msgpopup.message, 356, ftmenubutton) + picIcon.Top + 8
             picOption0.Width = x
             picOption0.Top = y + 64
             picOption0.Left = 16
@@ -207,7 +208,7 @@ Public Class frm_UIPopupMessage
         Dim tmprectf As RectangleF
 
         Dim tmpbitmap As New Bitmap(371, 200)
-        tmprectf = New RectangleF(picIcon.Left + picIcon.Width + 22, picIcon.Top + 8, 356, 200)
+        tmprectf = New RectangleF(picIcon.Left + picIcon.Width + 22, picIcon.Top + 8, 356, 400)
 
 
         e.Graphics.Clear(mainbackcolour)
