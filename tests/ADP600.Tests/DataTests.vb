@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Threading
 
 ''' <summary>
 ''' Settings, saved results, the system log and the USB memory backup, through the program's own
@@ -89,4 +90,98 @@ Public Class DataTests
             If Directory.Exists(disk) Then Directory.Delete(disk, True)
         End Try
     End Sub
+    ''' <summary>The saved results list under each filter: none, date, user, date and user.</summary>
+    <Fact>
+    Public Sub SavedResultsListGivesEachFilterCaseItsOwnRows()
+        measure(2.5)
+        result.clearall()
+        For Each row() As String In {New String() {"alice", "01/02/25"}, New String() {"bob", "01/02/25"}, New String() {"alice", "03/04/25"}}
+            result.user = row(0)
+            result.average.vdate = row(1)
+            result.savetodatabase()
+        Next
+        Dim list As New frmMenuDataSaved
+        list.Show()
+        Try
+            Dim shown = Function(filterdate As String, filteruser As String) As String
+                            For Each field As String In {"filterdate", "filteruser"}
+                                GetType(frmMenuDataSaved).GetField(field, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(list, If(field = "filterdate", filterdate, filteruser))
+                            Next
+                            list.populateresultlist()
+                            Return String.Join(" ", list.listviewResults.Items.Cast(Of ListViewItem).Select(Function(r) r.SubItems(3).Text & "@" & r.SubItems(0).Text))
+                        End Function
+            Assert.Equal("alice@03/04/25 bob@01/02/25 alice@01/02/25", shown("", ""))
+            Assert.Equal("bob@01/02/25 alice@01/02/25", shown("01/02/25", ""))
+            Assert.Equal("alice@03/04/25 alice@01/02/25", shown("", "alice"))
+            Assert.Equal("alice@01/02/25", shown("01/02/25", "alice"))
+        Finally
+            list.Close()
+        End Try
+    End Sub
+
+    ''' <summary>Clear results right after the system log was read with its database kept open.</summary>
+    <Fact>
+    Public Sub ResultsClearedWhileAnotherDatabaseIsOpen()
+        measure(4.5)
+        result.savetodatabase()
+        Assert.True(syslog.load(0, True))
+        result.clearall()
+        Assert.Equal(0L, result.noofsavedresults())
+    End Sub
+
+    ''' <summary>Threads opening a database that is not there yet all find it with its tables.</summary>
+    <Fact>
+    Public Sub NewDatabaseIsNeverSeenWithoutItsTables()
+        StartProgram()
+        Dim file As String = dbPath & "results.sdf"
+        For round As Integer = 1 To 5
+            SQL.DB_Open(False, "", "")
+            IO.File.Delete(file.Replace("\", "/"))
+            Dim gate As New ManualResetEvent(False), counts(15) As Long
+            Dim threads As Thread() = Enumerable.Range(0, 16).Select(Function(n) New Thread(Sub()
+                                                                                                   gate.WaitOne()
+                                                                                                   counts(n) = sqlcommon.Count(SQL.sqlconnect(file), Nothing, file, "", "results", "i", "")
+                                                                                               End Sub)).ToArray
+            For Each t As Thread In threads : t.Start() : Next
+            gate.Set()
+            For Each t As Thread In threads : t.Join() : Next
+            Assert.All(counts, Sub(c) Assert.Equal(0L, c))
+        Next
+    End Sub
+
+    ''' <summary>Down to the last system log event and back up: one row selected, the right one.</summary>
+    <Fact>
+    Public Sub SystemLogListScrollsWithOneSelectedRow()
+        StartProgram()
+        config.record.syslogfilter = 255
+        config.record.syslogorder = classconfig.classrecord.sortorder.oldestfirst
+        For n As Integer = 1 To 30
+            syslog.add(classsyslog.types.config, "scroll " & n.ToString)
+        Next
+        Dim last As Integer = CInt(syslog.count()) - 1
+        Dim list As New keyedsyslog
+        list.Show()
+        Try
+            For n As Integer = 1 To last
+                list.press(Keys.Down)
+            Next
+            Assert.Equal(1, list.listviewEvents.SelectedItems.Count)
+            Assert.Equal("scroll 30", list.listviewEvents.SelectedItems(0).SubItems(4).Text)
+            For n As Integer = 1 To last
+                list.press(Keys.Up)
+            Next
+            Assert.Equal(1, list.listviewEvents.SelectedItems.Count)
+            Assert.True(syslog.load(0))
+            Assert.Equal(syslog.text, list.listviewEvents.SelectedItems(0).SubItems(4).Text)
+        Finally
+            list.Close()
+        End Try
+    End Sub
+
+    Private Class keyedsyslog
+        Inherits frmMenuDataSyslog
+        Public Sub press(ByVal key As Keys)
+            OnKeyUp(New KeyEventArgs(key))
+        End Sub
+    End Class
 End Class
