@@ -363,14 +363,7 @@ Public Class frmMeasurementDisplay
                     setupheadercolours(COLOUR_HEADER_PURPLE)
                     If collecttraceabilitydetails(5) Then
                         If msgpopup.showdialogicons(lang.names(6), lang.dialogsnext(274, 2), lang.keyrefs(16), 2, , , , 25) = 1 Then
-                            timerUpdateMeasureDisplay.Enabled = True
-                            result.saved = 0
-                            drawMeasurement()
-
-                            methods.zeromode = True
-                            updateModeMethodButton(1, 0)
-                            setupModeMethodObjects()
-                            galravelfullread.Start(classThreadFullRead.readtypes.zero, True)
+                            startzero(True)
                         End If
                     Else
                         result.clear()
@@ -400,6 +393,18 @@ Public Class frmMeasurementDisplay
             buttonheldTriggered = False
         End If
 
+    End Sub
+
+    ''' <summary>Starts a zero read in zero mode (the Zero button, and the remote command C+Z).</summary>
+    Private Sub startzero(ByVal updatesource As Boolean)
+        timerUpdateMeasureDisplay.Enabled = True
+        result.saved = 0
+        drawMeasurement()
+
+        methods.zeromode = True
+        updateModeMethodButton(1, 0)
+        setupModeMethodObjects()
+        galravelfullread.Start(classThreadFullRead.readtypes.zero, updatesource)
     End Sub
 
     Private Sub picButRCP_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picButRCP.MouseDown
@@ -597,15 +602,7 @@ Public Class frmMeasurementDisplay
 
 
             setupheadercolours(COLOUR_HEADER_SUCCESS)
-            If temp.different(methods.items(methods.selected), False) Then
-                result.saved = 0
-                syslog.add(classsyslog.types.settings, "Mode configuration changed. (" & methods.selectedmethod.summary & ")")
-
-                If methods.zeromode Then
-                    methods.zeromode = False
-                    setupModeMethodObjects()
-                End If
-            End If
+            modeconfigchanged(temp)
 
             formReturning()
 
@@ -616,6 +613,23 @@ Public Class frmMeasurementDisplay
         updateModeMethodButton(1, 0)
         lastkeypressdate = Now
 
+    End Sub
+
+    ''' <summary>
+    ''' After the selected method's reading settings were edited (the panel's rows, the remote
+    ''' commands S and T): when they differ from temp, the settings before, the change is logged
+    ''' and zero mode left.
+    ''' </summary>
+    Private Sub modeconfigchanged(ByVal temp As classmethods.classmethod)
+        If temp.different(methods.items(methods.selected), False) Then
+            result.saved = 0
+            syslog.add(classsyslog.types.settings, "Mode configuration changed. (" & methods.selectedmethod.summary & ")")
+
+            If methods.zeromode Then
+                methods.zeromode = False
+                setupModeMethodObjects()
+            End If
+        End If
     End Sub
 
     Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
@@ -2426,7 +2440,6 @@ Public Class frmMeasurementDisplay
 
         Dim stopw As Stopwatch = New Stopwatch()
 
-        Dim readingstr As String = ""
         Dim stringstr As String = ""
         Dim instring As Boolean
 
@@ -2465,28 +2478,7 @@ Public Class frmMeasurementDisplay
                     clearbuffer = True
 
                 Case 13
-                    If optics.autozero = 0 Then
-                        If (galravelfullread.stage = classThreadFullRead.stages.idle Or galravelfullread.stage >= classThreadFullRead.stages.finished) And Not ftdi_pol_handle = 0 Then
-
-                            result.clear()
-                            galravelfullread.Start(classThreadFullRead.readtypes.measurement, False)
-
-                            drawMeasurement()
-                            Do While Not galravelfullread.stage >= classThreadFullRead.stages.finished
-                            Loop
-
-
-                            variabledisplay(result.average.reading, result.average.numformat, readingstr)
-
-                            out = readingstr & " Ok " & scales.returnid(result.method.scale).Replace("°", "'") & " " & tcs.returnid(result.method.tc) & " -.-od " & result.average.temp(0).ToString(result.method.resoltempstring) & "'C"
-                        Else
-                            out = "reading in progress"
-                        End If
-                    Else
-                        out = "not ready"
-                    End If
-
-
+                    remoteread(classThreadFullRead.readtypes.measurement, out)
                     serialinterface_writeline(port, out)
                 Case 15
 
@@ -2555,11 +2547,41 @@ Public Class frmMeasurementDisplay
 
 
                 Case 82, 114
-                    serialinterface_writeline(port, result.average.reading.ToString("0.00") & ",Ok," & scales.returnid(result.method.scale) & "," & tcs.returnid(result.method.tc) & ",0.0," & result.average.temp(0).ToString(result.method.resoltempstring))
+                    serialinterface_writeline(port, remotecsv())
 
                 Case 67, 99
+                    readng = serialinterface_readbyte(port)
+                    If Chr(readng) = "Z" Or Chr(readng) = "z" Then
+                        remoteread(classThreadFullRead.readtypes.zero, out)
+                        serialinterface_writeline(port, out)
+                    ElseIf Chr(readng) = "S" Or Chr(readng) = "s" Then
+                        Dim aim As Double
+                        serialinterface_writeline(port, "Enter aim value.")
+                        serialinterface_inputdouble(port, aim)
+                        If aim = 0 Then Exit Select
+                        methods.previousselected = methods.selected
+                        methods.selected = METHOD_SPAN
+                        If remoteread(classThreadFullRead.readtypes.span, out) Then
+                            methods.spanmode = galravel.errors = "" AndAlso result.saved = classresult.actions.valid AndAlso result.average.reading <> 0 AndAlso frmMenuCalibration.acceptspan(aim, False)
+                            If methods.spanmode Then out = remotereply() Else result.clear()
+                        End If
+                        methods.selected = methods.previousselected
+                        serialinterface_writeline(port, out)
+                    End If
 
                 Case 68, 100
+                    serialinterface_writeline(port, "Enter interval in seconds.")
+                    serialinterface_inputinteger(port, readng)
+                    If readng <= 0 Then Exit Select
+                    Do
+                        stopw.Reset()
+                        stopw.Start()
+                        If remoteread(classThreadFullRead.readtypes.measurement, out) Then out = remotecsv()
+                        serialinterface_writeline(port, out)
+                        Do Until serialinterface_dataavailable(port) Or stopw.ElapsedMilliseconds >= readng * 1000
+                        Loop
+                    Loop Until serialinterface_dataavailable(port)
+                    serialinterface_readbyte(port)
 
                 Case 72, 104
                     serialinterface_writeline(port, (instrument.model) & " Serial Command Help")
@@ -2587,11 +2609,22 @@ Public Class frmMeasurementDisplay
                 Case 75, 107
 
                 Case 83, 115
+                    readng = serialinterface_readbyte(port) - 49
+                    If readng >= 0 And readng <= 1 Then remotescaletc(scales.items(readng).name, methods.items(methods.selected).tc)
 
                 Case 84, 116
+                    readng = serialinterface_readbyte(port) - 49
+                    If readng >= 0 And readng <= 2 Then remotescaletc(methods.items(methods.selected).scale, tcs.items(readng).name)
 
                 Case 21
-
+                    For Each g As classconfig.classgroup In New classconfig.classgroup() {config.record, config.general, config.datetime, config.glp, config.calib, config.temp, config.read, config.service}
+                        g.save()
+                    Next
+                    For Each m As classmethods.classmethod In methods.items
+                        m.save()
+                    Next
+                    methods.savesettingstodatabase()
+                    serialinterface_writeline(port, "Settings saved.")
 
             End Select
 
@@ -2614,6 +2647,61 @@ Public Class frmMeasurementDisplay
         ondisplay = ondisplayopts.blank
         Me.Refresh()
 
+    End Sub
+
+    ''' <summary>
+    ''' A read for the remote commands (CR, C+Z, C+S, D): when the instrument is ready and not
+    ''' reading, starts a read of type rt (a zero as the Zero button starts it), waits for it and
+    ''' puts the reply in out; otherwise out is "not ready" or "reading in progress" and it is False.
+    ''' </summary>
+    Private Function remoteread(ByVal rt As classThreadFullRead.readtypes, ByRef out As String) As Boolean
+        If optics.autozero = 0 Then
+            If (galravelfullread.stage = classThreadFullRead.stages.idle Or galravelfullread.stage >= classThreadFullRead.stages.finished) And Not ftdi_pol_handle = 0 Then
+
+                If rt = classThreadFullRead.readtypes.zero Then
+                    startzero(False)
+                Else
+                    result.clear()
+                    galravelfullread.Start(rt, False)
+                End If
+
+                drawMeasurement()
+                Do While Not galravelfullread.stage >= classThreadFullRead.stages.finished
+                Loop
+
+                out = remotereply()
+                Return True
+            Else
+                out = "reading in progress"
+            End If
+        Else
+            out = "not ready"
+        End If
+        Return False
+    End Function
+
+    ''' <summary>The result as CR replies it: READING STABILITY SCALEID TCID ODod TEMP'C.</summary>
+    Private Function remotereply() As String
+        Dim readingstr As String = ""
+        variabledisplay(result.average.reading, result.average.numformat, readingstr)
+        Return readingstr & " Ok " & scales.returnid(result.method.scale).Replace("°", "'") & " " & tcs.returnid(result.method.tc) & " -.-od " & result.average.temp(0).ToString(result.method.resoltempstring) & "'C"
+    End Function
+
+    ''' <summary>The result as R and D send it: READING,STABILITY,SCALEID,TCID,OD,TEMP.</summary>
+    Private Function remotecsv() As String
+        Return result.average.reading.ToString("0.00") & ",Ok," & scales.returnid(result.method.scale) & "," & tcs.returnid(result.method.tc) & ",0.0," & result.average.temp(0).ToString(result.method.resoltempstring)
+    End Function
+
+    ''' <summary>S and T: the selected method's scale and TC set as the reading-settings panel's rows set them.</summary>
+    Private Sub remotescaletc(ByVal scale As String, ByVal tc As String)
+        Dim temp As New classmethods.classmethod()
+        methods.items(methods.selected).copycontents(temp)
+        methods.items(methods.selected).scale = scale
+        methods.items(methods.selected).tc = tc
+        methods.items(methods.selected).save(False)
+        modeconfigchanged(temp)
+        updateModeMethodButton(1, 0)
+        drawMeasurement()
     End Sub
 
     Private Sub frmMeasurementDisplay_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint

@@ -75,15 +75,7 @@ Public Class frmMenuCalibration
 
         Dim accepted As Boolean = False
         If Not wait.cancelled AndAlso galravel.errors = "" AndAlso result.saved = classresult.actions.valid AndAlso result.average.reading <> 0 Then
-            Dim calib As classcalib.classcalibwavelen = optics.newcalib.returncalibwavelen(spanmethod.wavelength)
-            Dim oldconst As Double = calib.current_span_const
-            Dim newconst As Double = newspanconst(oldconst, aim, result.average.reading)
-            Dim measured As String = formatreading(result.average.reading, result.average.numformat)
-            Dim aimtext As String = formatreading(aim, result.average.numformat) & " " & scales.returnid(result.method.scale)
-            If msgpopup.showdialog(lang.names(694), String.Format(lang.dialogs(682), measured, aimtext, newconst.ToString("0.000000")), lang.keyrefsmuli(18, 19), 2, False, False, False) = 1 Then
-                optics.newcalib.newspan(spanmethod.wavelength, newconst, aimtext, result.user, result.batch)
-                syslog.add(classsyslog.types.calibration, "Span calibration. (" & spanmethod.wavelength.ToString & " nm, aim " & aimtext & ", read " & measured & ", constant " & oldconst.ToString("0.000000") & " to " & newconst.ToString("0.000000") & ")")
-                result.recalc(classresult.readtypes.span)
+            If acceptspan(aim, True) Then
                 accepted = True
                 menus.quittomeasurementdisplay = True
             End If
@@ -96,6 +88,26 @@ Public Class frmMenuCalibration
             result.clear()
         End If
     End Sub
+
+    ''' <summary>
+    ''' Accepts the span read in result (also for the remote command C+S): the span constant of the
+    ''' span method's wavelength becomes old x aim / read, with its calibration record and log
+    ''' entry, and the reading is recalculated with it. With confirm the operator is asked first;
+    ''' False when the operator declines.
+    ''' </summary>
+    Public Shared Function acceptspan(ByVal aim As Double, ByVal confirm As Boolean) As Boolean
+        Dim spanmethod As classmethods.classmethod = methods.items(METHOD_SPAN)
+        Dim calib As classcalib.classcalibwavelen = optics.newcalib.returncalibwavelen(spanmethod.wavelength)
+        Dim oldconst As Double = calib.current_span_const
+        Dim newconst As Double = newspanconst(oldconst, aim, result.average.reading)
+        Dim measured As String = formatreading(result.average.reading, result.average.numformat)
+        Dim aimtext As String = formatreading(aim, result.average.numformat) & " " & scales.returnid(result.method.scale)
+        If confirm AndAlso msgpopup.showdialog(lang.names(694), String.Format(lang.dialogs(682), measured, aimtext, newconst.ToString("0.000000")), lang.keyrefsmuli(18, 19), 2, False, False, False) <> 1 Then Return False
+        optics.newcalib.newspan(spanmethod.wavelength, newconst, aimtext, result.user, result.batch)
+        syslog.add(classsyslog.types.calibration, "Span calibration. (" & spanmethod.wavelength.ToString & " nm, aim " & aimtext & ", read " & measured & ", constant " & oldconst.ToString("0.000000") & " to " & newconst.ToString("0.000000") & ")")
+        result.recalc(classresult.readtypes.span)
+        Return True
+    End Function
 
     ''' <summary>
     ''' Shown while the span read runs: its stage or progress and a Cancel button. It closes

@@ -96,4 +96,61 @@ Public Class ServiceTests
             frmMeasDisp.Close()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub RemoteCommandsSetScaleAndTcZeroSpanDriftAndSave()
+        switchedon()
+        Dim m As classmethods.classmethod = methods.items(methods.selected), keep As New classmethods.classmethod
+        methods.copycontents(m, keep)
+        Dim calib As optics.classcalib.classcalibwavelen = optics.newcalib.returncalibwavelen(methods.items(METHOD_SPAN).wavelength)
+        Dim keepzero As Double = calib.current_zero_const, keepspan As Double = calib.current_span_const
+        frmMeasDisp = New frmMeasurementDisplay
+        frmMeasDisp.Show()
+        Assert.True(TCPServerStart())
+        Try
+            Using client As New TcpClient("127.0.0.1", 23), s As NetworkStream = client.GetStream()
+                Dim send = Sub(command As String)
+                               s.Write(Encoding.ASCII.GetBytes(command), 0, command.Length)
+                               Threading.Thread.Sleep(200)
+                               tcpservertimercheckconnection_Tick()
+                               If TCPDataAvailable() Then frmMeasDisp.serialinterface("TCP")
+                           End Sub
+                Dim answer = Function(command As String) As String
+                                 send(command)
+                                 Dim buf(4095) As Byte
+                                 Return Encoding.ASCII.GetString(buf, 0, s.Read(buf, 0, buf.Length))
+                             End Function
+                Dim reading = Function(reply As String) Double.Parse(RegularExpressions.Regex.Match(reply, "(-?) *([\d.]+) Ok ").Result("$1$2"))
+                ' S and T change the selected method as the reading-settings panel does; S9 and T0 change nothing.
+                send("S2") : send("T3") : send("S9") : send("T0")
+                Assert.Equal(scales.items(1).name, m.scale)
+                Assert.Equal(tcs.items(2).name, m.tc)
+                Assert.StartsWith("Mode configuration changed.", syslog.text)
+                send("S1") : send("T1")
+                ' C+Z zeros on the blank and replies as CR does.
+                setsample("angle=0;temperature=20.0;offset=0.03")
+                Assert.Equal(0.0, reading(answer("CZ")), 3)
+                Assert.Equal(-0.03, calib.current_zero_const, 4)
+                ' C+S: span constant old x aim / read; an aim of 0 gets no reading.
+                setsample("angle=10;temperature=20.0;offset=0.03")
+                Dim read As Double = reading(answer(vbCr))
+                Assert.DoesNotContain(" Ok ", answer("CS0" & vbCrLf))
+                Assert.Equal(20.0, reading(answer("CS20" & vbCrLf)), 2)
+                Assert.Equal(keepspan * 20 / read, calib.current_span_const, 3)
+                Assert.StartsWith("Span calibration.", syslog.text)
+                ' D: a CSV reading every interval until a byte comes; an interval of 0 gets none.
+                Assert.Matches("\r\n\d+\.\d\d,Ok,", answer("D1" & vbCrLf & "x"))
+                Assert.DoesNotContain(",Ok,", answer("D0" & vbCrLf))
+                Assert.Contains("Settings saved.", answer(Chr(21)))
+            End Using
+        Finally
+            TCPServerStop()
+            ' The one remote client the server serves is dropped, so that another can connect.
+            If mytcpclient IsNot Nothing Then mytcpclient.Close() : mytcpclient = Nothing : mytcpstream = Nothing
+            frmMeasDisp.Close()
+            methods.copycontents(keep, m) : m.save()
+            calib.current_zero_const = keepzero : calib.current_span_const = keepspan
+            methods.spanmode = False : methods.zeromode = False
+        End Try
+    End Sub
 End Class
