@@ -270,10 +270,15 @@ Public Class classconfig
     Public read As New classread
     Public service As New classservice
 
+    ''' <summary>The groups kept in CONFIG.SDF.</summary>
+    Private Function groups() As classgroup()
+        Return New classgroup() {record, general, datetime, glp, calib, temp, read, service}
+    End Function
+
     ''' <summary>Reads every group from CONFIG.SDF.</summary>
     Public Function loadfromdatabase() As Boolean
         If Not SQL.DB_Open(True, CONFIGFILE, "") Then Return False
-        For Each g As classgroup In New classgroup() {record, general, datetime, glp, calib, temp, read, service}
+        For Each g As classgroup In groups()
             g.load()
         Next
         ' The loader reads the English texts first; a language chosen in General replaces them.
@@ -281,6 +286,13 @@ Public Class classconfig
         If general.language.ToLower <> lang.loaded Then lang.loadlanguage(general.language)
         Return SQL.DB_Open(False, "", "")
     End Function
+
+    ''' <summary>Writes every group to CONFIG.SDF.</summary>
+    Public Sub savetodatabase()
+        For Each g As classgroup In groups()
+            g.save()
+        Next
+    End Sub
 
     ''' <summary>
     ''' Reads one value from the config table of the database open now; a missing row is added

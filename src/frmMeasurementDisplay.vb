@@ -2617,9 +2617,7 @@ Public Class frmMeasurementDisplay
                     If readng >= 0 And readng <= 2 Then remotescaletc(methods.items(methods.selected).scale, tcs.items(readng).name)
 
                 Case 21
-                    For Each g As classconfig.classgroup In New classconfig.classgroup() {config.record, config.general, config.datetime, config.glp, config.calib, config.temp, config.read, config.service}
-                        g.save()
-                    Next
+                    config.savetodatabase()
                     For Each m As classmethods.classmethod In methods.items
                         m.save()
                     Next

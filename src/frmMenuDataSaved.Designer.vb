@@ -49,6 +49,7 @@ Partial Class frmMenuDataSaved
         Me.listviewResults.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular)
         Me.listviewResults.FullRowSelect = True
         Me.listviewResults.MultiSelect = False
+        AddHandler Me.listviewResults.ItemSelectionChanged, AddressOf showselectedrow
         Me.listviewResults.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
         Me.listviewResults.Location = New System.Drawing.Point(0, 77)
         Me.listviewResults.Name = "listviewResults"

@@ -844,11 +844,4 @@ Partial Public Class frmMenuDataSaved
         drawiconbutton(picView, buttonstate, "", MENUICONS_INFO, True, buttoncolouropt)
     End Sub
 
-    ''' <summary>Keeps the selected row in view and in the highlight colours, as the list itself is disabled.</summary>
-    Private Sub listviewResults_ItemSelectionChanged(ByVal sender As Object, ByVal e As ListViewItemSelectionChangedEventArgs) Handles listviewResults.ItemSelectionChanged
-        e.Item.BackColor = If(e.IsSelected, SystemColors.Highlight, listviewResults.BackColor)
-        e.Item.ForeColor = If(e.IsSelected, SystemColors.HighlightText, listviewResults.ForeColor)
-        If e.IsSelected Then e.Item.EnsureVisible()
-    End Sub
-
 End Class

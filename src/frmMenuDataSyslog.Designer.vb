@@ -49,6 +49,7 @@ Partial Class frmMenuDataSyslog
         Me.listviewEvents.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular)
         Me.listviewEvents.FullRowSelect = True
         Me.listviewEvents.MultiSelect = False
+        AddHandler Me.listviewEvents.ItemSelectionChanged, AddressOf showselectedrow
         Me.listviewEvents.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
         Me.listviewEvents.Location = New System.Drawing.Point(0, 77)
         Me.listviewEvents.Name = "listviewEvents"

@@ -662,11 +662,4 @@ Public Class frmMenuDataSyslog
         drawiconbutton(picView, buttonstate, "", MENUICONS_INFO, True, buttoncolouropt)
     End Sub
 
-    ''' <summary>Keeps the selected row in view and in the highlight colours, as the list itself is disabled.</summary>
-    Private Sub listviewEvents_ItemSelectionChanged(ByVal sender As Object, ByVal e As ListViewItemSelectionChangedEventArgs) Handles listviewEvents.ItemSelectionChanged
-        e.Item.BackColor = If(e.IsSelected, SystemColors.Highlight, listviewEvents.BackColor)
-        e.Item.ForeColor = If(e.IsSelected, SystemColors.HighlightText, listviewEvents.ForeColor)
-        If e.IsSelected Then e.Item.EnsureVisible()
-    End Sub
-
 End Class

@@ -2269,6 +2269,16 @@ Partial Module globals
     ''' are joined with spaces so that DrawString breaks at those points inside r. NoClip lets lines
     ''' run below r.
     ''' </summary>
+    ''' <summary>
+    ''' Keeps the selected row of a disabled list (saved results, system log) in view and in the
+    ''' highlight colours.
+    ''' </summary>
+    Public Sub showselectedrow(ByVal sender As Object, ByVal e As ListViewItemSelectionChangedEventArgs)
+        e.Item.BackColor = If(e.IsSelected, SystemColors.Highlight, e.Item.ListView.BackColor)
+        e.Item.ForeColor = If(e.IsSelected, SystemColors.HighlightText, e.Item.ListView.ForeColor)
+        If e.IsSelected Then e.Item.EnsureVisible()
+    End Sub
+
     Public Sub DrawStringLeftAlign(ByRef g As Graphics, ByVal s As String, ByRef f As Font, ByRef b As SolidBrush, ByRef r As RectangleF)
 
         Dim chc As Integer
@@ -2769,7 +2779,8 @@ Partial Module globals
         l.PitchAndFamily = LogFontPitchAndFamily.Default
         l.FaceName = family
         Dim style As FontStyle = If(l.Weight >= LogFontWeight.SemiBold, FontStyle.Bold, FontStyle.Regular)
-        ' A Font's size is its em height: the cell height less the family's internal leading.
+        ' A Font's size is its em height: the cell height less the family's internal leading. The
+        ' family comes from a Font, which falls back to another family where the face is missing.
         Dim ff As FontFamily = New Font(l.FaceName, l.Height, style, GraphicsUnit.Pixel).FontFamily
         Return New Font(ff, CSng(l.Height * ff.GetEmHeight(style) / (ff.GetCellAscent(style) + ff.GetCellDescent(style))), style, GraphicsUnit.Pixel)
 
