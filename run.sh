@@ -9,6 +9,8 @@ exe=src/bin/Debug/net48/ADP600.exe
 [ -f "$exe" ] || dotnet build src/ADP600.vbproj
 mkdir -p ~/.mono/registry && cp -rn src/Registry/. ~/.mono/registry/
 export MONO_IOMAP=all MONO_REGISTRY_PATH=~/.mono/registry LANG=en_GB.UTF-8
+# The screens are laid out for Tahoma: fonts.conf draws it in Liberation Sans, of close metrics.
+export FONTCONFIG_FILE="$PWD/fonts.conf"
 # This machine's settings (see README): the instrument's own address and the CSV broadcast stay on loopback.
 export ADP600_IPADDRESS=${ADP600_IPADDRESS:-127.0.0.1} ADP600_CSVADDRESS=${ADP600_CSVADDRESS:-127.0.0.1}
 if [ "$1" = "--headless" ]; then

@@ -6,6 +6,8 @@ dotnet build tests/ADP600.Tests/ADP600.Tests.vbproj
 for p in stubs/RFMRefractometer stubs/NetworkPrinter; do dotnet build $p; done
 mkdir -p ~/.mono/registry && cp -rn src/Registry/. ~/.mono/registry/
 export MONO_IOMAP=all MONO_REGISTRY_PATH=~/.mono/registry LANG=en_GB.UTF-8
+# The screens are laid out for Tahoma: fonts.conf draws it in Liberation Sans, of close metrics.
+export FONTCONFIG_FILE="$PWD/fonts.conf"
 # This machine's settings (see README): the instrument's own address and the CSV broadcast stay on loopback.
 export ADP600_IPADDRESS=${ADP600_IPADDRESS:-127.0.0.1} ADP600_CSVADDRESS=${ADP600_CSVADDRESS:-127.0.0.1}
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe

@@ -53,7 +53,7 @@ Public Class classusers
     Public keeploggedin As Integer = 300
     ''' <summary>Days a PIN stays valid; 0 for ever.</summary>
     Public maxage As Integer = 0
-    ''' <summary>Minutes the last user's name is offered at the next login; 0 never.</summary>
+    ''' <summary>Minutes the last user's name is offered at the next login; 0 offers it at every login (indefinitely).</summary>
     Public rememberlastuser As Integer = 0
     Public pinresetonly As Byte = 0
     Public prohibitrecycling As Byte = 0

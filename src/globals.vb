@@ -2265,11 +2265,6 @@ Partial Module globals
     End Function
 
     ''' <summary>
-    ''' Splits s at the last space that fits in r.Width, or mid-word when no space fits. The pieces
-    ''' are joined with spaces so that DrawString breaks at those points inside r. NoClip lets lines
-    ''' run below r.
-    ''' </summary>
-    ''' <summary>
     ''' Keeps the selected row of a disabled list (saved results, system log) in view and in the
     ''' highlight colours.
     ''' </summary>
@@ -2279,6 +2274,11 @@ Partial Module globals
         If e.IsSelected Then e.Item.EnsureVisible()
     End Sub
 
+    ''' <summary>
+    ''' Splits s at the last space that fits in r.Width, or mid-word when no space fits. The pieces
+    ''' are joined with spaces so that DrawString breaks at those points inside r. NoClip lets lines
+    ''' run below r.
+    ''' </summary>
     Public Sub DrawStringLeftAlign(ByRef g As Graphics, ByVal s As String, ByRef f As Font, ByRef b As SolidBrush, ByRef r As RectangleF)
 
         Dim chc As Integer
