@@ -109,6 +109,8 @@ Public Class classmethods
                     b = New Bitmap(a)
                     If b.Width = 50 And b.Height = 50 Then
                         Me.idbitmap = b
+                    Else
+                        b.Dispose()
                     End If
                     ' The result is True when a .png file exists, even if its size was rejected;
                     ' the .jpg branches leave the result unchanged.
@@ -119,6 +121,8 @@ Public Class classmethods
                     b = New Bitmap(a)
                     If b.Width = 50 And b.Height = 50 Then
                         Me.idbitmap = b
+                    Else
+                        b.Dispose()
                     End If
                 End If
                 a = "\SDMemory\ADP600\User\Pictures\method-" & name & ".png"
@@ -126,6 +130,8 @@ Public Class classmethods
                     b = New Bitmap(a)
                     If b.Width = 50 And b.Height = 50 Then
                         Me.idbitmap = b
+                    Else
+                        b.Dispose()
                     End If
                     loadpicture = True
                 End If
@@ -134,6 +140,8 @@ Public Class classmethods
                     b = New Bitmap(a)
                     If b.Width = 50 And b.Height = 50 Then
                         Me.idbitmap = b
+                    Else
+                        b.Dispose()
                     End If
                 End If
 

@@ -236,6 +236,7 @@ Public Class classpdfoutput
             outputfooter()
             outputfinished()
         End If
+        createsingle = created
     End Function
 
     ''' <summary>
@@ -1083,7 +1084,7 @@ Public Class classpdfoutput
             outputfinished()
         End If
 
-
+        outputcalibreport = result
     End Function
 
     ''' <summary>

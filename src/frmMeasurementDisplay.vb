@@ -2206,6 +2206,7 @@ Public Class frmMeasurementDisplay
             udpClient.Connect(IPaddy, 11000)
             sndedtext = System.Text.ASCIIEncoding.ASCII.GetBytes(resultstr)
             udpClient.Send(sndedtext, sndedtext.Length)
+            udpClient.Close()
         ElseIf config.record.csv = 3 Then
             Dim usbdiskname As String = ""
             While Not usbdisk.singleusbdiskname(usbdiskname) And contdialog

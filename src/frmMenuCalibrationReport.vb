@@ -65,6 +65,7 @@ Public Class frmMenuCalibrationReport
         timerUpdateHeader.Interval = 1000
         timerUpdateHeader.Enabled = True
 
+        g.Dispose()
     End Sub
     Private Sub timerUpdateHeader_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
         'update header time
@@ -84,7 +85,10 @@ Public Class frmMenuCalibrationReport
 
         drawiconbutton(bmpicon, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
+        grphsurface.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bmpicon
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As Windows.Forms.PictureBox)
         Dim bmpicon As Bitmap
@@ -95,7 +99,10 @@ Public Class frmMenuCalibrationReport
 
         drawiconbutton(bmpicon, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
+        grphsurface.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bmpicon
+        If oldimage IsNot Nothing Then oldimage.Dispose()
 
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
@@ -328,6 +335,8 @@ Public Class frmMenuCalibrationReport
             End If
         Next
 
+        f.Dispose()
+        f2.Dispose()
     End Sub
 
 End Class

@@ -451,6 +451,7 @@ Partial Public Class frmMenuDataSaved
         Else
             timerCloseDatabase.Enabled = False
             moveup()
+            timerCloseDatabase.Enabled = True
         End If
         updateUp(1)
     End Sub
@@ -467,6 +468,7 @@ Partial Public Class frmMenuDataSaved
         Else
             timerCloseDatabase.Enabled = False
             movedown()
+            timerCloseDatabase.Enabled = True
         End If
         updateDown(1)
     End Sub

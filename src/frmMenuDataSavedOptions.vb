@@ -215,14 +215,20 @@ Public Class frmMenuDataSavedOptions
         Dim bmpBuffer As New Bitmap(picQuit.Width, picQuit.Height)
         Dim g As Graphics = Graphics.FromImage(bmpBuffer)
         Call drawiconbutton(bmpBuffer, buttonstate, lang.keyrefs(1), &H17, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bmpBuffer
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmpBuffer As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(bmpBuffer)
         Call drawiconbutton(bmpBuffer, buttonstate, lang.keyrefs(&H23), &HE, True, buttoncolouropt)
+        g.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bmpBuffer
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown

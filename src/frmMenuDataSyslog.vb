@@ -128,20 +128,26 @@ Public Class frmMenuDataSyslog
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
 
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
-        Dim drawsurface As Graphics = Graphics.FromImage(buttonbitmap)
+        Dim drawsurface As System.Drawing.Graphics = Graphics.FromImage(buttonbitmap)
 
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawsurface.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = buttonbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
 
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
 
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
-        Dim drawsurface As Graphics = Graphics.FromImage(buttonbitmap)
+        Dim drawsurface As System.Drawing.Graphics = Graphics.FromImage(buttonbitmap)
 
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawsurface.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = buttonbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
 
     End Sub
 

@@ -32,6 +32,7 @@ Public Class frmMenuDataSyslogEvent
         timerUpdateHeader.Interval = 1000
         timerUpdateHeader.Enabled = True
 
+        grfx.Dispose()
     End Sub
 
     Private Sub frmMenuToolsSyslogOptionsEvent_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
@@ -55,7 +56,7 @@ Public Class frmMenuDataSyslogEvent
         e.Graphics.DrawString(lang.names(200) & ":", ftmenuvalue, stdbrushblack, x, y)
         displaystring = eventuser
         ' The user name gets 480 - 128 - 8 = 344 px and is shortened with "..." to fit.
-        trimstring(e.Graphics, ftmenuvalue, displaystring, "...", 480 - x1 - 8)
+        trimstring(e.Graphics, ftmenuwesternvalue, displaystring, "...", 480 - x1 - 8)
         e.Graphics.DrawString(displaystring, ftmenuwesternvalue, stdbrushblack, x1, y)
         y += 38
 
@@ -112,8 +113,11 @@ Public Class frmMenuDataSyslogEvent
         Dim grfxquit As Graphics = Graphics.FromImage(bitmapquit)
 
         drawiconbutton(bitmapquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        grfxquit.Dispose()
 
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bitmapquit
+        If oldimage IsNot Nothing Then oldimage.Dispose()
 
     End Sub
 
@@ -123,8 +127,11 @@ Public Class frmMenuDataSyslogEvent
         Dim grfxhome As Graphics = Graphics.FromImage(bitmaphome)
 
         drawiconbutton(bitmaphome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        grfxhome.Dispose()
 
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bitmaphome
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

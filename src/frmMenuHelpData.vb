@@ -82,9 +82,9 @@ Public Class frmMenuHelpData
 
         ' Get dhcp status
         regkey = Registry.LocalMachine.OpenSubKey("Comm\FEC1\Parms\Tcpip", True)
-        ' The EnableDHCP registry value is used directly as an index into dhcpname, so 0 shows
-        ' "no" and 1 shows "yes".
-        dhcpenabled = dhcpname(regkey.GetValue("EnableDHCP", ""))
+        ' The EnableDHCP registry value is used directly as an index into dhcpname, so 0 (or no
+        ' value) shows "no" and 1 shows "yes".
+        dhcpenabled = dhcpname(regkey.GetValue("EnableDHCP", 0))
         collectipaddress()
 
         'collect background colour
@@ -106,6 +106,7 @@ Public Class frmMenuHelpData
         timerUpdateHeader_Tick(sender, e)
         timerUpdateHeader.Interval = 1000
         timerUpdateHeader.Enabled = True
+        grfx.Dispose()
 
     End Sub
 
@@ -192,6 +193,7 @@ Public Class frmMenuHelpData
         ' timer tick.
         grfx = Me.CreateGraphics
         drawinfo(grfx)
+        grfx.Dispose()
         updateAddInfo(ButtonState.up)
     End Sub
 
@@ -308,6 +310,8 @@ Public Class frmMenuHelpData
 
         ' done
         e.DrawImage(bmp, 0, 94)
+        grfx.Dispose()
+        bmp.Dispose()
 
     End Sub
 

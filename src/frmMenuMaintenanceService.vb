@@ -19,7 +19,10 @@ Public Class frmMenuMaintenanceService
         Dim gfxQuit As Graphics = Graphics.FromImage(bmQuit)
         'Draw the button into the bitmap, then draw that to the picture box
         drawiconbutton(bmQuit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        gfxQuit.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bmQuit
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -30,7 +33,10 @@ Public Class frmMenuMaintenanceService
         Dim gfxHome As Graphics = Graphics.FromImage(bmHome)
         'Draw the button into the bitmap, then draw that to the picture box
         drawiconbutton(bmHome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        gfxHome.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bmHome
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub updatePrint(ByVal buttonstate As Integer)
@@ -159,6 +165,7 @@ Public Class frmMenuMaintenanceService
         Dim accreditation As Integer = 24
         Dim accreditationImagewidth = 0
         Dim sbtextreverse As New SolidBrush(Color.White)
+        Dim blackpen As New Pen(Color.Black)
         Dim lineheight As Integer = 30
         Dim gfx As Graphics = e.Graphics
 
@@ -189,7 +196,7 @@ Public Class frmMenuMaintenanceService
         gfx.DrawImage(My.Resources.bm_serviceauthsymbol, destRect, srcrect, GraphicsUnit.Pixel)
         ' The rule starts after the label, an 8 px gap, the 30 px icon and another 8 px gap, and
         ' ends 24 px from the right edge (456).
-        gfx.DrawLine(New Pen(Color.Black), CInt(ldata1 + Txtsize.Width + 8 + 8 + 30), CInt(ctr + Txtsize.Height / 2), 480 - ldata1, CInt(ctr + Txtsize.Height / 2))
+        gfx.DrawLine(blackpen, CInt(ldata1 + Txtsize.Width + 8 + 8 + 30), CInt(ctr + Txtsize.Height / 2), 480 - ldata1, CInt(ctr + Txtsize.Height / 2))
         ctr += lineheight
 
         drawVersionData(gfx, ctr, lang.names(136), maintenance.serviceinspection.lastservice.timedate.ToString(config.datetime.currentdateformat & " HH:mm:ss"), "") 'Last service
@@ -208,16 +215,18 @@ Public Class frmMenuMaintenanceService
         'Service due info, perhaps with a red background
         If servicind.ToArgb <> COLOUR_HEADER_SUCCESS.ToArgb Then
             sbtextstatus = sbtextreverse
+            Dim sbservice As New SolidBrush(servicind)
             ' 48 is the 24 px margin on each side; wider text gets a two-line band (60 px),
             ' otherwise one line plus 8 (38 px).
             If gfx.MeasureString(maintenance.serviceinspection.daysuntilnextdue(False), ftmenubutton).Width > (screenwidth - 48) Then
                 ' take 2 lines
-                gfx.FillRectangle(New SolidBrush(servicind), 0, ctr, screenwidth, lineheight * 2)
+                gfx.FillRectangle(sbservice, 0, ctr, screenwidth, lineheight * 2)
 
             Else
                 ' 1 line
-                gfx.FillRectangle(New SolidBrush(servicind), 0, ctr, screenwidth, lineheight + 8)
+                gfx.FillRectangle(sbservice, 0, ctr, screenwidth, lineheight + 8)
             End If
+            sbservice.Dispose()
         End If
         ' 30 / 4 gives 7.5, which is rounded back to an Integer, e.g. 304 becomes 312.
         ctr += lineheight / 4
@@ -229,12 +238,15 @@ Public Class frmMenuMaintenanceService
         ctr += lineheight
         gfx.DrawString(lang.dialogs(430), ftmenubutton, sbtextonform, ldata1, ctr) 'USB backup
         Txtsize = gfx.MeasureString(lang.dialogs(430), ftmenubutton)
-        gfx.DrawLine(New Pen(Color.Black), CInt(ldata1 + Txtsize.Width + 8), CInt(ctr + Txtsize.Height / 2), 480 - ldata1, CInt(ctr + Txtsize.Height / 2))
+        gfx.DrawLine(blackpen, CInt(ldata1 + Txtsize.Width + 8), CInt(ctr + Txtsize.Height / 2), 480 - ldata1, CInt(ctr + Txtsize.Height / 2))
 
         ctr += lineheight
         drawVersionData(gfx, ctr, lang.names(136), config.datetime.datestrformat(syslog.lastbackup).Substring(0, 8) & config.datetime.datestrformat(syslog.lastbackup).Substring(8), "") 'Last backup
         ctr += lineheight
 
+        sfont.Dispose()
+        sbtextreverse.Dispose()
+        blackpen.Dispose()
     End Sub
 
     Private Sub frmMenuInfoMaintenance_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -266,7 +278,7 @@ Public Class frmMenuMaintenanceService
     Private Sub frmMenuInfoMaintenance_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         'Reset the auto-exit timer
         timerAutoExit.Enabled = False
-        timerAutoExit.Enabled = True
+        timerAutoExit.Enabled = standbymode
     End Sub
 
     Private Sub frmMenuMaintenanceService_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

@@ -118,13 +118,19 @@ Public Class frmMenuSetup
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim gr As Graphics = Graphics.FromImage(buttonbitmap)
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
+        gr.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = buttonbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim gr As Graphics = Graphics.FromImage(buttonbitmap)
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
+        gr.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = buttonbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 #End Region
 #Region "Mouse Input"
@@ -358,7 +364,7 @@ Public Class frmMenuSetup
             alist.items.Clear()
             alist.optAtext = lang.values(35) '"New"
             alist.optAicon = globalicons.tick
-            alist.optAenabled = (alist.items.Count < 200)
+            alist.optAenabled = (methods.items.Count < 200)
             alist.optAkey = "N"
             alist.optBtext = lang.names(135) '"Settings"
             alist.optBicon = globalicons.settings
@@ -678,6 +684,7 @@ Public Class frmMenuSetup
                 End If
             End If
         Loop Until alist.action = classalist.actionresult.quit Or users.loggedin = 0
+        tgraph.Dispose()
     End Sub
     Private Sub userSettings()
         Dim tpin As String

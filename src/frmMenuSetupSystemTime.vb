@@ -129,14 +129,20 @@ Public Class frmMenuSetupSystemTime
         Dim tmpbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim tmpgraphics As Graphics = Graphics.FromImage(tmpbitmap)
         drawiconbutton(tmpbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        tmpgraphics.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = tmpbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim tmpbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim tmpgraphics As Graphics = Graphics.FromImage(tmpbitmap)
         drawiconbutton(tmpbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        tmpgraphics.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = tmpbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _

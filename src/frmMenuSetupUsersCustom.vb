@@ -209,6 +209,7 @@ Public Class frmMenuSetupUsersCustom
         'CLEANUP
         If menus.action <> classmenu.menuaction.quit Then
             menus.action = classmenu.menuaction.none
+            menus.quittomeasurementdisplay = False
 
             menus.restorefrom(backupmenus)
             SetupMenuItems()
@@ -472,8 +473,10 @@ Public Class frmMenuSetupUsersCustom
         Dim gquit As Graphics = Graphics.FromImage(bmquit)
 
         Call drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
-
+        gquit.Dispose()
+        Dim oldimage As Image = picQuit.Image
         picQuit.Image = bmquit
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -481,8 +484,10 @@ Public Class frmMenuSetupUsersCustom
         Dim gHome As Graphics = Graphics.FromImage(bmHome)
 
         drawiconbutton(bmHome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
-
+        gHome.Dispose()
+        Dim oldimage As Image = picHome.Image
         picHome.Image = bmHome
+        If oldimage IsNot Nothing Then oldimage.Dispose()
     End Sub
 
     ''' <summary>

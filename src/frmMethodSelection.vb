@@ -16,14 +16,14 @@ Public Class frmMethodSelection
     ''' same length.
     ''' </summary>
     Dim methodnames As String() = {"normal", "zero", "span", "robinsons apple", "pepsi max", "tango orange", "7 up", "drench orange", "robinsons black", "mountain dew"}
-    Dim methodcatagories As Integer() = {3, 4, 4, 2, 1, 1, 1, 3, 4, 3}
+    Dim methodcatagories As Integer() = {2, 3, 3, 1, 0, 0, 0, 2, 3, 2}
 
     ''' <summary>
     ''' Working copies rewritten by availablemethods. The list ends at the first empty name, and
     ''' later entries keep old values.
     ''' </summary>
-    Dim availablemethodnames As String() = {"normal", "zero", "span", "robinsons apple", "pepsi max", "tango orange", "7 up", "drench orange", "robinsons black", "mountain dew"}
-    Dim availablemethodcatagories As Integer() = {3, 4, 4, 2, 1, 1, 1, 3, 4, 3}
+    Dim availablemethodnames(10) As String
+    Dim availablemethodcatagories(10) As Integer
     Dim catagoriesnames As String() = {"normal", "production", "trial run", "test only"}
     ''' <summary>
     ''' Indexed by the filter buttons' Tag, 0 to 3.
@@ -35,7 +35,7 @@ Public Class frmMethodSelection
     ''' </summary>
     Private Sub availablemethods()
         Dim pos As Integer = 0
-        For idx As Integer = 0 To methodnames.Count - 2
+        For idx As Integer = 0 To methodnames.Count - 1
             If filterselected(0) = True Then
                 If methodcatagories(idx) = 0 Then
                     availablemethodnames(pos) = methodnames(idx)
@@ -120,9 +120,11 @@ Public Class frmMethodSelection
             drawmethodstatus(bmListItems(idx), availablemethodnames(alist.topitem + idx) = selectedmethod)
             returnpicMenu(idx).Image = bmListItems(idx)
         Next
-        For idx As Integer = lastitem To 5
+        For idx As Integer = lastitem + 1 To 5
+            returnpicMenu(idx).Image = Nothing
             Dim g As Graphics = returnpicMenu(idx).CreateGraphics
             g.Clear(Color.Black)
+            g.Dispose()
         Next
     End Sub
     ''' <summary>

@@ -153,9 +153,11 @@ Partial Public Class frmMethodSelectionB
 
         Dim wkg As Graphics
 
-        For x = y To 9
+        For x = y + 1 To 9
+            returnpicMenu(x).Image = Nothing
             wkg = returnpicMenu(x).CreateGraphics
             wkg.Clear(mainbackcolour)
+            wkg.Dispose()
         Next
 
     End Sub

@@ -21,6 +21,7 @@ Public Class frmPowerUpLoading
         ' Frame i is the 16-pixel-wide slice at x = i * 16 of the spinner strip. i cycles through
         ' 0 to 7, giving eight frames.
         g.DrawImage(My.Resources.bm_smallspinnerblack, New Rectangle(56, 147, 16, 16), New Rectangle(i * 16, 0, 16, 16), GraphicsUnit.Pixel)
+        g.Dispose()
         i += 1
         If i > 7 Then i = 0
     End Sub
@@ -95,7 +96,7 @@ Public Class frmPowerUpLoading
         ' The hidden area is checked only once, here, so it must still be held at this moment to
         ' restore settings. Setting 2 stops later MouseDown events from requesting it again until
         ' a MouseUp resets it to 0.
-        If backuprestordown = 1 Then backuprestoresettings()
+        If backuprestordown = 1 Then Invoke(New MethodInvoker(AddressOf backuprestoresettings))
         backuprestordown = 2
         instrument.load("\SDMemory\ADP600\Databases\instrument.sdf", False)
         maintenance.load(0, False)
@@ -138,7 +139,7 @@ Public Class frmPowerUpLoading
         ' The logo press is read only here, after all loading, so the logo must still be held at
         ' this moment to open the startup menu.
         If logodown Then
-            startupmenu()
+            Invoke(New MethodInvoker(AddressOf startupmenu))
         End If
         ' This is set last so the progress timer closes the form only after the registry and the
         ' startup menu are done.
@@ -156,17 +157,17 @@ Public Class frmPowerUpLoading
         ' Any change in this FTP block sets the flag that later refreshes the FTP service and
         ' re-enables ActiveSync.
         keyValue = CType(registryKey1.GetValue("UseAuthentication", ""), String)
-        If CInt(keyValue) <> 1 Then
+        If Not keyValue = "1" Then
             registryKey1.SetValue("UseAuthentication", 1, RegistryValueKind.DWord)
             registryactivesyncchanged = True
         End If
         keyValue = CType(registryKey1.GetValue("AllowAnonymous", ""), String)
-        If CInt(keyValue) <> 0 Then
+        If Not keyValue = "0" Then
             registryKey1.SetValue("AllowAnonymous", 0, RegistryValueKind.DWord)
             registryactivesyncchanged = True
         End If
         keyValue = CType(registryKey1.GetValue("AllowAnonymousUpload", ""), String)
-        If CInt(keyValue) <> 0 Then
+        If Not keyValue = "0" Then
             registryKey1.SetValue("AllowAnonymousUpload", "0")
             registryactivesyncchanged = True
         End If

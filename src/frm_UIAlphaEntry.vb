@@ -262,6 +262,7 @@ Public Class frm_UIAlphaEntry
         ' 1 = up, 2 = down
         Dim gfx As Graphics = Graphics.FromImage(bmquit)
         globals.drawiconbutton(bmquit, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        gfx.Dispose()
         picQuit.Image = bmquit
     End Sub
 
@@ -269,6 +270,7 @@ Public Class frm_UIAlphaEntry
         ' 1 = up, 2 = down
         Dim gfx As Graphics = Graphics.FromImage(bmhome)
         globals.drawiconbutton(bmhome, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        gfx.Dispose()
         picHome.Image = bmhome
     End Sub
 
@@ -391,7 +393,10 @@ Public Class frm_UIAlphaEntry
             End If
         End If
         ' Draw value border.
-        e.Graphics.DrawRectangle(New Pen(globals.sbtextonform.Color, 1), picValueBack.Left - 3, picValueBack.Top - 3, picValueBack.Width + 5, picValueBack.Height + 5)
+        Dim borderpen As New Pen(globals.sbtextonform.Color, 1)
+        e.Graphics.DrawRectangle(borderpen, picValueBack.Left - 3, picValueBack.Top - 3, picValueBack.Width + 5, picValueBack.Height + 5)
+        borderpen.Dispose()
+        gfx.Dispose()
     End Sub
 
 

@@ -211,7 +211,7 @@ Public Class frm_UIAlphaEntryFull
     End Sub
 
     ''' <summary>
-    ''' Whitelist for hardware typing. Uppercase is allowed only with allowcase, and "?&lt;&gt;/"
+    ''' Whitelist for hardware typing. Uppercase is allowed only with allowcase, and "*?&lt;&gt;/"
     ''' only when allowfilerestricted is True. Once the length reaches maxtextlen, every key is
     ''' blocked.
     ''' </summary>
@@ -220,7 +220,7 @@ Public Class frm_UIAlphaEntryFull
         If alphain.allowfilerestricted Then
             restoutc = "abcdefghijklmnopqrstuvwxyz.,#!'£$%^&*?()[]<>/0123456789+- "
         Else
-            restoutc = "abcdefghijklmnopqrstuvwxyz.,#!'£$%^&*()[]0123456789+- "
+            restoutc = "abcdefghijklmnopqrstuvwxyz.,#!'£$%^&()[]0123456789+- "
         End If
         If alphain.allowcase Then
             restoutc = restoutc & restoutc.ToUpper
@@ -404,6 +404,9 @@ Public Class frm_UIAlphaEntryFull
                         timerKeyHeld.Interval = 1000 'how long initial delay is before autorepeat starts for held key (ms)
                         timerKeyHeld.Enabled = True
                     End If
+                Else
+                    ' Nothing was inserted, so a hold has no character to replace.
+                    timerKeyHeld.Enabled = False
                 End If
             End If
         End If
@@ -511,7 +514,10 @@ Public Class frm_UIAlphaEntryFull
                 g.DrawString(alphain.note, ftmenuvalue, sbtextonform, 192, 216 + 10)
             End If
         End If
-        e.Graphics.DrawRectangle(New Pen(sbtextonform.Color, 1), picValueBack.Left - 3, picValueBack.Top - 3, picValueBack.Width + 5, picValueBack.Height + 5)
+        Dim borderpen As New Pen(sbtextonform.Color, 1)
+        e.Graphics.DrawRectangle(borderpen, picValueBack.Left - 3, picValueBack.Top - 3, picValueBack.Width + 5, picValueBack.Height + 5)
+        borderpen.Dispose()
+        g.Dispose()
     End Sub
 
     ''' <summary>
@@ -772,6 +778,7 @@ Public Class frm_UIAlphaEntryFull
         Dim g As Graphics
         g = Graphics.FromImage(bmquit)
         drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        g.Dispose()
         picQuit.Image = bmquit
     End Sub
 
@@ -779,6 +786,7 @@ Public Class frm_UIAlphaEntryFull
         Dim g As Graphics
         g = Graphics.FromImage(bmhome)
         drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        g.Dispose()
         picHome.Image = bmhome
     End Sub
 
@@ -796,7 +804,9 @@ Public Class frm_UIAlphaEntryFull
         If caption = "" Then Return False
         Dim bm As New Bitmap(picKey.Width, picKey.Height)
         drawbutton(bm, bmbuttonsblank(buttoncolouropt, buttonstate), caption, sbenabledtext, ftmenubutton, keycaptionheld(picKey).Trim)
+        Dim oldimage As Image = picKey.Image
         picKey.Image = bm
+        If oldimage IsNot Nothing Then oldimage.Dispose()
         Return True
     End Function
 

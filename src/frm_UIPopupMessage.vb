@@ -111,7 +111,7 @@ Public Class frm_UIPopupMessage
             picIcon.Visible = False
         End If
 
-        ' Counts the non-empty captions in softCaptions(0) to (3).
+        ' Counts the non-empty captions in softCaptions(0) to (3), at most three.
         countnumberofotions()
 
         'calculate button widths
@@ -276,6 +276,7 @@ Public Class frm_UIPopupMessage
         If msgpopup.softCaptions(1) <> "" Then noofoptions += 1
         If msgpopup.softCaptions(2) <> "" Then noofoptions += 1
         If msgpopup.softCaptions(3) <> "" Then noofoptions += 1
+        If noofoptions > 3 Then noofoptions = 3
     End Sub
 
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)

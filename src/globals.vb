@@ -444,10 +444,10 @@ Partial Module globals
         ' backslash, n). sendstringtoprinter turns them into CR and LF, so this text has to go out
         ' through it.
         format24coldata = New String(Chr(32), parameterpos)
-        ' A parameter that runs past column 24 is cut to 24 characters and forces the value onto
-        ' its own line.
+        ' A parameter that runs past column 24 is cut there and forces the value onto its own
+        ' line.
         If parameter.Length + parameterpos > MENUICONS_BACKSPACE Then
-            parameter = parameter.Substring(0, MENUICONS_BACKSPACE)
+            parameter = parameter.Substring(0, MENUICONS_BACKSPACE - parameterpos)
             newline = True
         End If
         ' The value also goes onto the next line when it would start before the parameter ends, or
@@ -652,7 +652,7 @@ Partial Module globals
             charpos = indata.IndexOf("°")
             firsthalf = indata.Substring(0, charpos)
             lasthalf = indata.Substring(charpos + 1)
-            indata = firsthalf + "&#xb0" + lasthalf
+            indata = firsthalf + "&#xb0;" + lasthalf
         End While
         FormatForXML = indata
 
@@ -915,7 +915,7 @@ Partial Module globals
             If messagereceived Then
                 messagereceivedstr = System.Text.Encoding.ASCII.GetString(bytes, 0, messagereceived)
                 ' Added to fix serial link terminal program detecting only one char in on send.
-                mytcpstream.Write(bytes, 0, bytes.Length)
+                mytcpstream.Write(bytes, 0, messagereceived)
             End If
         End If
         ' Restarted on every call, even when nothing arrived, so a caller polling more often than
@@ -3211,7 +3211,7 @@ Partial Module globals
                 sendstringtoprinter(sb.ToString, printer)
                 sb.Length = 0
                 sb.AppendFormat("POL:            {0,6:0.000}\r\n", result.average.misc(1))
-                sendstringtoprinter(sb.ToString, config.record.printer)
+                sendstringtoprinter(sb.ToString, printer)
                 sb.Length = 0
                 If result.method.scaleequation() = 104 And config.service.purityequ = 2 Then
                     sb.AppendFormat("Sucrose:        {0,7:0.000}\r\n", result.average.eqconsts(5))

@@ -165,7 +165,7 @@ Partial Module modpolarimeter
                         ' Lines are matched to spec by position, and the 25-character label must
                         ' match exactly. A missing or extra line shifts every later index, so
                         ' those lines skip the limit test and cannot fail.
-                        If tokens(i).Substring(0, 25) = spec(i) Then
+                        If tokens(i).Length > 26 AndAlso tokens(i).Substring(0, 25) = spec(i) Then
                             Dim valuestr As String = tokens(i).Substring(26)
                             If valuestr.Substring(valuestr.Length - 1, 1) = "]" Then valuestr = trimendofstring(valuestr, 1)
                             ' Each out-of-range value sets bit i of result. For example, a lamp
@@ -392,7 +392,8 @@ Partial Module modpolarimeter
                 Do
                     ' Reads up to ']' or '>' chunks until one contains "Error" or "<h1". Chunks
                     ' containing neither are skipped, and a failed read also ends the loop.
-                    If commread(response, terminators, timedout, 240000) = FT_STATUS.FT_OK Then
+                    ftret = commread(response, terminators, timedout, 240000)
+                    If ftret = FT_STATUS.FT_OK Then
                         If response.Contains("Error") Then
                             finished = True
                             reply = response
@@ -428,7 +429,8 @@ Partial Module modpolarimeter
             ftret = commwrite("[r]")
             If ftret = FT_STATUS.FT_OK Then
                 Do
-                    If commread(response, terminators, timedout, 240000) = FT_STATUS.FT_OK Then
+                    ftret = commread(response, terminators, timedout, 240000)
+                    If ftret = FT_STATUS.FT_OK Then
                         ' Any successful read ends the loop. Only a chunk containing "Change" is
                         ' kept in reply, which makes the call return false.
                         If response.Contains("Change") Then
@@ -520,7 +522,7 @@ Partial Module modpolarimeter
             datastr &= galravel.measset_backlash.ToString
             'acknowledged by a - '<M1 300 1 3 15 5 150 90 100>'<OK>'
             ftret = commwrite("<M1 300 " & datastr & vbLf & ">")
-            ' Only a line containing "<t" ends this loop. A read error or timeout does not end it.
+            ' A line containing "<t", a read error or a timeout ends this loop.
             Do
                 ftret = commread(message, 13, timedout, 240000)
                 lastcharnewline += 1
@@ -534,7 +536,7 @@ Partial Module modpolarimeter
                         finished = True
                     End If
                 End If
-            Loop Until finished
+            Loop Until finished Or ftret <> FT_STATUS.FT_OK Or timedout
             Return ftret = FT_STATUS.FT_OK And Not timedout
 
         End Function
@@ -600,11 +602,10 @@ Partial Module modpolarimeter
             Dim ftret As FT_STATUS
             Dim txbytes As Integer = 0
             Dim writestatus As FT_STATUS
-            ' One byte more than the encoded string length is passed to the write.
-            If writestatus = FT_STATUS.FT_OK Then writestatus = FT_WriteStream(ftdi_pol_handle, ascii, ascii.Length + 1, txbytes)
+            If writestatus = FT_STATUS.FT_OK Then writestatus = FT_WriteStream(ftdi_pol_handle, ascii, ascii.Length, txbytes)
             ' Every write holds the caller for at least 100 ms.
             System.Threading.Thread.Sleep(100)
-            Return ftret
+            Return writestatus
 
         End Function
         Public Function commdatatoread(ByRef rxbytes As Integer) As FT_STATUS

@@ -323,7 +323,7 @@ Partial Public Module modpolarimeter
                     syslog.add(classsyslog.types.errors, "Unable to write to file " & filePath & ".")
                     Exit Sub
                 End If
-                If writeinnextrow Or setoffsets Then
+                If writeinnextrow Or setoffsets Or headerneeded Then
                     writeinnextrow = False
                     If setoffsets Then
                         datestr = Now.ToString("dd/MM/yy HH:mm:ss") & ",Setup changed,"
@@ -572,7 +572,7 @@ Partial Public Module modpolarimeter
             ' After one failed reply the port is purged and polled once more after 500 ms.
             IsAnyBodyThere = GetPOWEROFFON(alarms)
             If IsAnyBodyThere = False Then
-                ret = D2XX_mod.FT_Purge(ftdi_tec_handle, Nothing)
+                ret = D2XX_mod.FT_Purge(ftdi_tec_handle, D2XX_mod.FT_PURGE_RX Or D2XX_mod.FT_PURGE_TX)
                 System.Threading.Thread.Sleep(500)
                 IsAnyBodyThere = GetPOWEROFFON(alarms)
             End If

@@ -981,9 +981,9 @@ Partial Public Class classresult
             End If
         End If
 
-        sendformfeedtoprinter(config.record.printer)
+        sendformfeedtoprinter(printer)
 
-        If config.record.printer = 4 Then
+        If printer = 4 Then
             closenetworkprinterconnection()
 
         End If

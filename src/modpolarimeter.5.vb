@@ -23,10 +23,12 @@ Partial Public Module modpolarimeter
 
             ' These are read before average is replaced below, so the old timestamp and number
             ' format can be put back when the flags ask to keep them.
-            averagesave = average.time
-            vdatesave = average.vdate
-            datenumsave = average.datenum
-            datformatsave = average.numformat
+            If average IsNot Nothing Then
+                averagesave = average.time
+                vdatesave = average.vdate
+                datenumsave = average.datenum
+                datformatsave = average.numformat
+            End If
 
             errors = ""
 
@@ -60,7 +62,7 @@ Partial Public Module modpolarimeter
                         ' For the equation codes listed in recalcmiscoptions, the first misc value
                         ' is rounded to the scan's format like the reading. All other misc values
                         ' are summed unrounded.
-                        If recalcmiscoptions.Contains(CByte(result.method.scaleequation)) And l = 0 Then
+                        If recalcmiscoptions.Contains(CByte(method.scaleequation)) And l = 0 Then
                             miscsum(l) = miscsum(l) + source(j).misc(0).ToString(dformToStringFormat(source(j).numformat))
                         Else
                             miscsum(l) = miscsum(l) + source(j).misc(l)
@@ -154,7 +156,7 @@ Partial Public Module modpolarimeter
             Me.scaleid = sourceresult.scaleid
             Me.tcid = sourceresult.tcid
 
-            For j As Integer = 0 To UBound(Me.eqconsts) - 1
+            For j As Integer = 0 To UBound(Me.eqconsts)
                 Me.eqconsts(j) = sourceresult.eqconsts(j)
             Next
 
@@ -179,11 +181,11 @@ Partial Public Module modpolarimeter
         ''' recalculated, the original timestamp kept and the number format worked out again.
         ''' </summary>
         Public Sub recalc(ByVal readtype As classresult.readtypes)
-            For Each scan As classreading In result.source
-                scan.workings.calcdegree(result.method)
-                scan.calcreading(result.method, readtype)
+            For Each scan As classreading In Me.source
+                scan.workings.calcdegree(Me.method)
+                scan.calcreading(Me.method, readtype)
             Next
-            result.calcaverage(True, False, True)
+            Me.calcaverage(True, False, True)
         End Sub
 
         ''' <summary>

@@ -153,7 +153,7 @@ Partial Public Module modpolarimeter
                     DB_Open(False, "", "")
                     Success = True
                 Else
-                    failed = False
+                    failed = True
                 End If
             ElseIf colourandconnect.usbdisk.noofusbdisks(True) = 0 Then
                 msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(218, 1), "", 1, False, False, False)
@@ -231,10 +231,9 @@ Partial Public Module modpolarimeter
 
             Public Function limitfailed(ByVal parameter As classmethods.classmethod.classlimits.parameters) As Boolean
                 Dim result As Boolean = False
-                ' The mask here is parameter + 1 used as a value, not a shifted bit; for example
-                ' parameter 2 tests mask 3, which covers bits 0 and 1. Any nonzero And result
-                ' counts as True.
-                If (limlo And (parameter + 1)) Or (limhi And (parameter + 1)) Then
+                ' Bit parameter of limlo or limhi is tested; for example parameter 2 tests mask 4.
+                ' Any nonzero And result counts as True.
+                If (limlo And (1 << parameter)) Or (limhi And (1 << parameter)) Then
                     result = True
                 End If
                 Return result

@@ -393,7 +393,7 @@ Partial Public Module modpolarimeter
                     result = SQL.Edit_Table("multiwavelinearisation", "data='" & datastring & "'", "wavelength=" & wavelength.ToString)
                 End If
 
-                result = SQL.DB_Open(False, "", "")
+                SQL.DB_Open(False, "", "")
 
                 Return CInt(result = True)
             End Function
@@ -434,6 +434,9 @@ Partial Public Module modpolarimeter
         Public Sub start()
             Dim actionthread As Thread
 
+            ' finish is cleared before the thread starts, so a stop request made while it waits
+            ' for a full read to cancel is kept.
+            finish = False
             actionthread = New Thread(AddressOf ThreadTaskSetup)
             actionthread.IsBackground = True
             actionthread.Start()
@@ -452,9 +455,6 @@ Partial Public Module modpolarimeter
                 Loop Until galravelfullread.busy = False
             End If
 
-            ' finish is cleared here, so a stop request made before this line is lost; set finish
-            ' only once running is True.
-            finish = False
             running = True
 
             'turn on the PMT
@@ -502,6 +502,7 @@ Partial Public Module modpolarimeter
         Public Sub start()
             Dim actionthread As Thread
 
+            finish = False
             actionthread = New Thread(AddressOf ThreadTaskSetup)
             actionthread.IsBackground = True
             actionthread.Start()
@@ -517,7 +518,6 @@ Partial Public Module modpolarimeter
                 Loop Until galravelfullread.busy = False
             End If
 
-            finish = False
             running = True
             status = statuses.reading
 
@@ -564,6 +564,7 @@ Partial Public Module modpolarimeter
         Public Sub start()
             Dim actionthread As Thread
 
+            finish = False
             actionthread = New Thread(AddressOf ThreadTaskSetup)
 
             ' Compared as a 3-decimal string so floating-point noise in the step size does not
@@ -598,7 +599,6 @@ Partial Public Module modpolarimeter
                 Loop Until galravelfullread.busy = False
             End If
 
-            finish = False
             running = True
             status = statuses.reading
 

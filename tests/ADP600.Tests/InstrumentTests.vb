@@ -15,6 +15,14 @@ Public Class InstrumentTests
         Assert.Equal(1, CInt(galravel.lampstatus))
         Assert.Equal(0, CInt(optics.autozero))
         Assert.True(galravelstartup.status >= 1)
+        ' A write to a board whose handle is gone reports the driver's failure.
+        Dim handle As Integer = ftdi_pol_handle
+        ftdi_pol_handle = handle + 100
+        Try
+            Assert.NotEqual(FT_STATUS.FT_OK, galravel.commwrite("[H]"))
+        Finally
+            ftdi_pol_handle = handle
+        End Try
 
         ' A tag held to the RFID reader comes in once.
         Dim tag As String = ""
@@ -64,6 +72,35 @@ Public Class InstrumentTests
         Finally
             methods.copycontents(keep, m)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub ResultCopyKeepsEveryConstantAndRecalculatesItself()
+        measure(10)
+        Dim consts() As Double = {1, 2, 3, 4, 5, 6, 7}
+        Dim copy As New classresult(methods.items(methods.selected), New Double(6) {})
+        copy.copycontents(New classresult(methods.items(methods.selected), consts))
+        Assert.Equal(7.0, copy.eqconsts(6))
+        ' A copy shown in the sugar scale is recalculated on its own; the last result stays.
+        Dim reading As Double = result.average.reading
+        copy.copycontents(result)
+        copy.method.scale = "iss (°z)"
+        copy.recalc(classresult.readtypes.measurement)
+        Assert.Equal(reading * 100 / 34.626, copy.average.reading, 2)
+        Assert.Equal(reading, result.average.reading)
+    End Sub
+
+    <Fact>
+    Public Sub TemperatureLogFileStartsWithItsHeader()
+        switchedon()
+        config.service.recordtempdata = 1
+        Try
+            Thread.Sleep(2500)
+        Finally
+            config.service.recordtempdata = 0
+        End Try
+        Dim logs() As String = Directory.GetFiles("/SDMemory/ADP600/User/Logs/Temperature Control", "*.csv", SearchOption.AllDirectories)
+        Assert.StartsWith("Time,TPCHAMBER,TPPROBE", File.ReadAllLines(logs(0))(1))
     End Sub
 
     <Fact>

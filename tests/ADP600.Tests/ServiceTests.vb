@@ -19,7 +19,7 @@ Public Class ServiceTests
     Public Sub ResultPdfOpensWithItsTextAndRefusesModification()
         measure(12.345)
         Dim filename As String = pdfoutput.createfilename(result.average.datenum, "pdftest")
-        pdfoutput.createsingle(result, "", filename)
+        Assert.True(pdfoutput.createsingle(result, "", filename))
         Dim file As String = "/SDMemory/ADP600/User/PDFs/" & result.average.datenum.ToString("yyyy/MM/") & filename
         Assert.True(IO.File.Exists(file))
         Dim info As String = tool("pdfinfo", file)
@@ -51,8 +51,10 @@ Public Class ServiceTests
         reader.Start()
         Dim keep As Byte = config.record.printer
         Try
-            config.record.printer = 4
-            result.printresult(config.record.printer, IPAddress.Loopback)
+            ' A purity result sent to the network printer while the USB printer is the one set up.
+            config.record.printer = 2
+            result.method.scale = "purity"
+            result.printresult(4, IPAddress.Loopback)
             Assert.True(reader.Join(10000))
         Finally
             config.record.printer = keep
@@ -63,6 +65,7 @@ Public Class ServiceTests
         Assert.True(lines.Length > 3)
         Assert.All(lines, Sub(l) Assert.True(l.Length <= 24, l))
         Assert.Contains(lines, Function(l) l.Contains(formatreading(result.average.reading, result.average.numformat)))
+        Assert.Contains(lines, Function(l) l.StartsWith("POL:"))
     End Sub
 
     <Fact>

@@ -33,6 +33,8 @@ Public Class SetupTests
         Dim m As New classmethods.classmethod
         methods.copycontents(methods.items(0), m)
         m.name = "setuptest"
+        m.limits.items.Clear()
+        m.limits.items.Add(New classmethods.classmethod.classlimits.classlimititem With {.parameter = classmethods.classmethod.classlimits.parameters.reading, .lower = 1, .upper = 5})
         methods.add(m)
         Dim idx As Integer = methods.findindex("setuptest")
         methods.copycontents(methods.items(idx), methodtoedit)
@@ -50,14 +52,18 @@ Public Class SetupTests
             f.arrow(lang.names(749), True)       ' stability none -> delay
         End Using
         Dim resoltemp As Integer = methodtoedit.resoltemp
+        methodtoedit.comment = "edited"
         Assert.True(methodtoedit.different(methods.items(idx), False))
         methods.edit(methodtoedit, idx)
+        Assert.Equal("edited", methods.items(idx).comment)
         methods.loadfromdatabase()
         Dim saved As classmethods.classmethod = methods.items(methods.findindex("setuptest"))
         Assert.Equal(2, saved.scans)
         Assert.Equal(resoltemp, saved.resoltemp)
         Assert.Equal(2, saved.range)
         Assert.Equal(classmethods.classmethod.classstability.STABDELAY, saved.stability.mode)
+        Assert.Equal(1.0F, saved.limits.items(0).lower)
+        Assert.Equal(5.0F, saved.limits.items(0).upper)
         methods.remove("setuptest")
     End Sub
 

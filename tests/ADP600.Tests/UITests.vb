@@ -61,6 +61,22 @@ Public Class UITests
     End Sub
 
     <Fact>
+    Public Sub InformationScreenLoadsWithoutADhcpValue()
+        StartProgram()
+        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Comm\FEC1\Parms\Tcpip", True)
+        Dim dhcp As Object = key.GetValue("EnableDHCP")
+        key.DeleteValue("EnableDHCP", False)
+        Try
+            Using f As New frmMenuHelpData
+                f.Show()
+                Assert.Equal(mainbackcolour, f.BackColor)
+            End Using
+        Finally
+            If dhcp IsNot Nothing Then key.SetValue("EnableDHCP", dhcp)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NumberOutsideItsRangeIsRefused()
         StartProgram()
         Dim n As New classnumin
