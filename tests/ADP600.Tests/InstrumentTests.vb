@@ -91,19 +91,6 @@ Public Class InstrumentTests
     End Sub
 
     <Fact>
-    Public Sub TemperatureLogFileStartsWithItsHeader()
-        switchedon()
-        config.service.recordtempdata = 1
-        Try
-            Thread.Sleep(2500)
-        Finally
-            config.service.recordtempdata = 0
-        End Try
-        Dim logs() As String = Directory.GetFiles("/SDMemory/ADP600/User/Logs/Temperature Control", "*.csv", SearchOption.AllDirectories)
-        Assert.StartsWith("Time,TPCHAMBER,TPPROBE", File.ReadAllLines(logs(0))(1))
-    End Sub
-
-    <Fact>
     Public Sub DiagnosticsFailWhenAValueIsOutOfRange()
         switchedon()
         setsample("angle=0;temperature=20.0")

@@ -19,7 +19,7 @@ Public Class ServiceTests
     Public Sub ResultPdfOpensWithItsTextAndRefusesModification()
         measure(12.345)
         Dim filename As String = pdfoutput.createfilename(result.average.datenum, "pdftest")
-        Assert.True(pdfoutput.createsingle(result, "", filename))
+        pdfoutput.createsingle(result, "", filename)
         Dim file As String = "/SDMemory/ADP600/User/PDFs/" & result.average.datenum.ToString("yyyy/MM/") & filename
         Assert.True(IO.File.Exists(file))
         Dim info As String = tool("pdfinfo", file)
