@@ -86,9 +86,7 @@ Public Class frmMenuCalibrationReport
         drawiconbutton(bmpicon, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
         grphsurface.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bmpicon
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picQuit, bmpicon)
     End Sub
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As Windows.Forms.PictureBox)
         Dim bmpicon As Bitmap
@@ -100,9 +98,7 @@ Public Class frmMenuCalibrationReport
         drawiconbutton(bmpicon, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
         grphsurface.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bmpicon
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picHome, bmpicon)
 
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

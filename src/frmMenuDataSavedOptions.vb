@@ -216,9 +216,7 @@ Public Class frmMenuDataSavedOptions
         Dim g As Graphics = Graphics.FromImage(bmpBuffer)
         Call drawiconbutton(bmpBuffer, buttonstate, lang.keyrefs(1), &H17, True, buttoncolouropt)
         g.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bmpBuffer
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picQuit, bmpBuffer)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -226,9 +224,7 @@ Public Class frmMenuDataSavedOptions
         Dim g As Graphics = Graphics.FromImage(bmpBuffer)
         Call drawiconbutton(bmpBuffer, buttonstate, lang.keyrefs(&H23), &HE, True, buttoncolouropt)
         g.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bmpBuffer
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picHome, bmpBuffer)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown

@@ -132,9 +132,7 @@ Public Class frmMenuDataSyslog
 
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         drawsurface.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = buttonbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picQuit, buttonbitmap)
 
     End Sub
 
@@ -145,9 +143,7 @@ Public Class frmMenuDataSyslog
 
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         drawsurface.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = buttonbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picHome, buttonbitmap)
 
     End Sub
 

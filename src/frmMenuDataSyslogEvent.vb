@@ -115,9 +115,7 @@ Public Class frmMenuDataSyslogEvent
         drawiconbutton(bitmapquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         grfxquit.Dispose()
 
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bitmapquit
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picQuit, bitmapquit)
 
     End Sub
 
@@ -129,9 +127,7 @@ Public Class frmMenuDataSyslogEvent
         drawiconbutton(bitmaphome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         grfxhome.Dispose()
 
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bitmaphome
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picHome, bitmaphome)
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown

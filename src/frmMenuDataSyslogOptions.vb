@@ -257,9 +257,7 @@ Public Class frmMenuDataSyslogOptions
         g = Graphics.FromImage(buttonBitmap)
         globals.drawiconbutton(buttonBitmap, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
         g.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = buttonBitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picQuit, buttonBitmap)
     End Sub
 
 
@@ -270,9 +268,7 @@ Public Class frmMenuDataSyslogOptions
         g = Graphics.FromImage(buttonBitmap)
         globals.drawiconbutton(buttonBitmap, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
         g.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = buttonBitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picHome, buttonBitmap)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown

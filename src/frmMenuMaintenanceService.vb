@@ -20,9 +20,7 @@ Public Class frmMenuMaintenanceService
         'Draw the button into the bitmap, then draw that to the picture box
         drawiconbutton(bmQuit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         gfxQuit.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bmQuit
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picQuit, bmQuit)
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -34,9 +32,7 @@ Public Class frmMenuMaintenanceService
         'Draw the button into the bitmap, then draw that to the picture box
         drawiconbutton(bmHome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         gfxHome.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bmHome
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picHome, bmHome)
     End Sub
 
     Private Sub updatePrint(ByVal buttonstate As Integer)

@@ -119,18 +119,14 @@ Public Class frmMenuSetup
         Dim gr As Graphics = Graphics.FromImage(buttonbitmap)
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         gr.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = buttonbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picQuit, buttonbitmap)
     End Sub
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim gr As Graphics = Graphics.FromImage(buttonbitmap)
         drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         gr.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = buttonbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picHome, buttonbitmap)
     End Sub
 #End Region
 #Region "Mouse Input"

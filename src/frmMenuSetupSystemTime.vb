@@ -130,9 +130,7 @@ Public Class frmMenuSetupSystemTime
         Dim tmpgraphics As Graphics = Graphics.FromImage(tmpbitmap)
         drawiconbutton(tmpbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         tmpgraphics.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = tmpbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picQuit, tmpbitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -140,9 +138,7 @@ Public Class frmMenuSetupSystemTime
         Dim tmpgraphics As Graphics = Graphics.FromImage(tmpbitmap)
         drawiconbutton(tmpbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         tmpgraphics.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = tmpbitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picHome, tmpbitmap)
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _

@@ -474,9 +474,7 @@ Public Class frmMenuSetupUsersCustom
 
         Call drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
         gquit.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bmquit
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picQuit, bmquit)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -485,9 +483,7 @@ Public Class frmMenuSetupUsersCustom
 
         drawiconbutton(bmHome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
         gHome.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bmHome
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picHome, bmHome)
     End Sub
 
     ''' <summary>

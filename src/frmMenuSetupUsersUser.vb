@@ -335,9 +335,7 @@ Public Class frmMenuSetupUsersUser
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
 
         graphic.Dispose()
-        Dim oldimage As Image = picQuit.Image
-        picQuit.Image = bitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picQuit, bitmap)
     End Sub
 
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
@@ -347,9 +345,7 @@ Public Class frmMenuSetupUsersUser
         drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
 
         graphic.Dispose()
-        Dim oldimage As Image = picHome.Image
-        picHome.Image = bitmap
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picHome, bitmap)
     End Sub
 
 #End Region

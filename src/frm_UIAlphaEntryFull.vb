@@ -804,9 +804,7 @@ Public Class frm_UIAlphaEntryFull
         If caption = "" Then Return False
         Dim bm As New Bitmap(picKey.Width, picKey.Height)
         drawbutton(bm, bmbuttonsblank(buttoncolouropt, buttonstate), caption, sbenabledtext, ftmenubutton, keycaptionheld(picKey).Trim)
-        Dim oldimage As Image = picKey.Image
-        picKey.Image = bm
-        If oldimage IsNot Nothing Then oldimage.Dispose()
+        replaceimage(picKey, bm)
         Return True
     End Function
 

@@ -2120,6 +2120,16 @@ Partial Module globals
 
     End Sub
 
+    ''' <summary>
+    ''' Shows newimage in pic and disposes the image it replaces, which must be pic's own (made
+    ''' for it alone, not kept or shared elsewhere).
+    ''' </summary>
+    Public Sub replaceimage(ByVal pic As PictureBox, ByVal newimage As Image)
+        Dim oldimage As Image = pic.Image
+        pic.Image = newimage
+        If oldimage IsNot Nothing Then oldimage.Dispose()
+    End Sub
+
     Public Function dformToStringFormat(ByVal dform As Integer) As String
 
         ' 255 means no format and gives "". Otherwise bits 4-7 give the number of decimals: &H32
