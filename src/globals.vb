@@ -2791,7 +2791,9 @@ Partial Module globals
         Dim style As FontStyle = If(l.Weight >= LogFontWeight.SemiBold, FontStyle.Bold, FontStyle.Regular)
         ' A Font's size is its em height: the cell height less the family's internal leading. The
         ' family comes from a Font, which falls back to another family where the face is missing.
-        Dim ff As FontFamily = New Font(l.FaceName, l.Height, style, GraphicsUnit.Pixel).FontFamily
+        Dim probe As New Font(l.FaceName, l.Height, style, GraphicsUnit.Pixel)
+        Dim ff As FontFamily = probe.FontFamily
+        probe.Dispose()
         Return New Font(ff, CSng(l.Height * ff.GetEmHeight(style) / (ff.GetCellAscent(style) + ff.GetCellDescent(style))), style, GraphicsUnit.Pixel)
 
     End Function
