@@ -27,7 +27,7 @@ Partial Module modpolarimeter
         Public Sub ThreadTaskDiagnotics()
             Dim cmd() As Byte
             Dim txbytes As Integer
-            Dim signaloffset As Long
+            Dim byteswritten As Long
             Dim rxbuffer(1) As Byte
             Dim replysnapshot As String = ""
             Dim rxbytes As Integer
@@ -63,7 +63,7 @@ Partial Module modpolarimeter
             Thread.Sleep(250)
             ftstatus = FT_Purge(ftdi_pol_handle, FT_PURGE_RX Or FT_PURGE_TX)
             Thread.Sleep(250)
-            ftstatus = FT_WriteStream(ftdi_pol_handle, cmd, cmd.Length, signaloffset)
+            ftstatus = FT_WriteStream(ftdi_pol_handle, cmd, cmd.Length, byteswritten)
             status = classThreadPolDiagnostics.STATUSES.waitingdata
             ' The 30-second wait restarts whenever the receive queue is empty. It therefore limits
             ' the gap between bytes, not the whole reply. After a gap of 30 seconds or more the
@@ -457,7 +457,7 @@ Partial Module modpolarimeter
         End Function
 
         Public Function LampOffOn(ByVal _on As Byte) As Boolean
-            Static priorreadingstatus As Byte = 0
+            Static priorlampstatus As Byte = 0
             Dim ftret As FT_STATUS
             ' Only bit 0 is sent to the board, but lampstatus stores the value as passed in.
             Dim value As Byte = _on And &H1
@@ -467,7 +467,7 @@ Partial Module modpolarimeter
             Me.lampstatus = _on
             ' The comparison uses the unmasked value, so only _on = 1 starts the lamp check. Other
             ' odd values are sent as 1 but skip it.
-            If priorreadingstatus <> _on Then 'as only a single on off status on pol board it either on or off
+            If priorlampstatus <> _on Then 'as only a single on off status on pol board it either on or off
                 If _on = 1 Then 'if lamp switching on
                     CheckVitalSigns()
                     ' If the board reports the lamp as failed, the call returns false and the
@@ -480,7 +480,7 @@ Partial Module modpolarimeter
                     End If
                 End If
             End If
-            priorreadingstatus = _on
+            priorlampstatus = _on
             Return ftret = FT_STATUS.FT_OK And Not timedout
 
         End Function
@@ -495,10 +495,10 @@ Partial Module modpolarimeter
             Dim ftret As FT_STATUS
             Dim timedout As Boolean = False
             Dim reply As String = ""
-            Dim keys() As String = polversion.Split(".")
+            Dim versionparts() As String = polversion.Split(".")
             ' Boards whose version splits with "37-660" as the first field and "00" as the third
             ' are not sent this command and report success.
-            If (keys.Length >= 3) AndAlso ((keys(0) = "37-660") And (keys(2) = "00")) Then Return True
+            If (versionparts.Length >= 3) AndAlso ((versionparts(0) = "37-660") And (versionparts(2) = "00")) Then Return True
             ' With the default fields this sends "[u 3000 3000]".
             ftret = commcommand("[u " & motorphasepol.ToString & " " & motorpulsefilter.ToString & "]", 13, reply, timedout, 5000)
             ' The board must answer with "[OK]" within 5000. Any other reply counts as a failure.

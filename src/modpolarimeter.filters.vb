@@ -545,8 +545,8 @@ Partial Public Module modpolarimeter
 
             Public Sub load()
                 Dim m_dbArray(10, 10) As String
-                Dim nRows As Int32 = 0
-                Dim nCols As Int32 = 0
+                Dim columncount As Int32 = 0
+                Dim rowcount As Int32 = 0
 
                 SQL.DB_Open(True, "\SDMemory\ADP600\Databases\sensor.sdf", "<sensor-db-password>")
 
@@ -565,9 +565,9 @@ Partial Public Module modpolarimeter
                     If res Then
                         res = SQL.Set_Text_Generic("steps", "filters", "", "200")
                         'updates to new database
-                        res = SQL.Get_Table("filters", m_dbArray, nRows, nCols, "", "wavelength,scanfactor", "")
+                        res = SQL.Get_Table("filters", m_dbArray, columncount, rowcount, "", "wavelength,scanfactor", "")
                         Dim j As Integer
-                        For i As Integer = 0 To nCols - 1
+                        For i As Integer = 0 To rowcount - 1
                             'original values are in stepbehaviour in new version it will be steps
                             j = CInt((CSng(m_dbArray(1, i)) * 200.0F + 200.0F))
                             res = SQL.Set_Text_Generic("steps", "filters", "wavelength=" & m_dbArray(0, i).ToString, j.ToString)
@@ -576,11 +576,11 @@ Partial Public Module modpolarimeter
                 End If
 
                 ''Open Filter wheel database and reading filter settings to filters global
-                res = SQL.Get_Table("filters", m_dbArray, nRows, nCols, "", "wavelength,title,position,steps", "")
+                res = SQL.Get_Table("filters", m_dbArray, columncount, rowcount, "", "wavelength,title,position,steps", "")
                 ' The list is replaced completely by the table contents, so filters added only in
                 ' memory are lost.
                 items.Clear()
-                For i As Integer = 0 To nCols - 1
+                For i As Integer = 0 To rowcount - 1
                     items.Add(New classDigiFilter(CSng(m_dbArray(0, i)), m_dbArray(1, i), CInt(m_dbArray(2, i)), CInt(m_dbArray(3, i))))
                 Next
 
@@ -589,8 +589,8 @@ Partial Public Module modpolarimeter
             End Sub
             Public Sub saveall()
                 Dim m_dbArray(10, 10) As String
-                Dim nRows As Int32 = 0
-                Dim nCols As Int32 = 0
+                Dim columncount As Int32 = 0
+                Dim rowcount As Int32 = 0
 
                 SQL.DB_Open(True, "\SDMemory\ADP600\Databases\sensor.sdf", "<sensor-db-password>")
 

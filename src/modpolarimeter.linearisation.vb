@@ -220,7 +220,7 @@ Partial Public Module modpolarimeter
             Dim records As Integer = 0
             Dim newcount As Integer
             Dim count As Integer
-            Dim linhalfs() As String
+            Dim pointstrings() As String
             Dim count2 As Integer
             Dim newpair As classlinwavelen.classlinearistionpoint
             Dim tempstrings() As String
@@ -239,11 +239,11 @@ Partial Public Module modpolarimeter
                 For count = 0 To (records - 1)
                     wavelengths(count).wavelength = temp(1, count)
 
-                    linhalfs = temp(2, count).Split(";")
+                    pointstrings = temp(2, count).Split(";")
 
-                    For count2 = 0 To (linhalfs.Length - 1)
+                    For count2 = 0 To (pointstrings.Length - 1)
                         newpair = New classlinwavelen.classlinearistionpoint
-                        tempstrings = linhalfs(count2).Split(",")
+                        tempstrings = pointstrings(count2).Split(",")
                         newpair.angle = tempstrings(0)
                         newpair.correction = tempstrings(1)
                         wavelengths(count).points.Add(newpair)

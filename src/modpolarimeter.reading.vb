@@ -35,8 +35,8 @@ Partial Public Module modpolarimeter
             Dim usbfile As System.IO.StreamWriter = Nothing
             Dim resultno As Integer
             Dim line As String
-            Dim catchno As Integer
-            Dim savdi As Integer = 0
+            Dim scanno As Integer
+            Dim resultindex As Integer = 0
 
             picprogress.Visible = True
             drawprogress(picprogress, picboxIcon, lang.names(130))
@@ -64,22 +64,22 @@ Partial Public Module modpolarimeter
                     If failed = False Then
                         If filterdate <> "" Then
                             DB_Open(True, "\SDMemory\ADP600\Databases\results.sdf", "YOUR_DATABASE_PASSWORD")
-                            ' Quotes are doubled for the SQL literal. With no filter date savdi
+                            ' Quotes are doubled for the SQL literal. With no filter date resultindex
                             ' stays 0, so the export starts from index 0.
-                            savdi = Min("results", "i", "date=" & "'" & filterdate.Replace("'", "''") & "'")
+                            resultindex = Min("results", "i", "date=" & "'" & filterdate.Replace("'", "''") & "'")
                         End If
 
                         ' The header has 8 fixed columns plus 3 blocks of 10 scan columns, 38 in
                         ' all.
                         line = "Index,Date,Time,Batch,Operator,Reading,Temp,Settings,"
-                        For catchno = 0 To 9
-                            line = line & "Scan_" & (catchno + 1).ToString("00") & "_Time,"
+                        For scanno = 0 To 9
+                            line = line & "Scan_" & (scanno + 1).ToString("00") & "_Time,"
                         Next
-                        For catchno = 0 To 9
-                            line = line & "Scan_" & (catchno + 1).ToString("00") & "_Reading,"
+                        For scanno = 0 To 9
+                            line = line & "Scan_" & (scanno + 1).ToString("00") & "_Reading,"
                         Next
-                        For catchno = 0 To 9
-                            line = line & "Scan_" & (catchno + 1).ToString("00") & "_Temp,"
+                        For scanno = 0 To 9
+                            line = line & "Scan_" & (scanno + 1).ToString("00") & "_Temp,"
                         Next
 
                         ' Removes the trailing comma left by the last column.
@@ -91,14 +91,14 @@ Partial Public Module modpolarimeter
                         End Try
                     End If
                     resultno = 0
-                    ' Rows are read by consecutive index from savdi upward, one per result. The
+                    ' Rows are read by consecutive index from resultindex upward, one per result. The
                     ' loop stops at the first failed write.
                     Do While resultno < _noofsavedresults And failed = False
                         drawprogress(picprogress, picboxIcon, lang.names(231) & (resultno + 1).ToString & lang.names(88) & _noofsavedresults.ToString)
                         ' The reload replaces the contents of the module-level result, which is
                         ' why the row below reads from result rather than Me.
-                        result.loadfromdatabase(savdi, True, False)
-                        line = savdi.ToString & "," & config.datetime.datestrformat(result.average.vdate) & "," & result.average.time & ",""" & result.batch & """,""" & result.user & """," & formatreading(result.average.reading, result.average.numformat) & "," & result.average.temp(0).ToString(result.method.resoltempstring()) & ","
+                        result.loadfromdatabase(resultindex, True, False)
+                        line = resultindex.ToString & "," & config.datetime.datestrformat(result.average.vdate) & "," & result.average.time & ",""" & result.batch & """,""" & result.user & """," & formatreading(result.average.reading, result.average.numformat) & "," & result.average.temp(0).ToString(result.method.resoltempstring()) & ","
 
                         If methods.usemethods <> 0 Then
                             line = line & """" & result.method.name & ""","
@@ -111,23 +111,23 @@ Partial Public Module modpolarimeter
                         ' ones with "-" so that every row lines up with the header. The source
                         ' must hold at least method.scans entries, and scans beyond 10 are not
                         ' written.
-                        For catchno = 0 To 9
-                            If catchno < result.method.scans Then
-                                line = line & result.source(catchno).time & ","
+                        For scanno = 0 To 9
+                            If scanno < result.method.scans Then
+                                line = line & result.source(scanno).time & ","
                             Else
                                 line = line & "-,"
                             End If
                         Next
-                        For catchno = 0 To 9
-                            If catchno < result.method.scans Then
-                                line = line & formatreading(result.source(catchno).reading, result.source(catchno).numformat) & ","
+                        For scanno = 0 To 9
+                            If scanno < result.method.scans Then
+                                line = line & formatreading(result.source(scanno).reading, result.source(scanno).numformat) & ","
                             Else
                                 line = line & "-,"
                             End If
                         Next
-                        For catchno = 0 To 9
-                            If catchno < result.method.scans Then
-                                line = line & result.source(catchno).temp(0).ToString(result.method.resoltempstring()) & ","
+                        For scanno = 0 To 9
+                            If scanno < result.method.scans Then
+                                line = line & result.source(scanno).temp(0).ToString(result.method.resoltempstring()) & ","
                             Else
                                 line = line & "-,"
                             End If
@@ -139,7 +139,7 @@ Partial Public Module modpolarimeter
                         Catch exp As Exception
                             failed = True
                         End Try
-                        savdi = savdi + 1
+                        resultindex = resultindex + 1
 
                         resultno = resultno + 1
                     Loop

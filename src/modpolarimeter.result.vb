@@ -364,13 +364,13 @@ Partial Public Module modpolarimeter
         Public Function recorddates(ByVal newestfirst As Boolean) As String()
             Const baseSize As Short = 2000
             Dim temptable(1, baseSize) As String
-            Dim recordnumber As Integer = 0
+            Dim columncount As Integer = 0
             Dim i As Integer
             Dim success As Boolean
             Dim records As String()
             Dim dateslimit As Integer = 0
             SQL.DB_Open(True, "\SDMemory\ADP600\Databases\results.sdf", "YOUR_DATABASE_PASSWORD")
-            success = SQL.Get_Table("results", temptable, recordnumber, dateslimit, "", "DISTINCT date", "")
+            success = SQL.Get_Table("results", temptable, columncount, dateslimit, "", "DISTINCT date", "")
             SQL.DB_Open(False, "", "")
             ' At most 366 dates are listed, about one year of days.
             If dateslimit > 366 Then dateslimit = 366

@@ -480,8 +480,8 @@ Partial Public Module modpolarimeter
                 'Since the TEC controller has a finite resolution
                 'we need to produce more measurements close to the
                 'desired setting to ameliorate this. 
-                Dim recenttemps, recentsettos As Single()
-                ReDim recenttemps(9) : ReDim recentsettos(9)
+                Dim recentchambertemps, recentprobetemps As Single()
+                ReDim recentchambertemps(9) : ReDim recentprobetemps(9)
                 ' A set temperature change puts the count at -10, so the first check comes 20
                 ' calls later. A check that finds no settling leaves the count at 10 and repeats
                 ' every call. A nudge resets it to 0, giving 10 calls before the next one.
@@ -490,14 +490,14 @@ Partial Public Module modpolarimeter
                         ' Column 1 holds tempdegc(1) and column 0 holds tempdegc(0). Both must
                         ' have spanned less than ticktol/2 (0.1 with the default) over the last 10
                         ' samples.
-                        recenttemps(i) = previoustemps(1, i)
-                        recentsettos(i) = previoustemps(0, i)
+                        recentchambertemps(i) = previoustemps(1, i)
+                        recentprobetemps(i) = previoustemps(0, i)
                     Next
-                    Dim temptempdelta, settodelta As Single
-                    temptempdelta = Math.Abs(recenttemps.Max - recenttemps.Min)
-                    settodelta = Math.Abs(recentsettos.Max - recentsettos.Min)
-                    If temptempdelta < (ticktol / 2) And _
-                        settodelta < (ticktol / 2) Then
+                    Dim chamberdelta, probedelta As Single
+                    chamberdelta = Math.Abs(recentchambertemps.Max - recentchambertemps.Min)
+                    probedelta = Math.Abs(recentprobetemps.Max - recentprobetemps.Min)
+                    If chamberdelta < (ticktol / 2) And _
+                        probedelta < (ticktol / 2) Then
                         ' The nudge adds the remaining error in hundredths of a degree and builds
                         ' up across checks. The clamp keeps the total within plus or minus 10
                         ' degrees.
@@ -536,13 +536,13 @@ Partial Public Module modpolarimeter
             End If
 
             setpoint = globals.methods.items(globals.methods.selected).settemp
-            Static plotsettemp As Double
+            Static priorsetpoint As Double
             Dim resetflags As Boolean = False
             ' The comparison is made at 2 decimals, so changes smaller than 0.005 do not reset the
             ' status.
-            If Math.Round(setpoint, 2) <> Math.Round(plotsettemp, 2) Then
+            If Math.Round(setpoint, 2) <> Math.Round(priorsetpoint, 2) Then
                 status = statuses.notready
-                plotsettemp = setpoint
+                priorsetpoint = setpoint
                 resetflags = True
             End If
 
@@ -568,13 +568,13 @@ Partial Public Module modpolarimeter
         End Sub
         Public Function IsAnyBodyThere() As Boolean
             Dim ret As D2XX_mod.FT_STATUS
-            Dim alarms As Integer = 0
+            Dim powerstate As Integer = 0
             ' After one failed reply the port is purged and polled once more after 500 ms.
-            IsAnyBodyThere = GetPOWEROFFON(alarms)
+            IsAnyBodyThere = GetPOWEROFFON(powerstate)
             If IsAnyBodyThere = False Then
                 ret = D2XX_mod.FT_Purge(ftdi_tec_handle, D2XX_mod.FT_PURGE_RX Or D2XX_mod.FT_PURGE_TX)
                 System.Threading.Thread.Sleep(500)
-                IsAnyBodyThere = GetPOWEROFFON(alarms)
+                IsAnyBodyThere = GetPOWEROFFON(powerstate)
             End If
         End Function
         Public Function GetINPUT1(ByRef temp As Single) As Boolean

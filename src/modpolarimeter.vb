@@ -89,17 +89,17 @@ Partial Public Module modpolarimeter
         End Sub
         Sub ThreadTaskMeasure()
             Dim buffersize As Integer
-            Dim received As Boolean = False
-            Dim cmetformat As Char
-            Dim dw As Integer
+            Dim calcfailed As Boolean = False
+            Dim frametype As Char
+            Dim eventstatus As Integer
             Dim num As Integer
-            Dim cmet As String
+            Dim measurecommand As String
 
             buffersize = 0
             Dim ftstatus As FT_STATUS
             Dim bytes(1) As Byte
             Dim readdatabuffer As String = ""
-            Dim EventStatus As Integer, RxDec As Long
+            Dim rxqueue As Integer, byteswritten As Long
             Dim tp As Integer
             Dim stopped As Boolean = False
 
@@ -108,22 +108,22 @@ Partial Public Module modpolarimeter
             Dim bracketstart() As Byte = {&H3C, &H5B}
             Dim bracketend() As Byte = {&H3E, &H5D}
             Dim timer As Stopwatch = New Stopwatch
-            Dim tmm As String = ""
-            Dim dataa As String() = {}
+            Dim boardversion As String = ""
+            Dim framefields As String() = {}
             Dim datast As String() = {}
-            Dim retrybank As Boolean = False
+            Dim retryrun As Boolean = False
             result.detectionparamters = ""
 
             Do
-                retrybank = False
+                retryrun = False
                 Me.cancel = False
                 newrip = New classresult(globals.methods.items(globals.methods.selected), result.eqconsts, result.batch, result.user)
                 newrip.readtype = readtype
                 ' With the field defaults the command reads "[M1 300 1 0 0 50 30 100]".
-                cmet = "[M" & scann.ToString() & " " & steps.ToString() & " " & stepavg.ToString() & " " & spare4.ToString() & " " & spare5.ToString _
+                measurecommand = "[M" & scann.ToString() & " " & steps.ToString() & " " & stepavg.ToString() & " " & spare4.ToString() & " " & spare5.ToString _
                                                             & " " & acwblock.ToString() & " " & cwblock.ToString() & " " & backlash.ToString() & "]"
 
-                Dim bytestowrite() As Byte = System.Text.Encoding.ASCII.GetBytes(cmet)
+                Dim bytestowrite() As Byte = System.Text.Encoding.ASCII.GetBytes(measurecommand)
                 Me.status = classThreadPolMeasure.STATUSES.idle
                 Me.errors = ""
                 measurederrors = 0
@@ -132,12 +132,12 @@ Partial Public Module modpolarimeter
                 ' as part of this run.
                 ftstatus = FT_Purge(ftdi_pol_handle, FT_PURGE_.FT_PURGE_RX Or FT_PURGE_.FT_PURGE_TX)
                 ' On failure the thread ends after the message, with status still idle.
-                If galravel.GetVersion(tmm) = False Then
+                If galravel.GetVersion(boardversion) = False Then
                     globals.msgpopup.showdialogicons("System Message", "Instrument was unable to establish communication with the sensor.", "OK", 9, False, False, False, 25, 0, 0, 0)
                     Exit Sub
                 End If
                 Thread.Sleep(250)
-                ftstatus = FT_WriteStream(ftdi_pol_handle, bytestowrite, bytestowrite.Length, RxDec)
+                ftstatus = FT_WriteStream(ftdi_pol_handle, bytestowrite, bytestowrite.Length, byteswritten)
                 datapointcount = 0
                 scani = 0
 
@@ -148,24 +148,24 @@ Partial Public Module modpolarimeter
                     If (galravelfullread.cancel Or cancel) And Not stopped Then
                         ReDim bytestowrite(0)
                         bytestowrite(0) = 27
-                        FT_Write(ftdi_pol_handle, bytestowrite, 1, RxDec)
+                        FT_Write(ftdi_pol_handle, bytestowrite, 1, byteswritten)
                         stopped = True
                     End If
                     ' In D2XX the first output of FT_GetStatus is the receive-queue byte count,
-                    ' which lands in EventStatus.
-                    ftstatus = FT_GetStatus(ftdi_pol_handle, EventStatus, tp, dw)
-                    If EventStatus = 0 Then
+                    ' which lands in rxqueue.
+                    ftstatus = FT_GetStatus(ftdi_pol_handle, rxqueue, tp, eventstatus)
+                    If rxqueue = 0 Then
                         timer.Reset()
                         timer.Start()
                         ' With no bytes queued, this polls every 10 ms for up to 240 seconds.
                         Do
                             Thread.Sleep(10)
-                            ftstatus = FT_GetStatus(ftdi_pol_handle, EventStatus, tp, dw)
-                        Loop Until EventStatus > 0 Or timer.Elapsed.TotalSeconds > 240
+                            ftstatus = FT_GetStatus(ftdi_pol_handle, rxqueue, tp, eventstatus)
+                        Loop Until rxqueue > 0 Or timer.Elapsed.TotalSeconds > 240
                     End If
                     ' If the queue is still empty after the wait, the run fails and the loop
                     ' exits.
-                    If EventStatus = 0 Then
+                    If rxqueue = 0 Then
                         status = classThreadPolMeasure.STATUSES.failed
                         errors = "Error - Sensor failed to respond."
                         measuredtimedout += 1
@@ -202,7 +202,7 @@ Partial Public Module modpolarimeter
                                 If readdatabuffer.Length() > 0 Then
                                     ' The first character selects the frame type: n is a data
                                     ' point, m ends a scan, t ends the run, and E is error text.
-                                    cmetformat = readdatabuffer.Substring(0, 1)
+                                    frametype = readdatabuffer.Substring(0, 1)
                                     readdatabuffer = readdatabuffer.Substring(1)
                                     If readdatabuffer.Length() > 2 Then
                                         If readdatabuffer.Substring(0, 1) = " " Then
@@ -210,28 +210,28 @@ Partial Public Module modpolarimeter
                                         End If
                                     End If
 
-                                    ' dataa is replaced only when the payload contains a space.
+                                    ' framefields is replaced only when the payload contains a space.
                                     ' Otherwise it keeps the previous frame's fields.
-                                    If readdatabuffer.Contains(" ") Then dataa = readdatabuffer.Split(" ")
+                                    If readdatabuffer.Contains(" ") Then framefields = readdatabuffer.Split(" ")
                                 Else
-                                    cmetformat = Chr(0)
+                                    frametype = Chr(0)
                                 End If
 
-                                Select Case cmetformat
+                                Select Case frametype
                                     Case "n"
                                         If Me.status < STATUSES.collecting Then Me.status = STATUSES.collecting
                                         ' Points beyond galravelmeasure.steps are counted but not
                                         ' stored.
                                         If datapointcount < galravelmeasure.steps Then
                                             Try
-                                                datapoints(scani, 0, datapointcount) = CInt(dataa(0))
+                                                datapoints(scani, 0, datapointcount) = CInt(framefields(0))
                                             Catch ex As Exception
                                                 ' Continue Do skips the increment, so the next point
                                                 ' is written into the same slot.
                                                 Continue Do
                                             End Try
                                             Try
-                                                datapoints(scani, 1, datapointcount) = CInt(dataa(1))
+                                                datapoints(scani, 1, datapointcount) = CInt(framefields(1))
                                             Catch ex As Exception
                                                 Continue Do
                                             End Try
@@ -240,8 +240,8 @@ Partial Public Module modpolarimeter
 
                                     Case "m"
 
-                                        datam(scani, 0) = CInt(dataa(0))
-                                        datam(scani, 1) = CInt(dataa(1))
+                                        datam(scani, 0) = CInt(framefields(0))
+                                        datam(scani, 1) = CInt(framefields(1))
                                         measurereading1 = New classresult.classreading(newrip.eqconsts)
                                         measurereading1.workings.newdata()
                                         If config.service.recordrawdata Then
@@ -253,10 +253,10 @@ Partial Public Module modpolarimeter
                                             statsreadings.recordreading(measurereading1.workings.phase)
                                             newrip.source.Add(measurereading1)
                                         Else
-                                            ' received marks a calculation failure. The cancel
+                                            ' calcfailed marks a calculation failure. The cancel
                                             ' sends the stop byte, and the resulting cancelled or
                                             ' t outcome is reported as failed.
-                                            received = True
+                                            calcfailed = True
                                             errors = "Error - Failed to calculate reading."
                                             galravelfullread.cancel = True
                                         End If
@@ -272,12 +272,12 @@ Partial Public Module modpolarimeter
 
 
                                     Case "t"
-                                        datat(0) = CInt(dataa(0))
-                                        datat(1) = CInt(dataa(1))
+                                        datat(0) = CInt(framefields(0))
+                                        datat(1) = CInt(framefields(1))
                                         ' The next two bytes after a t frame are read into bytes
                                         ' and never reach the frame parser.
                                         ftstatus = FT_Read(ftdi_pol_handle, bytes, 2, tp)
-                                        If received Then
+                                        If calcfailed Then
                                             status = STATUSES.failed
                                         Else
 
@@ -302,10 +302,10 @@ Partial Public Module modpolarimeter
                                             Dim rt As String = ""
                                             galravel.Rest(rt)
                                             retryed = True
-                                            ' retrybank ends the read loop and repeats the outer
+                                            ' retryrun ends the read loop and repeats the outer
                                             ' loop, which builds a fresh newrip and resends the
                                             ' command.
-                                            retrybank = True
+                                            retryrun = True
                                         ElseIf readdatabuffer.Contains("rror - ") Then
                                             status = STATUSES.failed
                                             ' Restores the E that was removed as the frame type.
@@ -321,10 +321,10 @@ Partial Public Module modpolarimeter
                         End If
                     End If
 
-                Loop Until (status = classThreadPolMeasure.STATUSES.finished) Or status = classThreadPolMeasure.STATUSES.cancelled Or status = classThreadPolMeasure.STATUSES.failed Or retrybank
+                Loop Until (status = classThreadPolMeasure.STATUSES.finished) Or status = classThreadPolMeasure.STATUSES.cancelled Or status = classThreadPolMeasure.STATUSES.failed Or retryrun
                 ' A calculation failure followed by the sensor's stop report counts as failed, not
                 ' cancelled.
-                If received And status = classThreadPolMeasure.STATUSES.cancelled Then
+                If calcfailed And status = classThreadPolMeasure.STATUSES.cancelled Then
                     status = STATUSES.failed
                 End If
                 If Me.status = STATUSES.failed Then
@@ -338,7 +338,7 @@ Partial Public Module modpolarimeter
                     result.errors = Me.errors
                     result.saved = 3
                 End If
-            Loop Until retrybank = False
+            Loop Until retryrun = False
         End Sub
 
         ''' <summary>
@@ -349,7 +349,7 @@ Partial Public Module modpolarimeter
         Public Function calcdega(ByRef testdata(,,) As Integer, scan As Integer, ByRef datapointn As Integer, ByRef dega As Single) As Boolean
 
             Dim lowestpos As Integer = findlowestvalue(testdata, scan, datapointn)
-            Dim below As Integer
+            Dim halfwidth As Integer
             Dim up As Integer
             Dim down As Integer
             Dim centre As Integer
@@ -357,11 +357,11 @@ Partial Public Module modpolarimeter
             Dim x0 As Integer
             Dim y0 As Integer
             Dim y1 As Integer
-            Dim vallow As Integer
+            Dim samplevalue As Integer
             Dim position As Integer
             Dim bestposition As Integer
-            Dim temp As Integer
-            Dim dir As Integer
+            Dim smallestrise As Integer
+            Dim rise As Integer
             Dim notfound As Boolean
             Dim ok As Boolean
             Dim divisor As Single
@@ -369,8 +369,8 @@ Partial Public Module modpolarimeter
             Dim interpolated As Single
             Dim pointmeasured As Single
             Dim measureda() As Double = {}
-            Dim direction As scandirections
-            Dim directione As scandirections
+            Dim searchdirection As scandirections
+            Dim windowdirection As scandirections
             Dim searchfirst As Boolean
 
             Dim counted, count As Integer
@@ -383,7 +383,7 @@ Partial Public Module modpolarimeter
             If lowestpos = 0 Then Exit Function
             If Not validatedata(testdata, scan, datapointn) Then Exit Function
             Dim timeracl As New Stopwatch
-            Dim time As Double
+            Dim midpointsum As Double
 
             timeracl.Start()
             If galravel.readingalgorithm = 1 Then
@@ -404,62 +404,62 @@ Partial Public Module modpolarimeter
                 End If
                 Return ok
             End If
-            For cha As Integer = 0 To 1
-                If cha = 1 Then
-                    directione = scandirections.left
+            For side As Integer = 0 To 1
+                If side = 1 Then
+                    windowdirection = scandirections.left
                     ' For the left side in the same example, the centre is 70 and the half-width
                     ' is 140 / 1.25 / 2 = 56, so samples 14 to 126 are used.
-                    below = lowestpos / divisor / 2
+                    halfwidth = lowestpos / divisor / 2
                     centre = lowestpos / 2
                 Else
-                    directione = scandirections.right
+                    windowdirection = scandirections.right
                     ' For the right side, take 300 points with the minimum at 140. The centre is
                     ' 220 and the half-width is 160 / 1.25 / 2 = 64, so samples 156 to 284 are
                     ' used.
-                    below = (datapointn - lowestpos) / divisor / 2
+                    halfwidth = (datapointn - lowestpos) / divisor / 2
                     centre = lowestpos + (datapointn - lowestpos) / 2
                 End If
                 measureda = {}
                 counted = 0
-                time = 0
+                midpointsum = 0
                 ' The mirror search walks from the minimum in the direction opposite to the
                 ' window's own stepping.
-                direction = directione * -1
-                count = (centre) - directione * below
-                up = centre + below
-                down = centre - below
+                searchdirection = windowdirection * -1
+                count = (centre) - windowdirection * halfwidth
+                up = centre + halfwidth
+                down = centre - halfwidth
                 Do Until count < down Or count > up
-                    vallow = testdata(scan, 1, count)
-                    position = lowestpos + direction
+                    samplevalue = testdata(scan, 1, count)
+                    position = lowestpos + searchdirection
                     ' 4095 marks that no bracketing segment was found. A segment whose rise is
                     ' 4095 or more is never chosen.
-                    temp = 4095
+                    smallestrise = 4095
                     notfound = False
                     ' Stopping at position 0 keeps position - 1 inside the array.
                     Do Until position <= 0 Or position > datapointn - 1 Or notfound = True
-                        ' A segment qualifies when vallow lies between its two end values, in
+                        ' A segment qualifies when samplevalue lies between its two end values, in
                         ' either order. Among qualifying segments, the one with the smallest rise
                         ' is kept.
-                        If (vallow >= testdata(scan, 1, position) And vallow <= testdata(scan, 1, position - 1)) Or (vallow >= testdata(scan, 1, position - 1) And vallow <= testdata(scan, 1, position)) Then
-                            dir = Math.Abs(testdata(scan, 1, position) - testdata(scan, 1, position - 1))
-                            If dir < temp Then
+                        If (samplevalue >= testdata(scan, 1, position) And samplevalue <= testdata(scan, 1, position - 1)) Or (samplevalue >= testdata(scan, 1, position - 1) And samplevalue <= testdata(scan, 1, position)) Then
+                            rise = Math.Abs(testdata(scan, 1, position) - testdata(scan, 1, position - 1))
+                            If rise < smallestrise Then
                                 bestposition = position
-                                temp = dir
+                                smallestrise = rise
                             End If
                         End If
-                        position = position + direction
+                        position = position + searchdirection
                     Loop
-                    If temp <> 4095 Then
+                    If smallestrise <> 4095 Then
                         x0 = testdata(scan, 0, bestposition - 1)
                         x1 = testdata(scan, 0, bestposition)
                         y0 = testdata(scan, 1, bestposition - 1)
                         y1 = testdata(scan, 1, bestposition)
-                        interpolated = interpolate(x0, x1, y0, y1, vallow)
+                        interpolated = interpolate(x0, x1, y0, y1, samplevalue)
                         ' This is the midpoint between the sample and its mirror on the other side
                         ' of the dip, (x + interpolated) / 2. A sample at 220 mirrored at 80 gives
                         ' 150.
                         pointmeasured = testdata(scan, 0, count) - ((testdata(scan, 0, count) - interpolated) / 2)
-                        time = time + pointmeasured
+                        midpointsum = midpointsum + pointmeasured
                         counted = counted + 1
                         ' measureda is 1-based. Slot 0 stays unused, and both StdDev and the
                         ' filter loop start at 1.
@@ -468,34 +468,34 @@ Partial Public Module modpolarimeter
                     End If
 
 
-                    count = count + directione
+                    count = count + windowdirection
                 Loop
                 timeracl.Stop()
                 If counted > 0 Then
-                    Dim average As Double = time / counted
+                    Dim average As Double = midpointsum / counted
                     Dim deviation As Double = StdDev(measureda, average)
                     ' Samples outside the mean ± 2.5 standard deviations are left out of this
                     ' side's average.
                     Dim avglow As Double = average - (deviation * 2.5)
                     Dim avghigh As Double = average + (deviation * 2.5)
-                    Dim count2 As Double
-                    Dim counterased As Integer = 0
-                    Dim timered As Double = 0
+                    Dim filteredaverage As Double
+                    Dim keptcount As Integer = 0
+                    Dim keptsum As Double = 0
                     For loopp As Integer = 1 To counted
                         If measureda(loopp) <= avghigh And measureda(loopp) >= avglow Then
-                            timered += measureda(loopp)
-                            counterased = counterased + 1
+                            keptsum += measureda(loopp)
+                            keptcount = keptcount + 1
                         End If
                     Next
-                    count2 = timered / counterased
+                    filteredaverage = keptsum / keptcount
 
 
-                    ' The right side (cha 0) sets measured in degrees. The left side's result is
+                    ' The right side (side 0) sets measured in degrees. The left side's result is
                     ' then averaged with it.
-                    If cha = 0 Then
-                        measured = count2 * galravel.degreesperstep
+                    If side = 0 Then
+                        measured = filteredaverage * galravel.degreesperstep
                     Else
-                        measured = (measured + count2 * galravel.degreesperstep) / 2
+                        measured = (measured + filteredaverage * galravel.degreesperstep) / 2
                     End If
 
                     ' Each side's result, and then their average, must lie within ±90 degrees or
@@ -717,16 +717,16 @@ Partial Public Module modpolarimeter
         Public Function validatedata(ByRef testdata(,,) As Integer, scan As Integer, ByRef datapointn As Integer) As Boolean
 
             Dim pos2 As Integer = Math.Floor(datapointn / 3) - 1
-            Dim b1A As Long = 0
-            Dim b2A As Long = 0
-            Dim a1A As Long = 0
+            Dim firstthirdsum As Long = 0
+            Dim middlethirdsum As Long = 0
+            Dim lastthirdsum As Long = 0
             For i As Integer = 0 To pos2
-                b1A += testdata(scan, 1, i)
-                b2A += testdata(scan, 1, i + pos2)
-                a1A += testdata(scan, 1, i + (pos2 * 2))
+                firstthirdsum += testdata(scan, 1, i)
+                middlethirdsum += testdata(scan, 1, i + pos2)
+                lastthirdsum += testdata(scan, 1, i + (pos2 * 2))
             Next
 
-            Return b1A > b2A And b2A < a1A
+            Return firstthirdsum > middlethirdsum And middlethirdsum < lastthirdsum
         End Function
 
     End Class
