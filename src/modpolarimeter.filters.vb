@@ -348,7 +348,7 @@ Partial Public Module modpolarimeter
             ' return.
             sum = CalcChecksumTC3625(command_string.Substring(1))
             Dim tempstring As String = command_string & sum.ToString("x2")
-            command_string = CStr(tempstring) & Chr(13)
+            command_string = tempstring & Chr(13)
 
             WriteBuf = System.Text.Encoding.ASCII.GetBytes(command_string)
 
@@ -530,14 +530,14 @@ Partial Public Module modpolarimeter
                         temp = wavelength.ToString & ","
                         ' The title is written between single quotes as a text value; the other
                         ' three fields are written bare.
-                        temp = CStr(temp & "'" & title.ToString & "'") & ","
-                        temp = CStr(temp & position.ToString) & ","
+                        temp = temp & "'" & title.ToString & "'" & ","
+                        temp = temp & position.ToString & ","
                         temp &= steps.ToString
                     Else
                         temp = "wavelength=" & wavelength.ToString & ","
-                        temp = CStr(temp & "title='" & title.ToString & "'") & ","
-                        temp = CStr(temp & "position=" & position.ToString) & ","
-                        temp = CStr(temp & "steps=" & steps.ToString)
+                        temp = temp & "title='" & title.ToString & "'" & ","
+                        temp = temp & "position=" & position.ToString & ","
+                        temp = temp & "steps=" & steps.ToString
                     End If
                     output = temp
                 End Function
