@@ -9,46 +9,25 @@ Partial Public Module modpolarimeter
             errors = 4
         End Enum
         Public Function GetINPUT2OFFSET(ByRef offset As Single) As Boolean
-            Dim success As Boolean
-
-            success = GetSingle("5b", offset)
-            GetINPUT2OFFSET = success
+            GetINPUT2OFFSET = GetSingle("5b", offset)
         End Function
         Public Function GetPROPORTIONALBANDWIDTH(ByRef p As Single) As Boolean
-            Dim success As Boolean
-
-            success = GetSingle("51", p)
-            GetPROPORTIONALBANDWIDTH = success
+            GetPROPORTIONALBANDWIDTH = GetSingle("51", p)
         End Function
         Public Function GetINTEGRALGAIN(ByRef i As Single) As Boolean
-            Dim success As Boolean
-
-            success = GetSingle("52", i)
-            GetINTEGRALGAIN = success
+            GetINTEGRALGAIN = GetSingle("52", i)
         End Function
         Public Function GetDERIVATIVEGAIN(ByRef d As Single) As Boolean
-            Dim success As Boolean
-
-            success = GetSingle("53", d)
-            GetDERIVATIVEGAIN = success
+            GetDERIVATIVEGAIN = GetSingle("53", d)
         End Function
         Public Function GetDEADBAND(ByRef d As Single) As Boolean
-            Dim success As Boolean
-
-            success = GetSingle("59", d)
-            GetDEADBAND = success
+            GetDEADBAND = GetSingle("59", d)
         End Function
         Public Function GetHEATMULTIPLIER(ByRef d As Single) As Boolean
-            Dim success As Boolean
-
-            success = GetSingle("5c", d)
-            GetHEATMULTIPLIER = success
+            GetHEATMULTIPLIER = GetSingle("5c", d)
         End Function
         Public Function GetCOOLMULTIPLIER(ByRef d As Single) As Boolean
-            Dim success As Boolean
-
-            success = GetSingle("5d", d)
-            GetCOOLMULTIPLIER = success
+            GetCOOLMULTIPLIER = GetSingle("5d", d)
         End Function
         ''' <summary>
         ''' Reads a value the controller sends as a hex integer scaled by 100. Returns False on a
@@ -190,16 +169,13 @@ Partial Public Module modpolarimeter
         End Function
         Public Function SetFIXEDESIREDCONTROL(ByRef temp As Int32) As Boolean
             Dim reply As String = ""
-            Dim success As Boolean
             Dim command As String
 
             command = "1c" & temp.ToString("x8")
-            success = SendCommand(0, command, reply)
-            SetFIXEDESIREDCONTROL = success
+            SetFIXEDESIREDCONTROL = SendCommand(0, command, reply)
         End Function
         Public Function SetINPUT1OFFSET(ByVal offset As Single) As Boolean
             Dim reply As String = ""
-            Dim success As Boolean
             Dim command As String
             Dim calcval As Int32
 
@@ -207,94 +183,77 @@ Partial Public Module modpolarimeter
             ' and -1.5 becomes -150 = "ffffff6a" in two's complement. CInt rounds half to even.
             calcval = CInt(offset * 100I)
             command = "26" & calcval.ToString("x8")
-            success = SendCommand(0, command, reply)
-            SetINPUT1OFFSET = success
+            SetINPUT1OFFSET = SendCommand(0, command, reply)
         End Function
         Public Function SetINPUT2OFFSET(ByVal offset As Single) As Boolean
             Dim reply As String = ""
-            Dim success As Boolean
             Dim command As String
             Dim calcval As Int32
 
             calcval = CInt(offset * 100I)
             command = "27" & calcval.ToString("x8")
-            success = SendCommand(0, command, reply)
-            SetINPUT2OFFSET = success
+            SetINPUT2OFFSET = SendCommand(0, command, reply)
         End Function
         Public Function SetPROPORTIONALBANDWIDTH(ByVal p As Single) As Boolean
             Dim reply As String = ""
-            Dim success As Boolean
             Dim command As String
             Dim calcval As Int32
 
             calcval = CInt(p * 100I)
             command = "1d" & calcval.ToString("x8")
-            success = SendCommand(0, command, reply)
-            SetPROPORTIONALBANDWIDTH = success
+            SetPROPORTIONALBANDWIDTH = SendCommand(0, command, reply)
         End Function
         Public Function SetINTEGRALGAIN(ByVal i As Single) As Boolean
             Dim reply As String = ""
-            Dim success As Boolean
             Dim command As String
             Dim calcval As Int32
 
             calcval = CInt(i * 100I)
             command = "1e" & calcval.ToString("x8")
-            success = SendCommand(0, command, reply)
-            SetINTEGRALGAIN = success
+            SetINTEGRALGAIN = SendCommand(0, command, reply)
         End Function
         Public Function SetDERIVATIVEGAIN(ByVal d As Single) As Boolean
             Dim reply As String = ""
-            Dim success As Boolean
             Dim command As String
             Dim calcval As Int32
 
             calcval = CInt(d * 100I)
             command = "1f" & calcval.ToString("x8")
-            success = SendCommand(0, command, reply)
-            SetDERIVATIVEGAIN = success
+            SetDERIVATIVEGAIN = SendCommand(0, command, reply)
         End Function
         Public Function SetDEADBAND(ByVal d As Single) As Boolean
             Dim reply As String = ""
-            Dim success As Boolean
             Dim command As String
             Dim calcval As Int32
 
             calcval = CInt(d * 100I)
             command = "25" & calcval.ToString("x8")
-            success = SendCommand(0, command, reply)
-            SetDEADBAND = success
+            SetDEADBAND = SendCommand(0, command, reply)
         End Function
         Public Function SetHEATMULTIPLIER(ByVal d As Single) As Boolean
             Dim reply As String = ""
-            Dim success As Boolean
             Dim command As String
             Dim calcval As Int32
 
             calcval = CInt(d * 100I)
             command = "0c" & calcval.ToString("x8")
-            success = SendCommand(0, command, reply)
-            SetHEATMULTIPLIER = success
+            SetHEATMULTIPLIER = SendCommand(0, command, reply)
         End Function
         Public Function SetCOOLMULTIPLIER(ByVal d As Single) As Boolean
             Dim reply As String = ""
-            Dim success As Boolean
             Dim command As String
             Dim calcval As Int32
 
             calcval = CInt(d * 100I)
             command = "0d" & calcval.ToString("x8")
-            success = SendCommand(0, command, reply)
-            SetCOOLMULTIPLIER = success
+            SetCOOLMULTIPLIER = SendCommand(0, command, reply)
         End Function
         Public Function SetEEPROMWRITEENABLE(ByVal enable As Int32) As Boolean
             Dim reply As String = ""
-            Dim success As Boolean
             Dim command As String
 
             command = "34" & enable.ToString("x8")
-            success = SendCommand(0, command, reply)
-            SetEEPROMWRITEENABLE = success
+            SetEEPROMWRITEENABLE = SendCommand(0, command, reply)
         End Function
         Public Function SetPOWERONOFF(ByVal power As Int32) As Boolean
             Dim reply As String = ""
@@ -347,8 +306,7 @@ Partial Public Module modpolarimeter
             ' "0005" is 48+48+48+53 = 197, so the frame is "*0005c5" followed by a carriage
             ' return.
             sum = CalcChecksumTC3625(command_string.Substring(1))
-            Dim tempstring As String = command_string & sum.ToString("x2")
-            command_string = tempstring & Chr(13)
+            command_string = command_string & sum.ToString("x2") & Chr(13)
 
             WriteBuf = System.Text.Encoding.ASCII.GetBytes(command_string)
 

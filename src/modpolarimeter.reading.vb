@@ -408,7 +408,7 @@ Partial Public Module modpolarimeter
             End Sub
 
             Private Function AtoZ(ByVal intWavelength As Integer) As Single
-                Dim const0 As Double, refrot As Double, rot As Double, const2 As Double, const4 As Double, const6 As Double, specrot As Double, microns As Double
+                Dim const0 As Double, refrot As Double, const2 As Double, const4 As Double, const6 As Double, specrot As Double, microns As Double
                 Dim wavelen As Double = galravel.filters.wavelensingle(intWavelength)
 
                 const0 = -0.075047659
@@ -420,8 +420,7 @@ Partial Public Module modpolarimeter
                 ' microns. The factor returned is 100 divided by that value times refrot.
                 specrot = 1.0 / (const0 + const2 * microns ^ 2 + const4 * microns ^ 4 + const6 * microns ^ 6)
                 refrot = 40.777
-                rot = specrot * refrot
-                Return 100.0 / rot
+                Return 100.0 / (specrot * refrot)
             End Function
 
 

@@ -578,16 +578,13 @@ Partial Public Module modpolarimeter
             End If
         End Function
         Public Function GetINPUT1(ByRef temp As Single) As Boolean
-            Dim ret As Boolean = GetSingle("01", temp)
-            Return ret
+            Return GetSingle("01", temp)
         End Function
         Public Function GetINPUT2(ByRef temp As Single) As Boolean
-            Dim ret As Boolean = GetSingle("06", temp)
-            Return ret
+            Return GetSingle("06", temp)
         End Function
         Public Function GetINPUT1OFFSET(ByRef offset As Single) As Boolean
-            Dim ret As Boolean = GetSingle("5a", offset)
-            Return ret
+            Return GetSingle("5a", offset)
         End Function
     End Class
 End Module
