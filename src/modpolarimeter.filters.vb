@@ -830,7 +830,7 @@ Partial Public Class classresult
         Public user As String = "-"
 
         Public Sub clear()
-            modpolarimeter.result.saved = 0
+            modpolarimeter.result.saved = classresult.actions.none
             modpolarimeter.result.user = "-"
             modpolarimeter.result.batch = "-"
         End Sub
@@ -893,10 +893,10 @@ Partial Public Class classresult
         ' alter it.
         globals.methods.copycontents(sourcemethod, Me.method)
         Me.source = New List(Of classresult.classreading)
-        Me.stats(0) = New classresult.classstat
-        Me.stats(1) = New classresult.classstat
-        Me.stats(2) = New classresult.classstat
-        Me.stats(3) = New classresult.classstat
+        Me.stats(classstat.stat_paramters.reading) = New classresult.classstat
+        Me.stats(classstat.stat_paramters.tempprobe) = New classresult.classstat
+        Me.stats(classstat.stat_paramters.tempchamber) = New classresult.classstat
+        Me.stats(classstat.stat_paramters.angle) = New classresult.classstat
         Me.batch = _batch
         Me.user = _user
         ' _eqconsts may have up to 7 elements. Any entries it does not supply stay 0.
@@ -917,7 +917,7 @@ Partial Public Class classresult
         Dim printstring As New Text.StringBuilder
         ' Printer type 4 prints over the network and needs the connection opened before anything
         ' is sent.
-        If printer = 4 Then
+        If printer = classconfig.classrecord.printertype.network Then
             opennetworkprinterconnection(printeripaddress)
 
         End If
@@ -941,7 +941,7 @@ Partial Public Class classresult
 
         sendformfeedtoprinter(printer)
 
-        If printer = 4 Then
+        If printer = classconfig.classrecord.printertype.network Then
             closenetworkprinterconnection()
 
         End If

@@ -547,7 +547,7 @@ Partial Public Module modpolarimeter
         Public status As statuses
         Public stepvalue As Integer = 0
         Public numberofcycles As Integer = 0
-        Public direction As Integer = 1
+        Public direction As Integer = DIRECTION_NEG
         Private STEPMIN As Integer = -16000
         Private STEPMAX As Integer = 16000
         Private Const STEPINTERVAL As Integer = 1000
@@ -588,7 +588,7 @@ Partial Public Module modpolarimeter
 
             numberofcycles = 0
             ' Direction 1 is DIRECTION_NEG, so the first sweep runs from 0 towards STEPMIN.
-            direction = 1
+            direction = DIRECTION_NEG
             stepvalue = 0
 
 

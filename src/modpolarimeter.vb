@@ -336,7 +336,7 @@ Partial Public Module modpolarimeter
                     ' Only this exact text sets the sample-too-dark status.
                     If Me.errors = "Error - Sample too dark" Then galravel.status = classGalraVel.statuses.error_sampletoodark
                     result.errors = Me.errors
-                    result.saved = 3
+                    result.saved = classresult.actions.error_detected
                 End If
             Loop Until retryrun = False
         End Sub
@@ -386,7 +386,7 @@ Partial Public Module modpolarimeter
             Dim midpointsum As Double
 
             timeracl.Start()
-            If galravel.readingalgorithm = 1 Then
+            If galravel.readingalgorithm = classGalraVel.READINGALGORITHM_POLYFIT Then
                 Dim eqn(5) As Double
                 ' tdata is filled from column 1 because polycalc sums columns 1 to UBound and
                 ' ignores column 0.
