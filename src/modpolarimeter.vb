@@ -673,7 +673,7 @@ Partial Public Module modpolarimeter
         ''' Returns the index of the smallest row-1 value among the first count points. On ties the
         ''' earliest wins, and a count of 0 returns 0.
         ''' </summary>
-        Public Function findlowestvalue(ByVal array(,,) As VariantType, ByVal scan As Integer, ByVal count As Integer) As Integer
+        Public Function findlowestvalue(ByVal array(,,) As Integer, ByVal scan As Integer, ByVal count As Integer) As Integer
             Dim x As Integer
             Dim lowest As Integer
             Dim val As Integer
