@@ -8,7 +8,7 @@ Partial Public Module colourandconnect
     ''' folder.
     ''' </summary>
     Public Class usbdisk
-        Private Shared Function real(ByVal p As String) As String
+        Private Shared Function localpath(ByVal p As String) As String
             If Path.DirectorySeparatorChar = "/"c Then p = p.Replace("\", "/")
             Return p
         End Function
@@ -16,7 +16,7 @@ Partial Public Module colourandconnect
         Private Shared Function root() As String
             Dim r As String = Environment.GetEnvironmentVariable("ADP600_USBDISK")
             If String.IsNullOrEmpty(r) Then r = "/media/usbdisk"
-            Return real(r).TrimEnd("/"c, "\"c)
+            Return localpath(r).TrimEnd("/"c, "\"c)
         End Function
 
         ''' <summary>How many USB disks are plugged in (0 or 1 here).</summary>
@@ -42,7 +42,7 @@ Partial Public Module colourandconnect
 
         ''' <summary>The backups in an instrument folder, newest first; False when there are none.</summary>
         Public Shared Function restoreoptionsbackup(ByVal instrumentfolder As String, ByRef names() As String) As Boolean
-            Dim backups As New DirectoryInfo(Path.Combine(root(), real(instrumentfolder), "Backups"))
+            Dim backups As New DirectoryInfo(Path.Combine(root(), localpath(instrumentfolder), "Backups"))
             If Not backups.Exists Then Return False
             names = (From d In backups.GetDirectories() Order By d.LastWriteTime Descending Select d.Name).ToArray()
             Return names.Length > 0
@@ -53,7 +53,7 @@ Partial Public Module colourandconnect
         ''' instrument databases, and (checkmodel) an instrument of the same model.
         ''' </summary>
         Public Shared Function clonefoldercompatible(ByVal folder As String, ByVal checkmodel As Boolean) As Boolean
-            folder = real(folder)
+            folder = localpath(folder)
             If Not (File.Exists(Path.Combine(folder, "CONFIG.SDF")) AndAlso File.Exists(Path.Combine(folder, "instrument.sdf"))) Then Return False
             If Not checkmodel Then Return True
             Dim conn As System.Data.SqlServerCe.SqlCeConnection = Nothing
@@ -67,8 +67,8 @@ Partial Public Module colourandconnect
         ''' <summary>Copies the database files of folder over those in use (not the language database).</summary>
         Public Shared Function restorefromfolder(ByVal folder As String) As Boolean
             Try
-                Dim dest As String = real(dbPath)
-                For Each f As FileInfo In New DirectoryInfo(real(folder)).GetFiles()
+                Dim dest As String = localpath(dbPath)
+                For Each f As FileInfo In New DirectoryInfo(localpath(folder)).GetFiles()
                     If f.Name.ToLower <> "language.sdf" Then f.CopyTo(Path.Combine(dest, f.Name), True)
                 Next
                 Return True
@@ -86,7 +86,7 @@ Partial Public Module colourandconnect
             If Not singleusbdiskname(diskroot) Then Return False
             Try
                 Dim dest As DirectoryInfo = Directory.CreateDirectory(Path.Combine(diskroot, instrument.serialno, "Backups", name))
-                For Each f As FileInfo In New DirectoryInfo(real(dbPath)).GetFiles()
+                For Each f As FileInfo In New DirectoryInfo(localpath(dbPath)).GetFiles()
                     f.CopyTo(Path.Combine(dest.FullName, f.Name), True)
                 Next
             Catch ex As Exception

@@ -737,16 +737,16 @@ Partial Module globals
             End If
 
             g.DrawString(resultdata.source(sourcecounter).time, ftmenuwesternvalue, sbtextonform, 0 + hoffset, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcecounter + voffset)
-            Dim disparam As String
-            variabledisplay(resultdata.source(sourcecounter).reading, resultdata.source(sourcecounter).numformat, disparam)
+            Dim readingtext As String
+            variabledisplay(resultdata.source(sourcecounter).reading, resultdata.source(sourcecounter).numformat, readingtext)
             Dim ftEntry As Font = ftmenuwesternvalue
-            Dim textwidth As Single = g.MeasureString(disparam.TrimEnd, ftmenuwesternvalue).Width
+            Dim textwidth As Single = g.MeasureString(readingtext.TrimEnd, ftmenuwesternvalue).Width
             ' A reading wider than 78 pixels is drawn one point smaller.
             If textwidth > 78 Then
                 ftEntry = CreateFont("Tahoma", stdfontsize - 1, LogFontWeight.Regular, LogFontQuality.ClearType)
             End If
 
-            g.DrawString(disparam, ftEntry, sbtextonform, 82 + hoffset, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcecounter + voffset)
+            g.DrawString(readingtext, ftEntry, sbtextonform, 82 + hoffset, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcecounter + voffset)
             g.DrawString(resultdata.source(sourcecounter).temp(0).ToString(resultdata.method.resoltempstring), ftmenuwesternvalue, sbtextonform, 170 + hoffset, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcecounter + voffset)
         Next
 
@@ -909,13 +909,13 @@ Partial Module globals
         Dim messagereceivedstr As String = ""
 
         If TCPDataAvailable() Then
-            Dim messagereceived As Integer = mytcpstream.Read(bytes, 0, bytes.Length)
+            Dim bytesread As Integer = mytcpstream.Read(bytes, 0, bytes.Length)
             ' The byte count is used as a condition, so 0 bytes (the peer closed) skips decoding.
             ' Decoding is ASCII.
-            If messagereceived Then
-                messagereceivedstr = System.Text.Encoding.ASCII.GetString(bytes, 0, messagereceived)
+            If bytesread Then
+                messagereceivedstr = System.Text.Encoding.ASCII.GetString(bytes, 0, bytesread)
                 ' Added to fix serial link terminal program detecting only one char in on send.
-                mytcpstream.Write(bytes, 0, messagereceived)
+                mytcpstream.Write(bytes, 0, bytesread)
             End If
         End If
         ' Restarted on every call, even when nothing arrived, so a caller polling more often than
@@ -1508,33 +1508,33 @@ Partial Module globals
     Public Function calcdform(ByVal sourcemethod As classmethods.classmethod, ByVal newreading As modpolarimeter.classresult.classreading) As Integer
 
         Dim frontp As Integer
+        Dim savedbackp As Integer
         Dim backp As Integer
-        Dim tempbackp As Integer
         Dim sign As Integer
-        Dim tempfrontp As Integer
+        Dim savedfrontp As Integer
 
         ' Side effect: newreading.numformat is overwritten with the scale's own dform. The caller
         ' has to store the returned value itself.
         newreading.numformat = scales.items(scales.findindex(sourcemethod.scale, True)).dform
         frontp = newreading.numformat And 7
         sign = newreading.numformat And 8
-        tempbackp = (newreading.numformat And 240) >> 4
+        backp = (newreading.numformat And 240) >> 4
         ' Each resolution step above 1 moves one digit from the integer part to the decimals.
         ' Resolution 1 leaves the scale format as it is.
         frontp += 1 - sourcemethod.resol
-        tempbackp += sourcemethod.resol - 1
+        backp += sourcemethod.resol - 1
         ' Non-negative readings get one more integer digit and bit 3 set, so the column a minus
         ' sign would take is used for a digit instead.
         If newreading.reading >= 0 Then
             frontp += 1
             sign = 8
         ElseIf newreading.reading < 0 And newreading.reading > -1 Then
-            If tempbackp = 5 Then
-                tempbackp -= 1
+            If backp = 5 Then
+                backp -= 1
             End If
         End If
-        tempfrontp = frontp
-        backp = tempbackp
+        savedfrontp = frontp
+        savedbackp = backp
         Dim quitloop As Integer = 0
         ' While the reading would round up to a value needing one more integer digit, a decimal is
         ' traded for an integer digit. Example: with scale &H32 and resolution 1, reading 1234.5
@@ -1543,25 +1543,25 @@ Partial Module globals
         Do Until quitloop <> 0
             Dim xcomp As Double
             xcomp = 10 ^ frontp
-            xcomp -= (5 / 10 ^ (tempbackp + 1))
+            xcomp -= (5 / 10 ^ (backp + 1))
             If Math.Abs(newreading.reading) >= xcomp Then
-                If tempbackp > 0 Then
-                    tempbackp -= 1
+                If backp > 0 Then
+                    backp -= 1
                     frontp += 1
                 Else
                     ' With no decimals left to give up, the original counts are restored. The
                     ' value then prints as dashes in variabledisplay.
                     quitloop = -1
-                    frontp = tempfrontp
-                    tempbackp = backp
+                    frontp = savedfrontp
+                    backp = savedbackp
                 End If
             Else
                 quitloop = -1
             End If
         Loop
 
-        tempbackp <<= 4
-        calcdform = frontp Or sign Or tempbackp
+        backp <<= 4
+        calcdform = frontp Or sign Or backp
 
     End Function
 
@@ -1571,7 +1571,7 @@ Partial Module globals
         '
         ' Large size
         '
-        Dim sourcerect As New Rectangle(0, 0, 85, 85)
+        Dim destrect As New Rectangle(0, 0, 85, 85)
 
         ' Glyph indices 0-9 are digits. MENUICONS_PRINT, MENUICONS_CALIBGREY and MENUICONS_PADLOCK
         ' serve as glyph slots 10, 11 and 12 (the dot). The second index is the colour variant,
@@ -1743,36 +1743,36 @@ Partial Module globals
         '
         ' Spinner bitmaps
         '
-        Dim datarect As Rectangle
+        Dim sourcerect As Rectangle
         Dim spinnercounter As Integer = 0
 
         ' Spinner strips hold 85-pixel frames side by side, with frame n starting at x = 85 * n.
         ' These three loops fill frames 0-17.
         Do
-            datarect = New Rectangle(85 * spinnercounter, 0, 85, 85)
+            sourcerect = New Rectangle(85 * spinnercounter, 0, 85, 85)
             bmspinnersearching(spinnercounter) = New Bitmap(85, 85)
             Dim g2 As Graphics = Graphics.FromImage(bmspinnersearching(spinnercounter))
-            g2.DrawImage(My.Resources.bm_spinnerseach, sourcerect, datarect, GraphicsUnit.Pixel)
+            g2.DrawImage(My.Resources.bm_spinnerseach, destrect, sourcerect, GraphicsUnit.Pixel)
             g2.Dispose()
             spinnercounter += 1
         Loop Until spinnercounter > MENUICONS_OPTOFF
 
         spinnercounter = 0
         Do
-            datarect = New Rectangle(85 * spinnercounter, 0, 85, 85)
+            sourcerect = New Rectangle(85 * spinnercounter, 0, 85, 85)
             bmspinnerblank(spinnercounter) = New Bitmap(85, 85)
             Dim g2 As Graphics = Graphics.FromImage(bmspinnerblank(spinnercounter))
-            g2.DrawImage(My.Resources.bm_spinnerblank, sourcerect, datarect, GraphicsUnit.Pixel)
+            g2.DrawImage(My.Resources.bm_spinnerblank, destrect, sourcerect, GraphicsUnit.Pixel)
             g2.Dispose()
             spinnercounter += 1
         Loop Until spinnercounter > MENUICONS_OPTOFF
 
         spinnercounter = 0
         Do
-            datarect = New Rectangle(85 * spinnercounter, 0, 85, 85)
+            sourcerect = New Rectangle(85 * spinnercounter, 0, 85, 85)
             bmspinnerhourglass(spinnercounter) = New Bitmap(85, 85)
             Dim g2 As Graphics = Graphics.FromImage(bmspinnerhourglass(spinnercounter))
-            g2.DrawImage(My.Resources.bm_spinnerhourglass, sourcerect, datarect, GraphicsUnit.Pixel)
+            g2.DrawImage(My.Resources.bm_spinnerhourglass, destrect, sourcerect, GraphicsUnit.Pixel)
             g2.Dispose()
             spinnercounter += 1
         Loop Until spinnercounter > MENUICONS_OPTOFF
@@ -1780,10 +1780,10 @@ Partial Module globals
         ' The progress strip has 20 frames, 0-19.
         spinnercounter = 0
         Do
-            datarect = New Rectangle(85 * spinnercounter, 0, 85, 85)
+            sourcerect = New Rectangle(85 * spinnercounter, 0, 85, 85)
             bmspinnerprogress(spinnercounter) = New Bitmap(85, 85)
             Dim g2 As Graphics = Graphics.FromImage(bmspinnerprogress(spinnercounter))
-            g2.DrawImage(My.Resources.bm_spinnerprogress, sourcerect, datarect, GraphicsUnit.Pixel)
+            g2.DrawImage(My.Resources.bm_spinnerprogress, destrect, sourcerect, GraphicsUnit.Pixel)
             g2.Dispose()
             spinnercounter += 1
         Loop Until spinnercounter > MENUICONS_LEFT
@@ -1792,8 +1792,8 @@ Partial Module globals
 
     Public Sub createpeltiericons()
 
-        Dim datarect As Rectangle
         Dim sourcerect As Rectangle
+        Dim destrect As Rectangle
         Dim x As Integer
         Dim y As Integer
         Dim g As Graphics
@@ -1804,16 +1804,16 @@ Partial Module globals
         For x = 0 To 7
             For y = 0 To 2
                 If x < 7 Then
-                    datarect = New Rectangle(MENUICONS_PRINT * x, MENUICONS_RIGHT * y, MENUICONS_PRINT, MENUICONS_RIGHT)
-                    sourcerect = New Rectangle(0, 0, MENUICONS_PRINT, MENUICONS_RIGHT)
+                    sourcerect = New Rectangle(MENUICONS_PRINT * x, MENUICONS_RIGHT * y, MENUICONS_PRINT, MENUICONS_RIGHT)
+                    destrect = New Rectangle(0, 0, MENUICONS_PRINT, MENUICONS_RIGHT)
                     bm_peltiericons(x, y) = New Bitmap(MENUICONS_PRINT, MENUICONS_RIGHT)
                 Else
-                    datarect = New Rectangle(70, MENUICONS_RIGHT * y, MENUICONS_RIGHT, MENUICONS_RIGHT)
-                    sourcerect = New Rectangle(0, 0, MENUICONS_RIGHT, MENUICONS_RIGHT)
+                    sourcerect = New Rectangle(70, MENUICONS_RIGHT * y, MENUICONS_RIGHT, MENUICONS_RIGHT)
+                    destrect = New Rectangle(0, 0, MENUICONS_RIGHT, MENUICONS_RIGHT)
                     bm_peltiericons(x, y) = New Bitmap(MENUICONS_RIGHT, MENUICONS_RIGHT)
                 End If
                 g = Graphics.FromImage(bm_peltiericons(x, y))
-                g.DrawImage(My.Resources.bm_peltiericons, sourcerect, datarect, GraphicsUnit.Pixel)
+                g.DrawImage(My.Resources.bm_peltiericons, destrect, sourcerect, GraphicsUnit.Pixel)
                 g.Dispose()
             Next
         Next
@@ -2015,7 +2015,7 @@ Partial Module globals
 
         Dim datarect As New Rectangle(0, 0, MAXUSERS, MAXUSERS)
         Dim stwatch As New Stopwatch
-        Dim updateicons As Boolean = False
+        Dim cachecurrent As Boolean = False
 
         stwatch.Reset()
         stwatch.Start()
@@ -2032,7 +2032,7 @@ Partial Module globals
                     If line.Length >= MENUICONS_GREENREAD Then
                         line = line.Substring(MENUICONS_PRINT)
                         If line = MENUICONS_VERSION Then
-                            updateicons = True
+                            cachecurrent = True
                         End If
                     End If
                 End If
@@ -2044,7 +2044,7 @@ Partial Module globals
             Directory.CreateDirectory("\SDMemory\ADP600\Cache\MenuIcons")
         End If
 
-        If updateicons Then
+        If cachecurrent Then
             Dim x As Integer
             Dim y As Integer
             ' Rows 0-35 and columns 0-9 are used; the array's last row and column stay empty.
@@ -2195,10 +2195,10 @@ Partial Module globals
         Dim lastpos As Integer = 0
         Dim nextpos As Integer = 0
         Dim phrase As String = ""
-        Dim maxtextwidth As Single
+        Dim textwidth As Single
 
-        maxtextwidth = g.MeasureString(source, curfont).Width
-        If maxtextwidth < maxwidth Then
+        textwidth = g.MeasureString(source, curfont).Width
+        If textwidth < maxwidth Then
             Return source
         End If
 
@@ -2212,9 +2212,9 @@ Partial Module globals
 
         While chpos < source.Length
             phrase = source.Substring(lastpos, chpos - lastpos + 1)
-            maxtextwidth = g.MeasureString(phrase, curfont).Width
+            textwidth = g.MeasureString(phrase, curfont).Width
             nextpos = chpos
-            If maxtextwidth > maxwidth Then
+            If textwidth > maxwidth Then
                 If Not phrase.Contains(" ") Then
                     ' This phrase has to be just one word
                     Dim phrasetrim As String = phrase
@@ -2356,21 +2356,21 @@ Partial Module globals
 
     Public Sub drawHeaderUserLoggedIn(ByRef g As Graphics)
 
-        Dim panelstart As Integer
+        Dim iconsheety As Integer
 
-        Dim loggedout As Boolean = False
+        Dim logindisabled As Boolean = False
         If users.member.Count > 2 Then
             If users.member(2).pin = users.disablingpin Then
-                loggedout = True
+                logindisabled = True
             End If
         End If
         ' Member 2 with the disabling pin counts as logged in for the panel colour.
-        If Not users.loggedin = USER_NOTLOGGEDIN Or loggedout Then
+        If Not users.loggedin = USER_NOTLOGGEDIN Or logindisabled Then
             g.FillRectangle(New SolidBrush(COLOUR_HEADER_SUCCESS), 0, 0, MENUICONS_OPTIONONORANGE, 39)
-            panelstart = 40
+            iconsheety = 40
         Else
             g.FillRectangle(New SolidBrush(COLOUR_HEADER_WARNING), 0, 0, MENUICONS_OPTIONONORANGE, 39)
-            panelstart = MENUICONS_RIGHT
+            iconsheety = MENUICONS_RIGHT
         End If
         If users.member.Count > 0 AndAlso Not users.member(users.loggedin).idbitmap Is Nothing Then
             g.DrawImage(users.member(users.loggedin).idbitmap, 0, 0)
@@ -2378,7 +2378,7 @@ Partial Module globals
             Dim datarect As Rectangle
             ' Icon row 40 in the user icon sheet is the logged-in picture and row 20 the
             ' logged-out one. Each is 14 by 20 pixels, drawn at (9, 14).
-            datarect = New Rectangle(0, panelstart, MENUICONS_HOME, MENUICONS_RIGHT)      'offset on bitmap for icon to extract from
+            datarect = New Rectangle(0, iconsheety, MENUICONS_HOME, MENUICONS_RIGHT)      'offset on bitmap for icon to extract from
             Dim framerect As New Rectangle(9, MENUICONS_HOME, MENUICONS_HOME, MENUICONS_RIGHT)  'offset on header for location of icon
             g.DrawImage(My.Resources.bm_usericons, framerect, datarect, GraphicsUnit.Pixel)
         End If
@@ -2421,12 +2421,11 @@ Partial Module globals
     Public Sub drawHeaderPeltierData(ByRef g As Graphics)
 
         Static iconcounter As Integer = 0
-        Static loggedinclosed As Boolean = False
+        Static probeerrorlogged As Boolean = False
 
         Dim backcolour As Color
         Dim backbrush As SolidBrush
-        Dim Frame As Integer
-        Dim colourcalc As Integer = -1
+        Dim frame As Integer = -1
         Dim IconNo As Integer
         backcolour = COLOUR_PALETTE_XYLEMGREEN
 
@@ -2448,38 +2447,37 @@ Partial Module globals
         g.DrawImage(bm_peltiericons(0, IconNo), 8, 49)
         Select Case digitec.status
             Case modpolarimeter.classDigiTEC.statuses.stable
-                colourcalc = 5
+                frame = 5
             Case modpolarimeter.classDigiTEC.statuses.notready, modpolarimeter.classDigiTEC.statuses.errors
                 ' notready usually means that it's switched off
-                colourcalc = 6
+                frame = 6
             Case modpolarimeter.classDigiTEC.statuses.unstable
                 ' While unstable, frames 1-4 cycle on successive calls. Stable shows frame 5, not
                 ' ready or error shows frame 6, and anything else frame 1.
                 If iconcounter = 0 Then
-                    colourcalc = 1
+                    frame = 1
                 ElseIf iconcounter = 1 Then
-                    colourcalc = 2
+                    frame = 2
                 ElseIf iconcounter = 2 Then
-                    colourcalc = 3
+                    frame = 3
                 Else
-                    colourcalc = 4
+                    frame = 4
                 End If
                 iconcounter += 1
                 If iconcounter > 3 Then
                     iconcounter = 0
                 End If
             Case Else
-                colourcalc = 1
+                frame = 1
         End Select
-        Frame = colourcalc
-        g.DrawImage(bm_peltiericons(Frame, IconNo), MENUICONS_RIGHT, 49)
+        g.DrawImage(bm_peltiericons(frame, IconNo), MENUICONS_RIGHT, 49)
         If digitec.status = modpolarimeter.classDigiTEC.statuses.errors Then
             g.DrawString("Check probes", ftsmallnarrowfont, New SolidBrush(Color.White), 34, 48)
             ' The probe error goes to the log once; the flag is cleared in the plain-text branch
             ' below.
-            If Not loggedinclosed Then
+            If Not probeerrorlogged Then
                 syslog.add(SYSLOG_ERROR, "Temperature probe error.")
-                loggedinclosed = True
+                probeerrorlogged = True
             End If
         Else
             'ADP600 code modifications begin------------------------------------------------------
@@ -2548,7 +2546,7 @@ Partial Module globals
                 drawStringGlow(tempg, pvtemptext, ftsmallnarrowfont, New SolidBrush(Color.White), CInt(79 - s.Width), 12, backbrush.Color, False)
                 g.DrawImage(tracebm, graphiconwidth, 43)
             Else
-                loggedinclosed = False
+                probeerrorlogged = False
                 Dim tempsptext As String = "--.-"
                 If Not methods Is Nothing Then
                     If methods.selected < methods.items.Count Then
@@ -3165,8 +3163,8 @@ Partial Module globals
     Public Sub print24columndata(ByRef result As modpolarimeter.classresult, ByVal printer As Byte)
 
         Dim sb As New StringBuilder
-        Dim curbmstatstr As String
-        curbmstatstr = ""
+        Dim anglestr As String
+        anglestr = ""
 
         print24readaddinfo(result, printer)
 
@@ -3181,8 +3179,8 @@ Partial Module globals
 
         Select Case result.method.scaleequation
             Case 102
-                curbmstatstr = formatreading(result.average.misc(0), result.average.numformat)
-                sb.AppendFormat("Angle:    {0}\r\n", curbmstatstr)
+                anglestr = formatreading(result.average.misc(0), result.average.numformat)
+                sb.AppendFormat("Angle:    {0}\r\n", anglestr)
                 sendstringtoprinter(sb.ToString, printer)
                 sb.Length = 0
                 sb.AppendFormat("Conc.: (g/100cm3){0,7:0.0000}\r\n", result.eqconsts(3))
@@ -3192,8 +3190,8 @@ Partial Module globals
                 sendstringtoprinter(sb.ToString, printer)
                 sb.Length = 0
             Case 107
-                curbmstatstr = formatreading(result.average.misc(0), result.average.numformat)
-                sb.AppendFormat("Angle:    {0}\r\n", curbmstatstr)
+                anglestr = formatreading(result.average.misc(0), result.average.numformat)
+                sb.AppendFormat("Angle:    {0}\r\n", anglestr)
                 sendstringtoprinter(sb.ToString, printer)
                 sb.Length = 0
                 sb.AppendFormat("Conc.: (g/100cm3){0,7:0.0000}\r\n", result.eqconsts(3))
@@ -3371,7 +3369,7 @@ Partial Module globals
 
         Dim res As DialogResult
         Dim restext As String = ""
-        Dim numberofrefs As New List(Of String)
+        Dim entries As New List(Of String)
         Dim str() As String = stringlist.Split(vbTab)
 
         alphain.caption = title + ":"
@@ -3379,16 +3377,16 @@ Partial Module globals
         alphain.note = note
         alphain.maxtextlen = maxtextlen
         If stringlist <> "none" Then
-            numberofrefs.AddRange(str)
+            entries.AddRange(str)
         End If
         Do
             restext = ""
             ' The add entry is listed first, and only while there is room for another item.
-            If numberofrefs.Count < maxnoitems Then
+            If entries.Count < maxnoitems Then
                 restext = lang.values(MENUICONS_DATAGREY) + vbTab
             End If
-            For counter1 As Integer = 0 To numberofrefs.Count - 1
-                restext += numberofrefs(counter1) + vbTab
+            For counter1 As Integer = 0 To entries.Count - 1
+                restext += entries(counter1) + vbTab
             Next
             restext = restext.TrimEnd(vbTab)
             alist.showdialog(title, restext, True, False)
@@ -3401,7 +3399,7 @@ Partial Module globals
                     alphain.text = ""
                     res = alphain.showdialog()
                     If res = 1 Then
-                        numberofrefs.Add(alphain.text)
+                        entries.Add(alphain.text)
                     End If
                 Else
                     'edit existing entry
@@ -3410,7 +3408,7 @@ Partial Module globals
                     ' The item is found by its text, so with duplicates the first match is edited.
                     ' refno is set before the next list reuses alist and changes curpos.
                     For item = 0 To alist.items.Count - 1
-                        If alist.items(alist.curpos).ToString = numberofrefs(item).ToString Then
+                        If alist.items(alist.curpos).ToString = entries(item).ToString Then
                             refno = item
                             Exit For
                         End If
@@ -3422,14 +3420,14 @@ Partial Module globals
                             ' Edit name
                             alphain.title = lang.names(60)
                             alphain.lcase = lowercase
-                            alphain.text = numberofrefs(refno)
+                            alphain.text = entries(refno)
                             res = alphain.showdialog()
                             If res = 1 Then
-                                numberofrefs(refno) = alphain.text
+                                entries(refno) = alphain.text
                             End If
                         Else
                             ' Remove
-                            numberofrefs.RemoveAt(refno)
+                            entries.RemoveAt(refno)
                         End If
                         ' Resetting the action reopens the list instead of ending the loop.
                         alist.action = classalist.actionresult.none
@@ -3439,8 +3437,8 @@ Partial Module globals
         Loop Until alist.action = classalist.actionresult.quit
 
         stringlist = ""
-        For refno As Integer = 0 To numberofrefs.Count - 1
-            stringlist += numberofrefs(refno) + vbTab
+        For refno As Integer = 0 To entries.Count - 1
+            stringlist += entries(refno) + vbTab
         Next
         stringlist = stringlist.TrimEnd(vbTab)
 
