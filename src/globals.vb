@@ -395,19 +395,11 @@ Partial Module globals
 
     Public Sub drawVersionData(ByVal g As Graphics, ByVal y As Integer, ByVal caption As String, ByVal codeno As String, Optional ByVal version As String = "")
 
-        Dim ftmenuvalue As Font
-        Dim ftmenubutton As Font
-
-        ftmenuvalue = globals.ftmenuvalue
-        ftmenubutton = globals.ftmenubutton
-
         g.DrawString(caption, ftmenuvalue, stdbrushblack, 24, y)
         g.DrawString(codeno, ftmenubutton, stdbrushblack, 225, y)
         ' The version starts 10 pixels right of the measured code number.
         If version <> "" Then
-            Dim size As New SizeF
-            size = g.MeasureString(codeno, ftmenubutton)
-            g.DrawString(version, ftmenuvalue, stdbrushblack, 225 + size.Width + 10, y)
+            g.DrawString(version, ftmenuvalue, stdbrushblack, 225 + g.MeasureString(codeno, ftmenubutton).Width + 10, y)
         End If
 
     End Sub
@@ -551,12 +543,10 @@ Partial Module globals
                     ' Restore from backup
                     '
                     Dim restoreselected As Integer = 0
-                    Dim curitem As classalist.classitem
                     Dim curitemstr As String
                     ' The backup name is read from the list item before the next list reuses
                     ' alist.
-                    curitem = alist.items(alist.curpos)
-                    curitemstr = curitem.value
+                    curitemstr = alist.items(alist.curpos).value
                     Dim restoreitems() As String = {"Restore from", "Delete backup"}
                     alist.autolistfromarray(restoreselected, curitemstr, restoreitems, False, False)
                     If alist.action = classalist.actionresult.selected Then
@@ -821,9 +811,7 @@ Partial Module globals
         GetIPv4Address = Environment.GetEnvironmentVariable("ADP600_IPADDRESS")
         If GetIPv4Address <> "" Then Exit Function
         Try
-            Dim strHostName As String
-            strHostName = System.Net.Dns.GetHostName()
-            Dim iphe As System.Net.IPHostEntry = System.Net.Dns.GetHostEntry(strHostName)
+            Dim iphe As System.Net.IPHostEntry = System.Net.Dns.GetHostEntry(System.Net.Dns.GetHostName())
             GetIPv4Address = String.Empty
             ' If the host has several IPv4 addresses, the last one listed wins. With none, the
             ' result is an empty string.
@@ -1284,7 +1272,6 @@ Partial Module globals
     Public Sub selectscale()
 
         Dim scaleitem As classscales.classscale
-        Dim listitem As classalist.classitem
 
         alist.title = lang.names(MENUICONS_RECORDDISABLED)
         alist.topitem = 0
@@ -1307,9 +1294,8 @@ Partial Module globals
         'ADP600 code modifications end------------------------------------------------------
 
         If alist.action = classalist.actionresult.selected Then
-            listitem = alist.items(alist.curpos)
             ' The scale is stored by the item's value, not by its index.
-            methodtoedit.scale = listitem.value
+            methodtoedit.scale = alist.items(alist.curpos).value
         End If
 
     End Sub
@@ -1476,9 +1462,8 @@ Partial Module globals
                 If isonlynumbers(datestr.Substring(6, 2)) And isonlynumbers(datestr.Substring(3, 2)) And _
                    isonlynumbers(datestr.Substring(0, 2)) And isonlynumbers(datestr.Substring(9, 2)) And _
                    isonlynumbers(datestr.Substring(12, 2)) Then
-                    Dim dateval As DateTime = New DateTime(2000 + CInt(datestr.Substring(6, 2)), CInt(datestr.Substring(3, 2)), CInt(datestr.Substring(0, 2)), _
+                    datevalue = New DateTime(2000 + CInt(datestr.Substring(6, 2)), CInt(datestr.Substring(3, 2)), CInt(datestr.Substring(0, 2)), _
                                                        CInt(datestr.Substring(9, 2)), CInt(datestr.Substring(12, 2)), 0)
-                    datevalue = dateval
                 End If
                 convertdatestrtodate = True
             ElseIf datestr.Length = "dd/mm/yy HH:mm:ss".Length Then
@@ -1486,9 +1471,8 @@ Partial Module globals
                 If isonlynumbers(datestr.Substring(6, 2)) And isonlynumbers(datestr.Substring(3, 2)) And _
                    isonlynumbers(datestr.Substring(0, 2)) And isonlynumbers(datestr.Substring(9, 2)) And _
                    isonlynumbers(datestr.Substring(12, 2)) Then
-                    Dim dateval As DateTime = New DateTime(2000 + CInt(datestr.Substring(6, 2)), CInt(datestr.Substring(3, 2)), CInt(datestr.Substring(0, 2)), _
+                    datevalue = New DateTime(2000 + CInt(datestr.Substring(6, 2)), CInt(datestr.Substring(3, 2)), CInt(datestr.Substring(0, 2)), _
                                                            CInt(datestr.Substring(9, 2)), CInt(datestr.Substring(12, 2)), CInt(datestr.Substring(15, 2)))
-                    datevalue = dateval
                 End If
                 convertdatestrtodate = True
             Else
@@ -2940,8 +2924,7 @@ Partial Module globals
 
     ' ADP600 code modifications begin------------------------------------------------------
     Public Function String2Bytes(ByVal str As String) As Byte()
-        Dim utf8 As New System.Text.UTF8Encoding
-        Return utf8.GetBytes(str)
+        Return (New System.Text.UTF8Encoding).GetBytes(str)
     End Function
 
     ''' <summary>
@@ -3051,8 +3034,7 @@ Partial Module globals
 
     Public Sub print24columnheader(ByVal printdate As Boolean, ByVal result As modpolarimeter.classresult, ByVal printer As Byte)
 
-        Dim curdatetime As DateTime = Now
-        Dim curdatestr As String = curdatetime.ToString(config.datetime.currentdateformat())
+        Dim curdatestr As String = Now.ToString(config.datetime.currentdateformat())
         Dim sb As New StringBuilder
         ' The first three characters of instrument.model are replaced by the fixed "ADP" prefix,
         ' so the model string needs at least 3 characters.
@@ -3293,8 +3275,7 @@ Partial Module globals
         sb.Length = 0
         sendstringtoprinter(title, printer)
 
-        Dim dispmean As String = formatreading(mean, dform)
-        sb.AppendFormat("  Mean:     {0}\r\n", dispmean)
+        sb.AppendFormat("  Mean:     {0}\r\n", formatreading(mean, dform))
         sendstringtoprinter(sb.ToString, printer)
         sb.Length = 0
         Dim dispstddev As String
@@ -3309,21 +3290,15 @@ Partial Module globals
         End If
         sendstringtoprinter(sb.ToString, printer)
         sb.Length = 0
-        Dim dispmin As String
-        dispmin = formatreading(min, dform)
-        sb.AppendFormat("  Min:      {0}\r\n", dispmin)
+        sb.AppendFormat("  Min:      {0}\r\n", formatreading(min, dform))
         sendstringtoprinter(sb.ToString, printer)
         sb.Length = 0
 
-        Dim dispmax As String
-        dispmax = formatreading(max, dform)
-        sb.AppendFormat("  Max:      {0}\r\n", dispmax)
+        sb.AppendFormat("  Max:      {0}\r\n", formatreading(max, dform))
         sendstringtoprinter(sb.ToString, printer)
         sb.Length = 0
 
-        Dim dispspread As String
-        dispspread = formatreading(spread, dform)
-        sb.AppendFormat("  Spread:   {0}\r\n", dispspread)
+        sb.AppendFormat("  Spread:   {0}\r\n", formatreading(spread, dform))
         sendstringtoprinter(sb.ToString, printer)
         sb.Length = 0
 
