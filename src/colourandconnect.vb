@@ -44,7 +44,7 @@ Partial Public Module colourandconnect
         Dim g As Graphics = Graphics.FromImage(bm)
         Dim x As Integer = 12
         g.Clear(globalheadercolour)
-        If globalheadericon > 0 AndAlso globalheadericon <= UBound(bmmenuicons, 1) AndAlso Not bmmenuicons(globalheadericon, 1) Is Nothing Then
+        If globalheadericon > 0 AndAlso globalheadericon <= UBound(bmmenuicons, 1) AndAlso Not bmmenuicons(globalheadericon, MENUICONS_BACK_UP) Is Nothing Then
             g.DrawImage(bmmenuicons(globalheadericon, headericoncolumn(globalheadercolour)), 8, 14)
             x = 66
         End If

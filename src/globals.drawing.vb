@@ -75,7 +75,7 @@ Partial Module globals
     ''' renderbuttons, if nothing has rendered the faces yet (a screen shown on its own).
     ''' </summary>
     Private Sub checkrendered()
-        If bmbuttonsblank(0, 1) Is Nothing Then renderbuttons()
+        If bmbuttonsblank(BUTTONCOLOUR_GREY, BUTTON_UP) Is Nothing Then renderbuttons()
     End Sub
 
     ''' <summary>

@@ -31,7 +31,7 @@ Partial Module globals
     ''' </summary>
     Public Function openprinterconnection() As Boolean
 
-        If config.record.printer = 4 Then
+        If config.record.printer = classrecord.printertype.network Then
             opennetworkprinterconnection(config.record.printeripaddress)
             Return NetworkPrinterPort.Connected
         End If

@@ -534,7 +534,7 @@ Partial Module globals
                             backupsettings(alphain.text)
                         Else
                             ' Folder exists. Show warning.
-                            msgpopup.showdialog(lang.dialogs(9), "Backup already exists with this name.", "", 7, False, False, False)
+                            msgpopup.showdialog(lang.dialogs(9), "Backup already exists with this name.", "", globalicons.warning, False, False, False)
                         End If
                     End If
                 Else
@@ -551,7 +551,7 @@ Partial Module globals
                     alist.autolistfromarray(restoreselected, curitemstr, restoreitems, False, False)
                     If alist.action = classalist.actionresult.selected Then
                         If msgpopup.showdialog(lang.dialogs(9), "Are you sure you want to " + _
-                                     restoreitems(restoreselected).ToLower + " " + curitemstr + "?", "Yes,No", 7, False, False, False) = 1 Then
+                                     restoreitems(restoreselected).ToLower + " " + curitemstr + "?", "Yes,No", globalicons.warning, False, False, False) = 1 Then
                             ' Restore
                             If restoreselected = 0 Then
 
@@ -609,7 +609,7 @@ Partial Module globals
 
         ' If an instrument has been restored then ask user to restart
         If restoreinstrument Then
-            msgpopup.showdialog(lang.dialogs(9), "Settings restored.  Please restart instrument by unplugging and reconnecting the instrument to the power supply.", "", 3, False, False, False)
+            msgpopup.showdialog(lang.dialogs(9), "Settings restored.  Please restart instrument by unplugging and reconnecting the instrument to the power supply.", "", globalicons.info, False, False, False)
         End If
 
     End Sub
@@ -657,7 +657,7 @@ Partial Module globals
             alist.autolist(printersetting, alisttitle, 115, 5)
             ' Choice 4 is the network printer, which needs an IP address. Cancelling that entry
             ' restores the previous printer and shows the list again.
-            If alist.action = classalist.actionresult.selected And printersetting = 4 Then
+            If alist.action = classalist.actionresult.selected And printersetting = classrecord.printertype.network Then
                 ipaddressin.address = printeripaddress
                 ipaddressin.title = lang.names(229)
                 ipaddressin.caption = lang.names(226) + ":"
@@ -976,7 +976,7 @@ Partial Module globals
         Dim curdatetime As DateTime = Now
         ' In record mode 4 with results already collected, no prompts appear. The branches below
         ' set user and batch to "-", and the end of the function returns True anyway.
-        If config.record.mode = 4 And statresults.count > 0 Then
+        If config.record.mode = classrecord.resultstoragetype.measurement_results And statresults.count > 0 Then
             collecttraceabilitydetails = False
         End If
 
@@ -1105,7 +1105,7 @@ Partial Module globals
         End If
 
         ' Overrides the False set at the start for this mode, so the caller goes ahead.
-        If config.record.mode = 4 And statresults.count > 0 Then
+        If config.record.mode = classrecord.resultstoragetype.measurement_results And statresults.count > 0 Then
             collecttraceabilitydetails = True
         End If
 
@@ -2974,18 +2974,18 @@ Partial Module globals
 
         If config.service.usezebraprinter Then
 
-        ElseIf printer = 2 Then
+        ElseIf printer = classrecord.printertype.usb Then
 
             ' USB output is UTF-8, so any non-ASCII character left after the degree replacement
             ' goes out as more than one byte.
             Dim PrintBufferbytes As Byte() = String2Bytes(OutString)
             datatransfered = USB_Printer_Print(PrintBufferbytes.Length, PrintBufferbytes)
 
-        ElseIf printer = 1 Then
+        ElseIf printer = classrecord.printertype.serial Then
 
             ComPort1.Write(OutString)
 
-        ElseIf printer = 4 Then
+        ElseIf printer = classrecord.printertype.network Then
 
             ' The network printer receives ASCII. Text is dropped without error when the socket is
             ' not connected, and NetworkPrinterPort has to be set up before this is called.
@@ -3006,7 +3006,7 @@ Partial Module globals
     ''' </summary>
     Public Sub sendformfeedtoprinter(ByRef printer As Byte)
 
-        If printer = 2 Then
+        If printer = classrecord.printertype.usb Then
             ' Send a formfeed
             Dim PrintBufferbytes As Byte() = {12}
             Dim datatransfered As Integer = USB_Printer_Print(PrintBufferbytes.Length, PrintBufferbytes)
@@ -3373,7 +3373,7 @@ Partial Module globals
                     alphain.lcase = lowercase
                     alphain.text = ""
                     res = alphain.showdialog()
-                    If res = 1 Then
+                    If res = DialogResult.OK Then
                         entries.Add(alphain.text)
                     End If
                 Else
@@ -3389,7 +3389,7 @@ Partial Module globals
                         End If
                     Next
                     res = alist.showdialog(alist.items(alist.curpos).ToString, lang.names(60) + vbTab + lang.names(61), True, False)
-                    If res = 1 Then
+                    If res = DialogResult.OK Then
                         ' Position 0 of that list is edit and position 1 is remove.
                         If alist.curpos = 0 Then
                             ' Edit name
@@ -3397,7 +3397,7 @@ Partial Module globals
                             alphain.lcase = lowercase
                             alphain.text = entries(refno)
                             res = alphain.showdialog()
-                            If res = 1 Then
+                            If res = DialogResult.OK Then
                                 entries(refno) = alphain.text
                             End If
                         Else
