@@ -66,17 +66,12 @@ Partial Module globals
     Public globalheadericon As Integer = 0
 
     ' -- MENU BITMAPS ----------------------------------------------------------------------------------------------------------------------------
-    Public bmmenuicons(36, MENUICONS_CALIBGREY - 1) As Bitmap
+    Public bmmenuicons(36, 10) As Bitmap
     ''' <summary>
     ''' Stored in Cache\MenuIcons\version.dat. A different value here makes setupmenuicons cut and
     ''' save the cached icon files again at the next start.
     ''' </summary>
     Public Const MENUICONS_VERSION As String = "1.0.28"
-    ''' <summary>
-    ''' Besides indexing bmmenuicons, several of these constants are used elsewhere in this module
-    ''' as plain numbers: column widths, pixel sizes and offsets, text lengths and the TCP port
-    ''' (MENUICONS_REDQUIT). Renumbering them moves those values as well.
-    ''' </summary>
     Public Const MENUICONS_NONE As Integer = 0
     Public Const MENUICONS_MAIN As Integer = 1
     Public Const MENUICONS_QUIT As Integer = 2
@@ -171,7 +166,7 @@ Partial Module globals
     ' ---------------------------------------------------------------------------------------------------------------------------------------------
     ' ---- BITMAP GRAPHICS --------------------------------------------------------------------------------------------------------------------------
     ' -- 7 SEGMENT DISPLAY ---------------------------------------------------------------------------------------------------------------------------
-    Public bm7seglarge(MENUICONS_HOME - 1, 4) As Bitmap
+    Public bm7seglarge(13, 4) As Bitmap
     Public Const BM7SEGLARGE_BLACKONWHITE As Integer = 0
     Public Const BM7SEGLARGE_WHITEONGREEN As Integer = 1
     Public Const BM7SEGLARGE_WHITEONORANGE As Integer = 2
@@ -179,7 +174,7 @@ Partial Module globals
     ''' <summary>
     ''' Same glyph slots as the large set; variants 0-7 are used.
     ''' </summary>
-    Public bm7segsmall(MENUICONS_HOME - 1, 8) As Bitmap
+    Public bm7segsmall(13, 8) As Bitmap
     Public Const BM7SEGSMALL_BLACKONWHITE As Integer = 0
     Public Const BM7SEGSMALL_WHITEONGREEN As Integer = 1
     Public Const BM7SEGSMALL_WHITEONORANGE As Integer = 2
@@ -191,17 +186,17 @@ Partial Module globals
 
 
     ' -- LOADING SPINNER -----------------------------------------------------------------------------------------------------------------------------
-    Public bmspinnerblank(MENUICONS_LEFT - 1) As Bitmap
-    Public bmspinnersearching(MENUICONS_LEFT - 1) As Bitmap
-    Public bmspinnerhourglass(MENUICONS_LEFT - 1) As Bitmap
+    Public bmspinnerblank(18) As Bitmap
+    Public bmspinnersearching(18) As Bitmap
+    Public bmspinnerhourglass(18) As Bitmap
     ''' <summary>
     ''' 21 slots; frames 0-19 are filled, the range searchprogressframe returns.
     ''' </summary>
-    Public bmspinnerprogress(MENUICONS_PLUS - 1) As Bitmap
+    Public bmspinnerprogress(20) As Bitmap
 
     ' -- VIRTUAL KEYBOARD ----------------------------------------------------------------------------------------------------------------------------
-    Public bmcomqwertyup(MENUICONS_LEFT - 1, 2) As Bitmap
-    Public bmcomqwertydown(MENUICONS_LEFT - 1, 2) As Bitmap
+    Public bmcomqwertyup(18, 2) As Bitmap
+    Public bmcomqwertydown(18, 2) As Bitmap
     Public bmsoftkeysup(4) As Bitmap
     Public bmsoftkeysdown(4) As Bitmap
 
@@ -240,10 +235,6 @@ Partial Module globals
     Public Const MAXSCALES As Integer = 100
     Public Const MAXTCS As Integer = 100
     Public Const MAXLIMITS As Integer = 2
-    ''' <summary>
-    ''' MAXUSERS (50) is also used in this module as the menu icon size in pixels and as a text
-    ''' width. Changing it changes those too.
-    ''' </summary>
     Public Const MAXUSERS As Integer = 50
     ''' <summary>
     ''' Rights are single bits. A user's rights value combines them and is tested with And, as in
@@ -424,8 +415,7 @@ Partial Module globals
 
     ''' <summary>
     ''' Builds one or more lines for a 24-column printer, with the parameter at column parameterpos
-    ''' and the value at column valuepos. MENUICONS_BACKSPACE (24) is used as the line width and
-    ''' MENUICONS_PLUS (21) as the cut point for long values.
+    ''' and the value at column valuepos. Long values are cut after 21 characters.
     ''' </summary>
     Public Function format24coldata(ByVal parameter As String, ByVal value As String, ByVal parameterpos As Integer, ByVal valuepos As Integer) As String
 
@@ -438,8 +428,8 @@ Partial Module globals
         format24coldata = New String(Chr(32), parameterpos)
         ' A parameter that runs past column 24 is cut there and forces the value onto its own
         ' line.
-        If parameter.Length + parameterpos > MENUICONS_BACKSPACE Then
-            parameter = parameter.Substring(0, MENUICONS_BACKSPACE - parameterpos)
+        If parameter.Length + parameterpos > 24 Then
+            parameter = parameter.Substring(0, 24 - parameterpos)
             newline = True
         End If
         ' The value also goes onto the next line when it would start before the parameter ends, or
@@ -450,7 +440,7 @@ Partial Module globals
             End If
         End If
         If Not newline Then
-            If valuepos + value.Length > MENUICONS_BACKSPACE Then
+            If valuepos + value.Length > 24 Then
                 newline = True
             End If
         End If
@@ -459,17 +449,17 @@ Partial Module globals
             format24coldata += "\r\n"
             ' On the next line, a value longer than 24 characters is split. Its first 21
             ' characters plus "..." fill one line, and the rest follows unindented.
-            If value.Length > MENUICONS_BACKSPACE Then
-                format24coldata += value.Substring(0, MENUICONS_PLUS) + "...\r\n"
-                format24coldata += value.Substring(MENUICONS_PLUS)
+            If value.Length > 24 Then
+                format24coldata += value.Substring(0, 21) + "...\r\n"
+                format24coldata += value.Substring(21)
                 value = ""
             Else
                 ' A value that still fits from valuepos keeps that column; otherwise it is
                 ' right-aligned so that it ends at column 24.
-                If value.Length <= MENUICONS_BACKSPACE - valuepos Then
+                If value.Length <= 24 - valuepos Then
                     format24coldata += New String(Chr(32), valuepos)
                 Else
-                    format24coldata += New String(Chr(32), MENUICONS_BACKSPACE - value.Length)
+                    format24coldata += New String(Chr(32), 24 - value.Length)
                 End If
             End If
         Else
@@ -522,7 +512,7 @@ Partial Module globals
                     alphain.caption = "Name:"
                     ' The default name is a 13-character timestamp, within the 15 allowed.
                     alphain.text = Now.ToString("yyMMdd-HHmmss")
-                    alphain.maxtextlen = MENUICONS_GREENREAD
+                    alphain.maxtextlen = 15
                     alphain.lcase = True
                     alphain.allowcase = False
                     alphain.showdialog()
@@ -689,10 +679,10 @@ Partial Module globals
         trimstring(g, ftmenuvalue, displayreadstr, "...", 77)
         g.DrawString(displayreadstr, ftmenuvalue, sbtextonform, 99, ypos)
         displayreadstr = lang.names(91).Substring(0, lang.names(91).Length - 1)
-        trimstring(g, ftmenuvalue, displayreadstr, "...", MAXUSERS)
+        trimstring(g, ftmenuvalue, displayreadstr, "...", 50)
         g.DrawString(displayreadstr, ftmenuvalue, sbtextonform, 186, ypos)
         Dim thinline As New Pen(Color.Black)
-        g.DrawLine(thinline, 16, ypos + MENUICONS_HOMEONGREEN, 236, ypos + MENUICONS_HOMEONGREEN)
+        g.DrawLine(thinline, 16, ypos + 30, 236, ypos + 30)
         Dim sourcedisplaymax1 As Integer
         Dim sourcedisplaymax2 As Integer
         If resultdata.method.scans < 6 Then
@@ -706,14 +696,14 @@ Partial Module globals
             trimstring(g, ftmenuvalue, displayreadstr, "...", 77)
             g.DrawString(displayreadstr, ftmenuvalue, sbtextonform, 327, ypos)
             displayreadstr = lang.names(91).Substring(0, lang.names(91).Length - 1)
-            trimstring(g, ftmenuvalue, displayreadstr, "...", MAXUSERS)
+            trimstring(g, ftmenuvalue, displayreadstr, "...", 50)
             g.DrawString(displayreadstr, ftmenuvalue, sbtextonform, 414, ypos)
-            g.DrawLine(thinline, 244, ypos + MENUICONS_HOMEONGREEN, 464, ypos + MENUICONS_HOMEONGREEN)
-            g.DrawLine(thinline, 319, ypos, 319, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcedisplaymax2)
-            g.DrawLine(thinline, 406, ypos, 406, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcedisplaymax2)
+            g.DrawLine(thinline, 244, ypos + 30, 464, ypos + 30)
+            g.DrawLine(thinline, 319, ypos, 319, ypos + 32 + 28 * sourcedisplaymax2)
+            g.DrawLine(thinline, 406, ypos, 406, ypos + 32 + 28 * sourcedisplaymax2)
         End If
-        g.DrawLine(thinline, 91, ypos, 91, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcedisplaymax1)
-        g.DrawLine(thinline, 178, ypos, 178, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcedisplaymax1)
+        g.DrawLine(thinline, 91, ypos, 91, ypos + 32 + 28 * sourcedisplaymax1)
+        g.DrawLine(thinline, 178, ypos, 178, ypos + 32 + 28 * sourcedisplaymax1)
         Dim sourcecounter As Integer
         Dim hoffset As Single = 0
         Dim voffset As Single = 0
@@ -726,7 +716,7 @@ Partial Module globals
                 voffset = -140
             End If
 
-            g.DrawString(resultdata.source(sourcecounter).time, ftmenuwesternvalue, sbtextonform, 0 + hoffset, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcecounter + voffset)
+            g.DrawString(resultdata.source(sourcecounter).time, ftmenuwesternvalue, sbtextonform, 0 + hoffset, ypos + 32 + 28 * sourcecounter + voffset)
             Dim readingtext As String
             variabledisplay(resultdata.source(sourcecounter).reading, resultdata.source(sourcecounter).numformat, readingtext)
             Dim ftEntry As Font = ftmenuwesternvalue
@@ -736,8 +726,8 @@ Partial Module globals
                 ftEntry = CreateFont("Tahoma", stdfontsize - 1, LogFontWeight.Regular, LogFontQuality.ClearType)
             End If
 
-            g.DrawString(readingtext, ftEntry, sbtextonform, 82 + hoffset, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcecounter + voffset)
-            g.DrawString(resultdata.source(sourcecounter).temp(0).ToString(resultdata.method.resoltempstring), ftmenuwesternvalue, sbtextonform, 170 + hoffset, ypos + MENUICONS_TOOLONORANGE + MENUICONS_RECORDENABLED * sourcecounter + voffset)
+            g.DrawString(readingtext, ftEntry, sbtextonform, 82 + hoffset, ypos + 32 + 28 * sourcecounter + voffset)
+            g.DrawString(resultdata.source(sourcecounter).temp(0).ToString(resultdata.method.resoltempstring), ftmenuwesternvalue, sbtextonform, 170 + hoffset, ypos + 32 + 28 * sourcecounter + voffset)
         Next
 
     End Sub
@@ -837,8 +827,7 @@ Partial Module globals
 
     Public Function TCPServerStart() As Boolean
 
-        ' MENUICONS_REDQUIT gives port 23.
-        Dim port As Integer = MENUICONS_REDQUIT
+        Dim port As Integer = 23
 
         Try
             ' The listener binds only to the address found by GetIPv4Address. If that is empty or
@@ -1017,7 +1006,7 @@ Partial Module globals
             ElseIf config.glp.loguser = 2 Then
                 alphain.title = lang.dialogs(11)
                 alphain.caption = lang.names(71)
-                alphain.maxtextlen = MENUICONS_BACKSPACE
+                alphain.maxtextlen = 24
                 alphain.allowcase = True
                 alphain.lcase = True
                 ' Bit 2 of rememberlast pre-fills the last operator; bit 1 does the same for the
@@ -1052,7 +1041,7 @@ Partial Module globals
             If config.glp.batch = 2 Then
                 alphain.title = lang.dialogs(11)
                 alphain.caption = lang.names(70)
-                alphain.maxtextlen = MENUICONS_BACKSPACE
+                alphain.maxtextlen = 24
                 alphain.allowcase = True
                 alphain.lcase = True
                 If (config.glp.rememberlast And 1) <> 0 Then
@@ -1208,7 +1197,7 @@ Partial Module globals
         g = pic.CreateGraphics
         txtrect = g.MeasureString(text, f)
 
-        trimstring(g, f, text, "...", screenwidth - MENUICONS_TOOLONORANGE)
+        trimstring(g, f, text, "...", screenwidth - 32)
         ' The box is the text width plus 16, at most screenwidth - 16, and is re-centred.
         If txtrect.Width < screenwidth - 16 Then
             pic.Width = txtrect.Width + 16
@@ -1246,7 +1235,7 @@ Partial Module globals
                 Dim newtext As String = ""
                 For cpos As Integer = 0 To text.Length - 1
                     phrase += text.Substring(cpos, 1)
-                    If stringwidth(phrase, font, e.Graphics) > width - MENUICONS_RIGHT Then
+                    If stringwidth(phrase, font, e.Graphics) > width - 20 Then
                         If newtext = "" Then
                             newtext = phrase + " "
                         Else
@@ -1273,7 +1262,7 @@ Partial Module globals
 
         Dim scaleitem As classscales.classscale
 
-        alist.title = lang.names(MENUICONS_RECORDDISABLED)
+        alist.title = lang.names(29)
         alist.topitem = 0
         alist.curpos = scales.findindex(methodtoedit.scale, True)
         alist.showprevcurpos = True
@@ -1332,7 +1321,7 @@ Partial Module globals
 
     Public Sub selectsettemp()
 
-        numin.showdialoglimitedrange(lang.names(52), lang.names(101), methodtoedit.settemp, MENUICONS_OPTON, "", True, False, False, config.service.mincontroltemp, config.service.maxcontroltemp, False)
+        numin.showdialoglimitedrange(lang.names(52), lang.names(101), methodtoedit.settemp, 18, "", True, False, False, config.service.mincontroltemp, config.service.maxcontroltemp, False)
 
         If numin.action = classnumin.actionresults.entered Then
             ' Rounded to one decimal first and clamped afterwards, since rounding can cross a
@@ -1409,7 +1398,7 @@ Partial Module globals
         If percent < 0 Then
             result = 0
         ElseIf percent > 100 Then
-            result = MENUICONS_LEFT
+            result = 19
         Else
             result = percent / 100 * 19
         End If
@@ -1557,9 +1546,8 @@ Partial Module globals
         '
         Dim destrect As New Rectangle(0, 0, 85, 85)
 
-        ' Glyph indices 0-9 are digits. MENUICONS_PRINT, MENUICONS_CALIBGREY and MENUICONS_PADLOCK
-        ' serve as glyph slots 10, 11 and 12 (the dot). The second index is the colour variant,
-        ' matching the BM7SEGLARGE_ constants.
+        ' Glyph indices 0-9 are digits, and 10, 11 and 12 (the dot) are the extra glyph slots. The
+        ' second index is the colour variant, matching the BM7SEGLARGE_ constants.
         bm7seglarge(0, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_00
         bm7seglarge(1, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_01
         bm7seglarge(2, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_02
@@ -1570,9 +1558,9 @@ Partial Module globals
         bm7seglarge(7, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_07
         bm7seglarge(8, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_08
         bm7seglarge(9, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_09
-        bm7seglarge(MENUICONS_PRINT, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_10
-        bm7seglarge(MENUICONS_CALIBGREY, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_11
-        bm7seglarge(MENUICONS_PADLOCK, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_dot
+        bm7seglarge(10, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_10
+        bm7seglarge(11, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_11
+        bm7seglarge(12, 0) = My.Resources.Res_7_Segment.bm_7seglarge_00_dot
         bm7seglarge(0, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_00
         bm7seglarge(1, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_01
         bm7seglarge(2, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_02
@@ -1583,9 +1571,9 @@ Partial Module globals
         bm7seglarge(7, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_07
         bm7seglarge(8, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_08
         bm7seglarge(9, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_09
-        bm7seglarge(MENUICONS_PRINT, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_10
-        bm7seglarge(MENUICONS_CALIBGREY, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_11
-        bm7seglarge(MENUICONS_PADLOCK, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_dot
+        bm7seglarge(10, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_10
+        bm7seglarge(11, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_11
+        bm7seglarge(12, 1) = My.Resources.Res_7_Segment.bm_7seglarge_01_dot
         bm7seglarge(0, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_00
         bm7seglarge(1, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_01
         bm7seglarge(2, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_02
@@ -1596,9 +1584,9 @@ Partial Module globals
         bm7seglarge(7, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_07
         bm7seglarge(8, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_08
         bm7seglarge(9, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_09
-        bm7seglarge(MENUICONS_PRINT, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_10
-        bm7seglarge(MENUICONS_CALIBGREY, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_11
-        bm7seglarge(MENUICONS_PADLOCK, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_dot
+        bm7seglarge(10, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_10
+        bm7seglarge(11, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_11
+        bm7seglarge(12, 2) = My.Resources.Res_7_Segment.bm_7seglarge_02_dot
         bm7seglarge(0, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_00
         bm7seglarge(1, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_01
         bm7seglarge(2, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_02
@@ -1609,9 +1597,9 @@ Partial Module globals
         bm7seglarge(7, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_07
         bm7seglarge(8, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_08
         bm7seglarge(9, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_09
-        bm7seglarge(MENUICONS_PRINT, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_10
-        bm7seglarge(MENUICONS_CALIBGREY, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_11
-        bm7seglarge(MENUICONS_PADLOCK, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_dot
+        bm7seglarge(10, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_10
+        bm7seglarge(11, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_11
+        bm7seglarge(12, 3) = My.Resources.Res_7_Segment.bm_7seglarge_03_dot
 
         ' ------------------------------------------------------------------------------------
         '
@@ -1628,9 +1616,9 @@ Partial Module globals
         bm7segsmall(7, 0) = My.Resources.Res_7_Segment.bm_7segsmall_00_07
         bm7segsmall(8, 0) = My.Resources.Res_7_Segment.bm_7segsmall_00_08
         bm7segsmall(9, 0) = My.Resources.Res_7_Segment.bm_7segsmall_00_09
-        bm7segsmall(MENUICONS_PRINT, 0) = My.Resources.Res_7_Segment.bm_7segsmall_00_10
-        bm7segsmall(MENUICONS_CALIBGREY, 0) = My.Resources.Res_7_Segment.bm_7segsmall_00_11
-        bm7segsmall(MENUICONS_PADLOCK, 0) = My.Resources.Res_7_Segment.bm_7segsmall_00_dot
+        bm7segsmall(10, 0) = My.Resources.Res_7_Segment.bm_7segsmall_00_10
+        bm7segsmall(11, 0) = My.Resources.Res_7_Segment.bm_7segsmall_00_11
+        bm7segsmall(12, 0) = My.Resources.Res_7_Segment.bm_7segsmall_00_dot
         bm7segsmall(0, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_00
         bm7segsmall(1, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_01
         bm7segsmall(2, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_02
@@ -1641,9 +1629,9 @@ Partial Module globals
         bm7segsmall(7, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_07
         bm7segsmall(8, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_08
         bm7segsmall(9, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_09
-        bm7segsmall(MENUICONS_PRINT, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_10
-        bm7segsmall(MENUICONS_CALIBGREY, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_11
-        bm7segsmall(MENUICONS_PADLOCK, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_dot
+        bm7segsmall(10, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_10
+        bm7segsmall(11, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_11
+        bm7segsmall(12, 1) = My.Resources.Res_7_Segment.bm_7segsmall_01_dot
         bm7segsmall(0, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_00
         bm7segsmall(1, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_01
         bm7segsmall(2, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_02
@@ -1654,9 +1642,9 @@ Partial Module globals
         bm7segsmall(7, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_07
         bm7segsmall(8, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_08
         bm7segsmall(9, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_09
-        bm7segsmall(MENUICONS_PRINT, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_10
-        bm7segsmall(MENUICONS_CALIBGREY, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_11
-        bm7segsmall(MENUICONS_PADLOCK, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_dot
+        bm7segsmall(10, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_10
+        bm7segsmall(11, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_11
+        bm7segsmall(12, 2) = My.Resources.Res_7_Segment.bm_7segsmall_02_dot
         bm7segsmall(0, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_00
         bm7segsmall(1, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_01
         bm7segsmall(2, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_02
@@ -1667,9 +1655,9 @@ Partial Module globals
         bm7segsmall(7, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_07
         bm7segsmall(8, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_08
         bm7segsmall(9, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_09
-        bm7segsmall(MENUICONS_PRINT, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_10
-        bm7segsmall(MENUICONS_CALIBGREY, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_11
-        bm7segsmall(MENUICONS_PADLOCK, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_dot
+        bm7segsmall(10, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_10
+        bm7segsmall(11, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_11
+        bm7segsmall(12, 3) = My.Resources.Res_7_Segment.bm_7segsmall_03_dot
         bm7segsmall(0, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_00
         bm7segsmall(1, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_01
         bm7segsmall(2, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_02
@@ -1680,9 +1668,9 @@ Partial Module globals
         bm7segsmall(7, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_07
         bm7segsmall(8, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_08
         bm7segsmall(9, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_09
-        bm7segsmall(MENUICONS_PRINT, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_10
-        bm7segsmall(MENUICONS_CALIBGREY, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_11
-        bm7segsmall(MENUICONS_PADLOCK, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_dot
+        bm7segsmall(10, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_10
+        bm7segsmall(11, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_11
+        bm7segsmall(12, 4) = My.Resources.Res_7_Segment.bm_7segsmall_04_dot
         bm7segsmall(0, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_00
         bm7segsmall(1, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_01
         bm7segsmall(2, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_02
@@ -1693,9 +1681,9 @@ Partial Module globals
         bm7segsmall(7, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_07
         bm7segsmall(8, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_08
         bm7segsmall(9, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_09
-        bm7segsmall(MENUICONS_PRINT, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_10
-        bm7segsmall(MENUICONS_CALIBGREY, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_11
-        bm7segsmall(MENUICONS_PADLOCK, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_dot
+        bm7segsmall(10, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_10
+        bm7segsmall(11, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_11
+        bm7segsmall(12, 5) = My.Resources.Res_7_Segment.bm_7segsmall_05_dot
         bm7segsmall(0, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_00
         bm7segsmall(1, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_01
         bm7segsmall(2, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_02
@@ -1706,9 +1694,9 @@ Partial Module globals
         bm7segsmall(7, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_07
         bm7segsmall(8, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_08
         bm7segsmall(9, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_09
-        bm7segsmall(MENUICONS_PRINT, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_10
-        bm7segsmall(MENUICONS_CALIBGREY, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_11
-        bm7segsmall(MENUICONS_PADLOCK, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_dot
+        bm7segsmall(10, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_10
+        bm7segsmall(11, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_11
+        bm7segsmall(12, 6) = My.Resources.Res_7_Segment.bm_7segsmall_06_dot
         bm7segsmall(0, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_00
         bm7segsmall(1, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_01
         bm7segsmall(2, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_02
@@ -1719,9 +1707,9 @@ Partial Module globals
         bm7segsmall(7, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_07
         bm7segsmall(8, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_08
         bm7segsmall(9, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_09
-        bm7segsmall(MENUICONS_PRINT, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_10
-        bm7segsmall(MENUICONS_CALIBGREY, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_11
-        bm7segsmall(MENUICONS_PADLOCK, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_dot
+        bm7segsmall(10, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_10
+        bm7segsmall(11, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_11
+        bm7segsmall(12, 7) = My.Resources.Res_7_Segment.bm_7segsmall_07_dot
 
         ' ----------------------------------------------------------------------------------------------------
         '
@@ -1739,7 +1727,7 @@ Partial Module globals
             g2.DrawImage(My.Resources.bm_spinnerseach, destrect, sourcerect, GraphicsUnit.Pixel)
             g2.Dispose()
             spinnercounter += 1
-        Loop Until spinnercounter > MENUICONS_OPTOFF
+        Loop Until spinnercounter > 17
 
         spinnercounter = 0
         Do
@@ -1749,7 +1737,7 @@ Partial Module globals
             g2.DrawImage(My.Resources.bm_spinnerblank, destrect, sourcerect, GraphicsUnit.Pixel)
             g2.Dispose()
             spinnercounter += 1
-        Loop Until spinnercounter > MENUICONS_OPTOFF
+        Loop Until spinnercounter > 17
 
         spinnercounter = 0
         Do
@@ -1759,7 +1747,7 @@ Partial Module globals
             g2.DrawImage(My.Resources.bm_spinnerhourglass, destrect, sourcerect, GraphicsUnit.Pixel)
             g2.Dispose()
             spinnercounter += 1
-        Loop Until spinnercounter > MENUICONS_OPTOFF
+        Loop Until spinnercounter > 17
 
         ' The progress strip has 20 frames, 0-19.
         spinnercounter = 0
@@ -1770,7 +1758,7 @@ Partial Module globals
             g2.DrawImage(My.Resources.bm_spinnerprogress, destrect, sourcerect, GraphicsUnit.Pixel)
             g2.Dispose()
             spinnercounter += 1
-        Loop Until spinnercounter > MENUICONS_LEFT
+        Loop Until spinnercounter > 19
 
     End Sub
 
@@ -1788,13 +1776,13 @@ Partial Module globals
         For x = 0 To 7
             For y = 0 To 2
                 If x < 7 Then
-                    sourcerect = New Rectangle(MENUICONS_PRINT * x, MENUICONS_RIGHT * y, MENUICONS_PRINT, MENUICONS_RIGHT)
-                    destrect = New Rectangle(0, 0, MENUICONS_PRINT, MENUICONS_RIGHT)
-                    bm_peltiericons(x, y) = New Bitmap(MENUICONS_PRINT, MENUICONS_RIGHT)
+                    sourcerect = New Rectangle(10 * x, 20 * y, 10, 20)
+                    destrect = New Rectangle(0, 0, 10, 20)
+                    bm_peltiericons(x, y) = New Bitmap(10, 20)
                 Else
-                    sourcerect = New Rectangle(70, MENUICONS_RIGHT * y, MENUICONS_RIGHT, MENUICONS_RIGHT)
-                    destrect = New Rectangle(0, 0, MENUICONS_RIGHT, MENUICONS_RIGHT)
-                    bm_peltiericons(x, y) = New Bitmap(MENUICONS_RIGHT, MENUICONS_RIGHT)
+                    sourcerect = New Rectangle(70, 20 * y, 20, 20)
+                    destrect = New Rectangle(0, 0, 20, 20)
+                    bm_peltiericons(x, y) = New Bitmap(20, 20)
                 End If
                 g = Graphics.FromImage(bm_peltiericons(x, y))
                 g.DrawImage(My.Resources.bm_peltiericons, destrect, sourcerect, GraphicsUnit.Pixel)
@@ -1997,7 +1985,7 @@ Partial Module globals
     ''' </summary>
     Public Sub setupmenuicons()
 
-        Dim datarect As New Rectangle(0, 0, MAXUSERS, MAXUSERS)
+        Dim datarect As New Rectangle(0, 0, 50, 50)
         Dim stwatch As New Stopwatch
         Dim cachecurrent As Boolean = False
 
@@ -2013,8 +2001,8 @@ Partial Module globals
                     ' The file holds "MenuIcons " and the version, so the first 10 characters are
                     ' skipped. "MenuIcons 1.0.28" (16 characters) leaves "1.0.28". Lines shorter
                     ' than 15 characters count as no match.
-                    If line.Length >= MENUICONS_GREENREAD Then
-                        line = line.Substring(MENUICONS_PRINT)
+                    If line.Length >= 15 Then
+                        line = line.Substring(10)
                         If line = MENUICONS_VERSION Then
                             cachecurrent = True
                         End If
@@ -2046,10 +2034,10 @@ Partial Module globals
             Dim sourcerect As Rectangle
             For xarrayloop = 0 To UBound(bmmenuicons) - 1
                 For yarrayloop = 0 To 9
-                    bmmenuicons(xarrayloop, yarrayloop) = New Bitmap(MAXUSERS, MAXUSERS)
+                    bmmenuicons(xarrayloop, yarrayloop) = New Bitmap(50, 50)
                     g = Graphics.FromImage(bmmenuicons(xarrayloop, yarrayloop))
                     ' The icon in array slot (x, y) is the sheet cell at column y, row x.
-                    sourcerect = New Rectangle(yarrayloop * MAXUSERS, xarrayloop * MAXUSERS, MAXUSERS, MAXUSERS)
+                    sourcerect = New Rectangle(yarrayloop * 50, xarrayloop * 50, 50, 50)
                     g.DrawImage(My.Resources.menuicons, datarect, sourcerect, GraphicsUnit.Pixel)
                     Using fs As FileStream = File.Create("\SDMemory\ADP600\Cache\MenuIcons\i" + xarrayloop.ToString("000") + "b" + yarrayloop.ToString("000") + ".png") : bmmenuicons(xarrayloop, yarrayloop).Save(fs, bmtype) : End Using
                 Next
@@ -2073,14 +2061,14 @@ Partial Module globals
     ''' </summary>
     Public Sub setupbmbuttonsblank()
 
-        Dim datarect As New Rectangle(0, 0, MENUICONS_RETRY, MENUICONS_RETRY)
+        Dim datarect As New Rectangle(0, 0, 27, 27)
         Dim x, y As Integer
 
         For x = 0 To BUTTON_DOWN
             For y = 0 To BUTTONCOLOUR_BROWN
-                bmbuttonsblank(y, x) = New Bitmap(MENUICONS_RETRY, MENUICONS_RETRY)
+                bmbuttonsblank(y, x) = New Bitmap(27, 27)
                 Dim g As Graphics = Graphics.FromImage(bmbuttonsblank(y, x))
-                Dim sourcerect As New Rectangle(x * MENUICONS_RETRY, y * MENUICONS_RETRY, MENUICONS_RETRY, MENUICONS_RETRY)
+                Dim sourcerect As New Rectangle(x * 27, y * 27, 27, 27)
                 g.DrawImage(My.Resources.buttons_blank, datarect, sourcerect, GraphicsUnit.Pixel)
             Next
         Next
@@ -2350,11 +2338,11 @@ Partial Module globals
         End If
         ' Member 2 with the disabling pin counts as logged in for the panel colour.
         If Not users.loggedin = USER_NOTLOGGEDIN Or logindisabled Then
-            g.FillRectangle(New SolidBrush(COLOUR_HEADER_SUCCESS), 0, 0, MENUICONS_OPTIONONORANGE, 39)
+            g.FillRectangle(New SolidBrush(COLOUR_HEADER_SUCCESS), 0, 0, 31, 39)
             iconsheety = 40
         Else
-            g.FillRectangle(New SolidBrush(COLOUR_HEADER_WARNING), 0, 0, MENUICONS_OPTIONONORANGE, 39)
-            iconsheety = MENUICONS_RIGHT
+            g.FillRectangle(New SolidBrush(COLOUR_HEADER_WARNING), 0, 0, 31, 39)
+            iconsheety = 20
         End If
         If users.member.Count > 0 AndAlso Not users.member(users.loggedin).idbitmap Is Nothing Then
             g.DrawImage(users.member(users.loggedin).idbitmap, 0, 0)
@@ -2362,8 +2350,8 @@ Partial Module globals
             Dim datarect As Rectangle
             ' Icon row 40 in the user icon sheet is the logged-in picture and row 20 the
             ' logged-out one. Each is 14 by 20 pixels, drawn at (9, 14).
-            datarect = New Rectangle(0, iconsheety, MENUICONS_HOME, MENUICONS_RIGHT)      'offset on bitmap for icon to extract from
-            Dim framerect As New Rectangle(9, MENUICONS_HOME, MENUICONS_HOME, MENUICONS_RIGHT)  'offset on header for location of icon
+            datarect = New Rectangle(0, iconsheety, 14, 20)      'offset on bitmap for icon to extract from
+            Dim framerect As New Rectangle(9, 14, 14, 20)  'offset on header for location of icon
             g.DrawImage(My.Resources.bm_usericons, framerect, datarect, GraphicsUnit.Pixel)
         End If
 
@@ -2427,7 +2415,7 @@ Partial Module globals
             backbrush = New SolidBrush(COLOUR_HEADER_DANGER)
             IconNo = 0
         End If
-        g.FillRectangle(backbrush, 0, 43, 130, MENUICONS_OPTIONONORANGE)
+        g.FillRectangle(backbrush, 0, 43, 130, 31)
         g.DrawImage(bm_peltiericons(0, IconNo), 8, 49)
         Select Case digitec.status
             Case modpolarimeter.classDigiTEC.statuses.stable
@@ -2454,7 +2442,7 @@ Partial Module globals
             Case Else
                 frame = 1
         End Select
-        g.DrawImage(bm_peltiericons(frame, IconNo), MENUICONS_RIGHT, 49)
+        g.DrawImage(bm_peltiericons(frame, IconNo), 20, 49)
         If digitec.status = modpolarimeter.classDigiTEC.statuses.errors Then
             g.DrawString("Check probes", ftsmallnarrowfont, New SolidBrush(Color.White), 34, 48)
             ' The probe error goes to the log once; the flag is cleared in the plain-text branch
@@ -2467,11 +2455,11 @@ Partial Module globals
             'ADP600 code modifications begin------------------------------------------------------
             If config.service.tempminitrace Then
                 ' Display a graph of the recent temperature data
-                Dim graphiconwidth As Integer = MENUICONS_DATA
+                Dim graphiconwidth As Integer = 34
                 Dim tracepen As New Pen(Color.White, 2)
                 ' The trace area is 96 by 31 pixels (130 minus the 34-pixel icon area), with one
                 ' stored temperature per pixel column, capped at 96.
-                Dim tracebm As New Bitmap(130 - graphiconwidth, MENUICONS_OPTIONONORANGE)
+                Dim tracebm As New Bitmap(130 - graphiconwidth, 31)
                 Dim tempg As Graphics = Graphics.FromImage(tracebm)
                 Dim notemps As Integer = digitec.noofprevioustemps
                 If notemps > 130 - graphiconwidth Then
@@ -2566,21 +2554,21 @@ Partial Module globals
             iconno = 0
         End If
         If timeonly Then
-            timeyadjust = MENUICONS_LEFT
+            timeyadjust = 19
         End If
         ' With instrument.cfrenabled the clock panel starts at x 35, leaving the left part free.
         ' timeonly moves the clock 19 pixels down.
         If instrument.cfrenabled Then
 
-            g.FillRectangle(New SolidBrush(backcolour), MENUICONS_DATAGREY, 0, 93 + 2, 39)
-            g.DrawImage(bm_peltiericons(7, iconno), 44, MENUICONS_POWER + timeyadjust)
-            g.DrawString(curdate.Hour.ToString("00") + ":" + curdate.Minute.ToString("00"), ftsmallnarrowfont, New SolidBrush(Color.White), 76, MENUICONS_POWER + timeyadjust)
+            g.FillRectangle(New SolidBrush(backcolour), 35, 0, 93 + 2, 39)
+            g.DrawImage(bm_peltiericons(7, iconno), 44, 13 + timeyadjust)
+            g.DrawString(curdate.Hour.ToString("00") + ":" + curdate.Minute.ToString("00"), ftsmallnarrowfont, New SolidBrush(Color.White), 76, 13 + timeyadjust)
 
         Else
 
             g.FillRectangle(New SolidBrush(backcolour), 0, 0, 128 + 2, 39)
-            g.DrawImage(bm_peltiericons(7, iconno), 8, MENUICONS_POWER + timeyadjust)
-            g.DrawString(curdate.Hour.ToString("00") + ":" + curdate.Minute.ToString("00"), ftsmallnarrowfont, New SolidBrush(Color.White), 36, MENUICONS_POWER + timeyadjust)
+            g.DrawImage(bm_peltiericons(7, iconno), 8, 13 + timeyadjust)
+            g.DrawString(curdate.Hour.ToString("00") + ":" + curdate.Minute.ToString("00"), ftsmallnarrowfont, New SolidBrush(Color.White), 36, 13 + timeyadjust)
 
         End If
 
@@ -2598,7 +2586,7 @@ Partial Module globals
         Else
             iconno = 0
         End If
-        g.FillRectangle(New SolidBrush(backcolour), MENUICONS_DATAGREY, 0, 93 + 2, 39)
+        g.FillRectangle(New SolidBrush(backcolour), 35, 0, 93 + 2, 39)
         ' The text is centred in the 95-pixel panel that starts at x 35.
         g.DrawString(text, ftsmallnarrowfont, New SolidBrush(Color.White), 35 + ((95 - g.MeasureString(text, ftsmallnarrowfont).Width) / 2), 13)
 
@@ -2722,10 +2710,10 @@ Partial Module globals
         Dim indextext As String = ""
         ' Index 10 is shown as "0." so that the tenth button matches the 0 key; 11 and above get
         ' no index.
-        If indexno = MENUICONS_PRINT Then
+        If indexno = 10 Then
             indexno = 0
         End If
-        If indexno < MENUICONS_PRINT Then
+        If indexno < 10 Then
             indextext = Chr(48 + indexno) + "."
         End If
         drawmenuiconbutton(bmtarget, buttonicon, colour, buttonstate, text, indextext, ft, padding)
@@ -2738,13 +2726,13 @@ Partial Module globals
             ' The id bitmap is 50 pixels square and sits 13 pixels from the top right. Its frame
             ' uses the button's bottom colour on the top and left, and its top colour on the other
             ' two sides, the reverse of the button's own edges.
-            Dim xpos As Integer = bmtarget.Width - MAXUSERS - MENUICONS_POWER
-            Dim ypos As Integer = MENUICONS_POWER
+            Dim xpos As Integer = bmtarget.Width - 50 - 13
+            Dim ypos As Integer = 13
             g = Graphics.FromImage(bmtarget)
-            g.DrawLine(New Pen(colb), xpos - 1, ypos - 1, xpos + MAXUSERS, ypos - 1)
-            g.DrawLine(New Pen(colb), xpos - 1, ypos - 1, xpos - 1, ypos + MAXUSERS)
-            g.DrawLine(New Pen(colt), xpos - 1, ypos + MAXUSERS, xpos + MAXUSERS, ypos + MAXUSERS)
-            g.DrawLine(New Pen(colt), xpos + MAXUSERS, ypos - 1, xpos + MAXUSERS, ypos + MAXUSERS)
+            g.DrawLine(New Pen(colb), xpos - 1, ypos - 1, xpos + 50, ypos - 1)
+            g.DrawLine(New Pen(colb), xpos - 1, ypos - 1, xpos - 1, ypos + 50)
+            g.DrawLine(New Pen(colt), xpos - 1, ypos + 50, xpos + 50, ypos + 50)
+            g.DrawLine(New Pen(colt), xpos + 50, ypos - 1, xpos + 50, ypos + 50)
             g.DrawImage(idbitmap, xpos, ypos)
             g.Dispose()
         End If
@@ -3114,7 +3102,7 @@ Partial Module globals
         If config.glp.batch Then
             ' A value shorter than 15 characters fits beside the 10-character label on one
             ' 24-column line; longer values go on their own line.
-            If result.batch.Length < MENUICONS_GREENREAD Then
+            If result.batch.Length < 15 Then
                 sb.AppendFormat("Batch:    {0}\r\n", result.batch)
             Else
                 sb.AppendFormat("Batch:\r\n{0}\r\n", result.batch)
@@ -3124,7 +3112,7 @@ Partial Module globals
         End If
 
         If config.glp.loguser Then
-            If result.user.Length < MENUICONS_GREENREAD Then
+            If result.user.Length < 15 Then
                 sb.AppendFormat("Operator: {0}\r\n", result.user)
             Else
                 sb.AppendFormat("Operator:\r\n{0}\r\n", result.user)
@@ -3358,7 +3346,7 @@ Partial Module globals
             restext = ""
             ' The add entry is listed first, and only while there is room for another item.
             If entries.Count < maxnoitems Then
-                restext = lang.values(MENUICONS_DATAGREY) + vbTab
+                restext = lang.values(35) + vbTab
             End If
             For counter1 As Integer = 0 To entries.Count - 1
                 restext += entries(counter1) + vbTab
@@ -3367,9 +3355,9 @@ Partial Module globals
             alist.showdialog(title, restext, True, False)
 
             If alist.action = classalist.actionresult.selected Then
-                If alist.items(alist.curpos).ToString = lang.values(MENUICONS_DATAGREY) Then
+                If alist.items(alist.curpos).ToString = lang.values(35) Then
                     'add new entry
-                    alphain.title = lang.values(MENUICONS_DATAGREY)
+                    alphain.title = lang.values(35)
                     alphain.lcase = lowercase
                     alphain.text = ""
                     res = alphain.showdialog()
