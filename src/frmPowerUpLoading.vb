@@ -263,11 +263,11 @@ Public Class frmPowerUpLoading
         Dim notcompatiblefolder As Boolean = False
         Dim mostrecentchoice As Integer
         Dim bckfolder() As String
-        Dim successfull As Boolean = False
-        Dim cancel As Boolean = False
+        Dim retry As Boolean = False
+        Dim backupchosen As Boolean = False
         Dim write_ok As Boolean = True
         Dim dirconfig() As String
-        Dim i As Integer
+        Dim folderindex As Integer
         bckfolder = New String() {""}
 
         ' The outer loop repeats only when the user answers yes to retry after a failed restore.
@@ -277,33 +277,33 @@ Public Class frmPowerUpLoading
             ' If no folders are found, the restore is marked as failed and the failure dialog is
             ' shown.
             If dirconfig.Length > 0 Then
-                i = 0
+                folderindex = 0
                 Do
                     mostrecentchoice = 0
-                    alist.autolistfromarray(i, lang.dialogs(491), dirconfig, False, True) 'select folder for sub screen
+                    alist.autolistfromarray(folderindex, lang.dialogs(491), dirconfig, False, True) 'select folder for sub screen
                     If alist.action = classalist.actionresult.selected Then
-                        If usbdisk.restoreoptionsbackup(dirconfig(i), bckfolder) Then 'get backup names for selected folder or clone if no backups, add cancel
+                        If usbdisk.restoreoptionsbackup(dirconfig(folderindex), bckfolder) Then 'get backup names for selected folder or clone if no backups, add cancel
                             ' This appends the Cancel entry as the last item of the backup list.
                             ReDim Preserve bckfolder(bckfolder.Length)
                             bckfolder(bckfolder.Length - 1) = lang.keyrefs(26) 'cancel
-                            alist.autolistfromarray(mostrecentchoice, dirconfig(i), bckfolder, False, True) 'select folder for sub screen
+                            alist.autolistfromarray(mostrecentchoice, dirconfig(folderindex), bckfolder, False, True) 'select folder for sub screen
                             If alist.action = classalist.actionresult.selected Then
                                 If alist.items(mostrecentchoice).ToString = lang.keyrefs(26) Then 'cancel
-                                    cancel = False
+                                    backupchosen = False
                                 Else
-                                    cancel = True
+                                    backupchosen = True
                                 End If
                             End If
                         End If
                     End If
-                Loop Until cancel Or alist.action = classalist.actionresult.quit
+                Loop Until backupchosen Or alist.action = classalist.actionresult.quit
                 ' The restore runs only when a real backup was chosen. Quitting or choosing Cancel
                 ' ends the restore without any message.
                 If alist.action = classalist.actionresult.selected And Not alist.items(mostrecentchoice).ToString = lang.keyrefs(26) Then
                     Dim disklabel As String = ""
                     usbdisk.singleusbdiskname(disklabel)
-                    If usbdisk.clonefoldercompatible(disklabel & "\" & dirconfig(i) & "\Backups\" & bckfolder(mostrecentchoice) & "\", True) Then
-                        write_ok = usbdisk.restorefromfolder(disklabel & "\" & dirconfig(i) & "\Backups\" & bckfolder(mostrecentchoice)) 'copy folder
+                    If usbdisk.clonefoldercompatible(disklabel & "\" & dirconfig(folderindex) & "\Backups\" & bckfolder(mostrecentchoice) & "\", True) Then
+                        write_ok = usbdisk.restorefromfolder(disklabel & "\" & dirconfig(folderindex) & "\Backups\" & bckfolder(mostrecentchoice)) 'copy folder
                     Else
                         write_ok = False
                         notcompatiblefolder = True
@@ -314,7 +314,7 @@ Public Class frmPowerUpLoading
             Else
                 write_ok = False
             End If
-            successfull = False
+            retry = False
             If Not cancelmain Then
                 If write_ok Then
                     msgpopup.showdialog(lang.dialogs(9), lang.dialogs(523), "", 2, False, False, False) 'success
@@ -323,16 +323,16 @@ Public Class frmPowerUpLoading
                     ' A return value of 1 means yes (retry), and 4 means no.
                     If msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(524, 1), lang.keyrefs(24), 7, False, False, False) = 1 Then 'NO=4 YES=1 'yes 
                         syslog.add(classsyslog.types.config, "Memory restored failed. (not compatible, " & bckfolder(mostrecentchoice) & ")")
-                        successfull = True
+                        retry = True
                     End If
                 Else
                     If msgpopup.showdialog(lang.dialogs(9), lang.dialogs(526), lang.keyrefs(24), 7, False, False, False) = 1 Then 'NO=4 YES=1 'yes 
                         syslog.add(classsyslog.types.config, "Memory restored failed. (" & bckfolder(mostrecentchoice) & ")")
-                        successfull = True
+                        retry = True
                     End If
                 End If
             End If
-        Loop While successfull
+        Loop While retry
     End Sub
 
     Private Sub startupmenu()
@@ -341,19 +341,19 @@ Public Class frmPowerUpLoading
         drawHeaderTime(headerinfographic, COLOUR_HEADER_SUCCESS, True)
 
         ' A choice of 1 starts the USB restore, and 2 opens the service tools.
-        Dim i As Integer = msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(481, 5), lang.keyrefsmuli(New Integer() {42, 43}), 9, True, False, False)
-        If i = 1 Then
-            Dim notcanceled_alarmcheck As Boolean
-            notcanceled_alarmcheck = False
+        Dim choice As Integer = msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(481, 5), lang.keyrefsmuli(New Integer() {42, 43}), 9, True, False, False)
+        If choice = 1 Then
+            Dim cancelled As Boolean
+            cancelled = False
             Do
                 If msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(487, 3), lang.keyrefs(16), 9, True, False, False) <> 1 Then 'other dialog
-                    notcanceled_alarmcheck = True
+                    cancelled = True
                 End If
-            Loop Until usbdisk.noofusbdisks(True) = 1 Or notcanceled_alarmcheck
-            If Not notcanceled_alarmcheck Then
+            Loop Until usbdisk.noofusbdisks(True) = 1 Or cancelled
+            If Not cancelled Then
                 restorememoryfromusb()
             End If
-        ElseIf i = 2 Then
+        ElseIf choice = 2 Then
             headergraphic.Clear(Color.Black)
             frmMenuServiceToolsDefault.ShowDialog()
         End If
