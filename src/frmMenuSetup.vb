@@ -400,13 +400,13 @@ Public Class frmMenuSetup
                 End If
                 tmethods = methods.usemethods
             ElseIf alist.action = classalist.actionresult.selected Or alist.action = classalist.actionresult.optA Then
-                Dim args As Boolean = True
+                Dim nameaccepted As Boolean = True
                 If alist.action = classalist.actionresult.optA Then
                     Dim tempitem As New classmethods.classmethod()
                     ' A new method starts as a copy of items(0), so items(0) must exist.
                     methods.copycontents(methods.items(0), tempitem)
-                    args = requestProfileName(tempitem, 0, 0)
-                    If args Then
+                    nameaccepted = requestProfileName(tempitem, 0, 0)
+                    If nameaccepted Then
                         ' Take the count before methods.add, so tlist becomes the index of the new
                         ' entry. For example, with 3 methods the new one is index 3.
                         tlist = methods.items.Count
@@ -423,7 +423,7 @@ Public Class frmMenuSetup
                     frmMenuSetupMethodItem.allowdelete = tlist > 1
                 End If
 
-                If args Then
+                If nameaccepted Then
                     ' tmethod keeps a snapshot from before editing, so only real changes are
                     ' logged as altered.
                     methodtoedit.copycontents(tmethod)
@@ -515,9 +515,9 @@ Public Class frmMenuSetup
 #Region "device"
     Sub listUsers()
         Dim tuser As Integer
-        Dim tloggedin As Boolean = True
+        Dim proceed As Boolean = True
         Dim tval As String
-        Dim tspaces As Integer
+        Dim namewidth As Integer
         Dim tlist As Integer
         Dim tlisttopitem As Integer
         tlist = 0
@@ -529,12 +529,12 @@ Public Class frmMenuSetup
             tval = New String("0"c, users.pinlength)
             ' Each name gets a 400 pixel budget, minus the width of the PIN suffix. In high_cfr
             ' mode the PIN is not shown, and only the trim marker "." is reserved.
-            tspaces = 400
+            namewidth = 400
             If users.protectionlevel <> classusers.protectionlevels.high_cfr Then
                 tval = " - " + tval
-                tspaces = tspaces - stringwidth(tval, ftmenuvalue, tgraph)
+                namewidth = namewidth - stringwidth(tval, ftmenuvalue, tgraph)
             Else
-                tspaces = tspaces - stringwidth(".", ftmenuvalue, tgraph)
+                namewidth = namewidth - stringwidth(".", ftmenuvalue, tgraph)
             End If
             alist.clear(lang.names(167), True) ' "Users"
             ' Members 0 and 1 never appear in this list, so list row n is member n + 2.
@@ -542,11 +542,11 @@ Public Class frmMenuSetup
                 tval = users.member(ti).name
                 If users.protectionlevel = classusers.protectionlevels.high_cfr Then
                     ' A name trimmed from the left to fit gets "." added.
-                    If trimstring(tval, users.member(ti).name, tspaces, enumtrimside.left, ftmenuvalue, tgraph) Then
+                    If trimstring(tval, users.member(ti).name, namewidth, enumtrimside.left, ftmenuvalue, tgraph) Then
                         tval = tval + "."
                     End If
                 Else
-                    If trimstring(tval, users.member(ti).name, tspaces, enumtrimside.left, ftmenuvalue, tgraph) Then
+                    If trimstring(tval, users.member(ti).name, namewidth, enumtrimside.left, ftmenuvalue, tgraph) Then
                         tval = tval + ". - " + users.member(ti).pin
                     Else
                         tval = tval + " - " + users.member(ti).pin
@@ -570,7 +570,7 @@ Public Class frmMenuSetup
             If alist.action = classalist.actionresult.selected Or alist.action = classalist.actionresult.optA Then
                 tlist = alist.curpos
                 tlisttopitem = alist.topitem
-                tloggedin = True
+                proceed = True
                 If alist.action = classalist.actionresult.optA Then
                     Dim tempuser As New classusers.classmember()
                     alphain.title = lang.names(165) ' "Create User"
@@ -583,17 +583,17 @@ Public Class frmMenuSetup
                     alphain.text = ""
                     alphain.showdialog()
                     If alphain.action = classalphain.alphainaction.quit Then
-                        tloggedin = False
+                        proceed = False
                     End If
-                    If tloggedin Then
+                    If proceed Then
                         If users.duplicatename(alphain.text, users.member.Count) = 0 Then
                             tempuser.name = alphain.text
                         Else
                             msgpopup.showdialog(lang.dialogs(9), lang.dialogs(4), lang.keyrefs(1) + ",,,", globalicons.stop, False, False, False)
-                            tloggedin = False
+                            proceed = False
                         End If
                     End If
-                    If tloggedin Then
+                    If proceed Then
                         alphain.title = lang.names(165)
                         alphain.caption = lang.names(161) + ":" '"Actual Name" + ":"       'use this as actual user name
                         alphain.maxtextlen = 24
@@ -603,35 +603,35 @@ Public Class frmMenuSetup
                         ' allowcase is reset so later text entry goes back to lower case only.
                         alphain.allowcase = False
                         If alphain.action = classalphain.alphainaction.quit Then
-                            tloggedin = False
+                            proceed = False
                         End If
                     End If
-                    If tloggedin Then
+                    If proceed Then
                         If users.duplicateactualname(alphain.text, users.member.Count) = 0 Then
                             tempuser.actualname = alphain.text
                         Else
                             msgpopup.showdialog(lang.dialogs(9), lang.dialogs(4), lang.keyrefs(16), globalicons.stop, False, False, False)
-                            tloggedin = False
+                            proceed = False
                         End If
                     End If
 
-                    If tloggedin Then
-                        tloggedin = users.enterpin(tempuser.pin, users.member.Count, lang.names(165), False)
+                    If proceed Then
+                        proceed = users.enterpin(tempuser.pin, users.member.Count, lang.names(165), False)
                     End If
                     ' In high_cfr mode the new user is only created after the review dialog
                     ' returns Yes.
-                    If tloggedin And users.protectionlevel = classusers.protectionlevels.high_cfr Then
+                    If proceed And users.protectionlevel = classusers.protectionlevels.high_cfr Then
                         frmMenuSetupUsersCFRReview.username = tempuser.name
                         frmMenuSetupUsersCFRReview.actname = tempuser.actualname
 
                         If frmMenuSetupUsersCFRReview.ShowDialog() <> DialogResult.Yes Then
-                            tloggedin = False
+                            proceed = False
                         End If
 
                     End If
-                    ' Every earlier step can cancel by clearing tloggedin. Nothing is added, and
+                    ' Every earlier step can cancel by clearing proceed. Nothing is added, and
                     ' nothing is logged, unless all of them succeed.
-                    If tloggedin Then
+                    If proceed Then
                         users.add(tempuser)
                         tuser = users.member.Count - 1
                         syslog.add(classsyslog.types.UserManagement, "User " & tempuser.name & " created.")
@@ -653,7 +653,7 @@ Public Class frmMenuSetup
 
                     frmMenuSetupUsersUser.ShowDialog()
                 End If
-                If tloggedin Then
+                If proceed Then
                     If frmMenuSetupUsersUser.deleteuser Then
                         ' Deleting the logged-in user logs out and closes the menus. The loop also
                         ' ends because loggedin becomes 0.
@@ -687,10 +687,10 @@ Public Class frmMenuSetup
         Dim pinnumlen As Byte
         Dim warningstr As String
         Dim allowed As Boolean = False
-        Dim tuserdef As New classusers
+        Dim settingsbefore As New classusers
 
         'check for detectable changes in the user settings
-        users.settingscopycontents(tuserdef)
+        users.settingscopycontents(settingsbefore)
         ' Work on a copy of the level, so users is changed only after the checks below.
         Dim protectionlevel As classusers.protectionlevels = users.protectionlevel
 
@@ -763,8 +763,8 @@ Public Class frmMenuSetup
         End With
 
         ' The snapshot taken at the start decides whether, and which, log entry is written.
-        If tuserdef.settingsdifferent(users) Then
-            If tuserdef.pinlength <> users.pinlength Then
+        If settingsbefore.settingsdifferent(users) Then
+            If settingsbefore.pinlength <> users.pinlength Then
                 syslog.add(classsyslog.types.UserManagement, "Security settings changed, any custom users have been deleted.")
             Else
                 syslog.add(classsyslog.types.UserManagement, "Security settings changed.")

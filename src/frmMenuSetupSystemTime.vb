@@ -385,7 +385,7 @@ Public Class frmMenuSetupSystemTime
                     Case lang.names(36)
                         alist.autolist(config.datetime.format, menus.item(menus.curpos).name, 27, 2)
                     Case lang.names(37)
-                        Dim rettime As Boolean
+                        Dim clockset As Boolean
                         alist.autolist(config.datetime.summertime, menus.item(menus.curpos).name, 2, 2)
                         ' The clock is moved only when the chosen value differs from the last
                         ' applied one, so picking the same entry again changes nothing.
@@ -406,29 +406,29 @@ Public Class frmMenuSetupSystemTime
                                 users.timeloggedin = users.timeloggedin.AddHours(dtoffset)
                             End If
 
-                            Dim dtsystemy As Declare_TX53_RFM340_DLL.SYSTEMTIME
+                            Dim st As Declare_TX53_RFM340_DLL.SYSTEMTIME
 
-                            dtsystemy.Day = dt.Day
-                            dtsystemy.Month = dt.Month
-                            dtsystemy.Year = dt.Year
-                            dtsystemy.Hour = dt.Hour
-                            dtsystemy.Minute = dt.Minute
-                            dtsystemy.Second = dt.Second
-                            dtsystemy.Milliseconds = 0
+                            st.Day = dt.Day
+                            st.Month = dt.Month
+                            st.Year = dt.Year
+                            st.Hour = dt.Hour
+                            st.Minute = dt.Minute
+                            st.Second = dt.Second
+                            st.Milliseconds = 0
 
                             Try
-                                rettime = (Declare_TX53_RFM340_DLL.SetSystemTime(dtsystemy) <> 0)
+                                clockset = (Declare_TX53_RFM340_DLL.SetSystemTime(st) <> 0)
                                 ' The hardware clock is written only after the system clock was
                                 ' set successfully.
-                                If rettime Then
-                                    rettime = Declare_TX53_RFM340_DLL.RTC_Write(dtsystemy)
-                                    rettime = Declare_TX53_RFM340_DLL.RTC_Read(dtsystemy)
-                                    rettime = (Declare_TX53_RFM340_DLL.GetSystemTime(dtsystemy) <> 0)
+                                If clockset Then
+                                    clockset = Declare_TX53_RFM340_DLL.RTC_Write(st)
+                                    clockset = Declare_TX53_RFM340_DLL.RTC_Read(st)
+                                    clockset = (Declare_TX53_RFM340_DLL.GetSystemTime(st) <> 0)
                                 End If
 
                                 ' The log entry depends on the last call in the chain returning
                                 ' success.
-                                If rettime Then
+                                If clockset Then
                                     ' Indexed by summertime, so summertime must be 0 or 1, the
                                     ' range togglesetting is given below.
                                     Dim ls() As String = {"no", "yes"}

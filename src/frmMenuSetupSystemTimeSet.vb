@@ -68,7 +68,7 @@ Public Class frmMenuSetupSystemTimeSet
     End Sub
 
     Private Sub setclock()
-        Dim rettime As Boolean
+        Dim clockset As Boolean
         Dim st As Declare_TX53_RFM340_DLL.SYSTEMTIME
         st.Day = newtime.Day
         st.Month = newtime.Month
@@ -80,16 +80,16 @@ Public Class frmMenuSetupSystemTimeSet
         ' The login time moves with the clock, so the automatic logout keeps its interval.
         If users.timeloggedin <> Nothing Then users.timeloggedin = users.timeloggedin.Add(newtime - Now)
         Try
-            rettime = (Declare_TX53_RFM340_DLL.SetSystemTime(st) <> 0)
-            If rettime Then
-                rettime = Declare_TX53_RFM340_DLL.RTC_Write(st)
-                rettime = Declare_TX53_RFM340_DLL.RTC_Read(st)
-                rettime = (Declare_TX53_RFM340_DLL.GetSystemTime(st) <> 0)
+            clockset = (Declare_TX53_RFM340_DLL.SetSystemTime(st) <> 0)
+            If clockset Then
+                clockset = Declare_TX53_RFM340_DLL.RTC_Write(st)
+                clockset = Declare_TX53_RFM340_DLL.RTC_Read(st)
+                clockset = (Declare_TX53_RFM340_DLL.GetSystemTime(st) <> 0)
             End If
         Catch
-            rettime = False
+            clockset = False
         End Try
-        If rettime Then
+        If clockset Then
             syslog.add(classsyslog.types.system, "Date and time set to " & newtime.ToString(config.datetime.currentdateformat & " HH:mm") & ".")
             frmBlankScreen.timerDrawHeaderInfo_Tick(Nothing, Nothing)
             menus.action = classmenu.menuaction.quit

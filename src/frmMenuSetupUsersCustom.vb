@@ -34,7 +34,7 @@ Public Class frmMenuSetupUsersCustom
     Private Sub MenuActions()
         Dim u, v As Integer
         Dim errstate As Byte
-        Dim newcaption As String
+        Dim rowcaption As String
 
 
         ' The header timer stays off while the action and its dialogs run. The menu snapshot is
@@ -47,15 +47,15 @@ Public Class frmMenuSetupUsersCustom
 
         If menus.action = classmenu.menuaction.selected Then
             'SELECTED SETTING FOR EDIT
-            newcaption = menus.item(menus.curpos).name
+            rowcaption = menus.item(menus.curpos).name
 
             ' Settings are matched by their translated caption, not by row. Each lang.names index
             ' here must be the caption preset menu 29 loads for that row.
-            If newcaption = lang.names(151) Then
+            If rowcaption = lang.names(151) Then
                 ' The 77 passed here is the same offset UpdateMenuValues adds to selectiontype to
                 ' show the value, so the two must change together.
                 alist.autolist(users.selectiontype, menus.item(menus.curpos).name, 77, 2)
-            ElseIf newcaption = lang.names(152) Then
+            ElseIf rowcaption = lang.names(152) Then
                 With numin
                     .title = menus.item(menus.curpos).name
                     .caption = lang.names(101)
@@ -71,7 +71,7 @@ Public Class frmMenuSetupUsersCustom
                         users.pinlength = .value
                     End If
                 End With
-            ElseIf newcaption = lang.names(166) Then
+            ElseIf rowcaption = lang.names(166) Then
                 With numin
                     .title = menus.item(menus.curpos).name
                     .caption = lang.names(101)
@@ -87,7 +87,7 @@ Public Class frmMenuSetupUsersCustom
                         users.keeploggedin = .value
                     End If
                 End With
-            ElseIf newcaption = lang.names(153) Then
+            ElseIf rowcaption = lang.names(153) Then
                 With numin
                     .title = menus.item(menus.curpos).name
                     .caption = lang.names(101)
@@ -101,7 +101,7 @@ Public Class frmMenuSetupUsersCustom
                         users.maxage = .value
                     End If
                 End With
-            ElseIf newcaption = lang.names(154) Then
+            ElseIf rowcaption = lang.names(154) Then
                 With numin
                     .title = menus.item(menus.curpos).name
                     .caption = lang.names(101)
@@ -115,36 +115,36 @@ Public Class frmMenuSetupUsersCustom
                         users.rememberlastuser = .value
                     End If
                 End With
-            ElseIf newcaption = lang.names(155) Then
+            ElseIf rowcaption = lang.names(155) Then
                 alist.autolist(users.pinresetonly, menus.item(menus.curpos).name, 2, 2)
-            ElseIf newcaption = lang.names(156) Then
+            ElseIf rowcaption = lang.names(156) Then
                 alist.autolist(users.prohibitrecycling, menus.item(menus.curpos).name, 2, 2)
-            ElseIf newcaption = lang.names(157) Then
+            ElseIf rowcaption = lang.names(157) Then
                 alist.autolist(users.userlockout, menus.item(menus.curpos).name, 2, 2)
-            ElseIf newcaption = lang.names(158) Then
+            ElseIf rowcaption = lang.names(158) Then
                 alist.autolist(users.fastchange, menus.item(menus.curpos).name, 2, 2)
             End If
 
             ' Clearing the action stops a selected action from reaching the quit check below.
             menus.action = classmenu.menuaction.none
         ElseIf menus.action = classmenu.menuaction.left Or menus.action = classmenu.menuaction.right Then  'INCREMENT ACTIVE PRESET SETTING
-            newcaption = menus.item(menus.curpos).name
+            rowcaption = menus.item(menus.curpos).name
 
             ' Max PIN age and remember-last-user have no branch here, so left/right leave them
             ' unchanged. They can only be set through the number dialog.
-            If newcaption = lang.names(151) Then
+            If rowcaption = lang.names(151) Then
                 menus.togglesetting(users.selectiontype, 0, 1, menus.action)
-            ElseIf newcaption = lang.names(152) Then
+            ElseIf rowcaption = lang.names(152) Then
                 menus.incrementsetting(users.pinlength, 3, 8, 1, menus.action)
-            ElseIf newcaption = lang.names(166) Then
+            ElseIf rowcaption = lang.names(166) Then
                 menus.incrementsetting(users.keeploggedin, 0, 300, 10, menus.action)
-            ElseIf newcaption = lang.names(155) Then
+            ElseIf rowcaption = lang.names(155) Then
                 menus.togglesetting(users.pinresetonly, 0, 1, menus.action)
-            ElseIf newcaption = lang.names(156) Then
+            ElseIf rowcaption = lang.names(156) Then
                 menus.togglesetting(users.prohibitrecycling, 0, 1, menus.action)
-            ElseIf newcaption = lang.names(157) Then
+            ElseIf rowcaption = lang.names(157) Then
                 menus.togglesetting(users.userlockout, 0, 1, menus.action)
-            ElseIf newcaption = lang.names(158) Then
+            ElseIf rowcaption = lang.names(158) Then
                 menus.togglesetting(users.fastchange, 0, 1, menus.action)
             End If
 
@@ -662,15 +662,15 @@ Public Class frmMenuSetupUsersCustom
 #Region "SCROLLBAR CONTROLS"
     Private Function touchedScrollHandle(e As MouseEventArgs) As Boolean
         Dim tpos, theight As Integer
-        Dim biratio As Single
+        Dim handleratio As Single
         ' Handle geometry example: with 14 items and a 414-pixel bitmap, the handle is 7/14 × 410
         ' = 205 pixels. At toppos 7 it starts at 7/14 × 410 = 205. The "/" here divides as
         ' floating point, and the result rounds when stored into an Integer. These four functions
         ' must keep the same formula.
-        biratio = 7 / (menus.count)
+        handleratio = 7 / (menus.count)
         tpos = (menus.toppos / menus.count) * (bmscrollbar.Height - 4)
         Dim height As Integer = tpos + 2
-        theight = (biratio * (bmscrollbar.Height - 4))
+        theight = (handleratio * (bmscrollbar.Height - 4))
 
         'SELECT SCROLLTO UP POSITION
         If e.Y >= tpos And e.Y <= tpos + theight Then
@@ -682,11 +682,11 @@ Public Class frmMenuSetupUsersCustom
 
     Private Function touchedScrollHoldPos(e As MouseEventArgs) As Integer
         Dim tpos, theight As Integer
-        Dim biratio As Single
-        biratio = 7 / (menus.count)
+        Dim handleratio As Single
+        handleratio = 7 / (menus.count)
         tpos = (menus.toppos / menus.count) * (bmscrollbar.Height - 4)
         Dim height As Integer = tpos + 2
-        theight = (biratio * (bmscrollbar.Height - 4))
+        theight = (handleratio * (bmscrollbar.Height - 4))
 
         'SELECT SCROLLTO UP POSITION
         If e.Y >= tpos And e.Y <= tpos + theight Then
@@ -699,11 +699,11 @@ Public Class frmMenuSetupUsersCustom
 
     Private Function touchedScrollHanderAbove(e As MouseEventArgs) As Integer
         Dim tpos, theight As Integer
-        Dim biratio As Single
-        biratio = 7 / (menus.count)
+        Dim handleratio As Single
+        handleratio = 7 / (menus.count)
         tpos = (menus.toppos / menus.count) * (bmscrollbar.Height - 4)
         Dim height As Integer = tpos + 2
-        theight = (biratio * (bmscrollbar.Height - 4))
+        theight = (handleratio * (bmscrollbar.Height - 4))
 
         'SELECT SCROLLTO UP POSITION
         If e.Y < tpos Then
@@ -716,11 +716,11 @@ Public Class frmMenuSetupUsersCustom
 
     Private Function touchedScrollHanderBelow(e As MouseEventArgs) As Integer
         Dim tpos, theight As Integer
-        Dim biratio As Single
-        biratio = 7 / (menus.count)
+        Dim handleratio As Single
+        handleratio = 7 / (menus.count)
         tpos = (menus.toppos / menus.count) * (bmscrollbar.Height - 4)
         Dim height As Integer = tpos + 2
-        theight = (biratio * (bmscrollbar.Height - 4))
+        theight = (handleratio * (bmscrollbar.Height - 4))
 
         'SELECT SCROLLTO UP POSITION
         If e.Y > tpos + theight Then
@@ -753,24 +753,24 @@ Public Class frmMenuSetupUsersCustom
 
     Private Sub picScrollbar_MouseMove(sender As Object, e As MouseEventArgs) Handles picScrollbar.MouseMove
         Dim theight As Integer
-        Dim biratio As Single
-        Dim limtopos As Integer
-        Dim listtopos As Integer
+        Dim handleratio As Single
+        Dim previoustoppos As Integer
+        Dim handletop As Integer
         If scrolldrag Then
 
             ' Subtracting the grab offset keeps the grabbed point under the finger while dragging.
-            listtopos = e.Y - scrolldragholdpos
-            If listtopos < 2 Then listtopos = 2
+            handletop = e.Y - scrolldragholdpos
+            If handletop < 2 Then handletop = 2
 
-            biratio = 7 / (menus.count)
+            handleratio = 7 / (menus.count)
 
-            theight = (biratio * (bmscrollbar.Height - 4))
-            If listtopos + theight > picScrollbar.Height - 4 Then listtopos = picScrollbar.Height - theight - 2
+            theight = (handleratio * (bmscrollbar.Height - 4))
+            If handletop + theight > picScrollbar.Height - 4 Then handletop = picScrollbar.Height - theight - 2
 
-            limtopos = menus.toppos
+            previoustoppos = menus.toppos
             ' Pixel to row example: a handle top at 205 of 410 with 14 items gives toppos 7.
-            menus.toppos = Math.Round((listtopos / (picScrollbar.Height - 4)) * menus.count)
-            If limtopos <> menus.toppos Then
+            menus.toppos = Math.Round((handletop / (picScrollbar.Height - 4)) * menus.count)
+            If previoustoppos <> menus.toppos Then
                 If scrolldrag Then
                     updateScrollbar(2)
                 Else
