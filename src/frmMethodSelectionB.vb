@@ -46,7 +46,7 @@ Partial Public Class frmMethodSelectionB
 
     Public Sub New()
         InitializeComponent()
-        AddHandler MyBase.Load, AddressOf frmMenuSetupReadingRecurrance_Load
+        AddHandler MyBase.Load, AddressOf frmMethodSelectionB_Load
         AddHandler picQuit.MouseUp, AddressOf picQuit_MouseUp
         AddHandler picQuit.MouseDown, AddressOf picQuit_MouseDown
     End Sub
@@ -56,108 +56,108 @@ Partial Public Class frmMethodSelectionB
     ''' filterselected.
     ''' </summary>
     Private Sub availablemethods()
-        Dim x As Integer
-        Dim y As Integer
-        x = 0
-        For y = 0 To methodnames.Count - 1
+        Dim pos As Integer
+        Dim idx As Integer
+        pos = 0
+        For idx = 0 To methodnames.Count - 1
 
             If filterselected(0) = True Then
-                If methodcatagories(y) = 0 Then
-                    availablemethodnames(x) = methodnames(y)
-                    availablemethodcatagories(x) = methodcatagories(y)
-                    x = x + 1
+                If methodcatagories(idx) = 0 Then
+                    availablemethodnames(pos) = methodnames(idx)
+                    availablemethodcatagories(pos) = methodcatagories(idx)
+                    pos = pos + 1
                 End If
             End If
 
             If filterselected(1) = True Then
-                If methodcatagories(y) = 1 Then
-                    availablemethodnames(x) = methodnames(y)
-                    availablemethodcatagories(x) = methodcatagories(y)
-                    x = x + 1
+                If methodcatagories(idx) = 1 Then
+                    availablemethodnames(pos) = methodnames(idx)
+                    availablemethodcatagories(pos) = methodcatagories(idx)
+                    pos = pos + 1
                 End If
             End If
 
             If filterselected(2) = True Then
-                If methodcatagories(y) = 2 Then
-                    availablemethodnames(x) = methodnames(y)
-                    availablemethodcatagories(x) = methodcatagories(y)
-                    x = x + 1
+                If methodcatagories(idx) = 2 Then
+                    availablemethodnames(pos) = methodnames(idx)
+                    availablemethodcatagories(pos) = methodcatagories(idx)
+                    pos = pos + 1
                 End If
             End If
 
             If filterselected(3) = True Then
-                If methodcatagories(y) = 3 Then
-                    availablemethodnames(x) = methodnames(y)
-                    availablemethodcatagories(x) = methodcatagories(y)
-                    x = x + 1
+                If methodcatagories(idx) = 3 Then
+                    availablemethodnames(pos) = methodnames(idx)
+                    availablemethodcatagories(pos) = methodcatagories(idx)
+                    pos = pos + 1
                 End If
             End If
 
         Next
         ' The "" sentinel ends the list for countavailablemethods, so no method name may be empty.
-        availablemethodnames(x) = ""
+        availablemethodnames(pos) = ""
     End Sub
     Private Function countavailablemethods() As Integer
-        Dim wkx As Integer
-        Dim wky As Integer
+        Dim foundmethods As Integer
+        Dim idx As Integer
 
-        wkx = 0
-        wky = 0
+        foundmethods = 0
+        idx = 0
         ' The count runs up to the "" sentinel. Each stored entry belongs to a selected category,
         ' so it passes exactly one check, as long as filterselected has not changed since
         ' availablemethods ran.
-        While availablemethodnames(wkx) <> ""
+        While availablemethodnames(foundmethods) <> ""
             If filterselected(0) = True Then
-                If availablemethodcatagories(wky) = 0 Then
-                    wkx = wkx + 1
+                If availablemethodcatagories(idx) = 0 Then
+                    foundmethods = foundmethods + 1
                 End If
             End If
             If filterselected(1) = True Then
-                If availablemethodcatagories(wky) = 1 Then
-                    wkx = wkx + 1
+                If availablemethodcatagories(idx) = 1 Then
+                    foundmethods = foundmethods + 1
                 End If
             End If
             If filterselected(2) = True Then
-                If availablemethodcatagories(wky) = 2 Then
-                    wkx = wkx + 1
+                If availablemethodcatagories(idx) = 2 Then
+                    foundmethods = foundmethods + 1
                 End If
             End If
             If filterselected(3) = True Then
-                If availablemethodcatagories(wky) = 3 Then
-                    wkx = wkx + 1
+                If availablemethodcatagories(idx) = 3 Then
+                    foundmethods = foundmethods + 1
                 End If
             End If
 
-            wky = wky + 1
+            idx = idx + 1
         End While
-        Return wkx
+        Return foundmethods
     End Function
     Private Sub drawmethodlist()
         Dim x As Integer
-        Dim y As Integer
+        Dim lastitem As Integer
 
-        ' y is the last slot to draw, at most 9. For example, 16 methods with topitem 10 draws
-        ' slots 0 to 5.
+        ' lastitem is the last slot to draw, at most 9. For example, 16 methods with topitem 10
+        ' draws slots 0 to 5.
         If countavailablemethods() - alist.topitem <= 10 Then
-            y = countavailablemethods() - alist.topitem - 1
+            lastitem = countavailablemethods() - alist.topitem - 1
         Else
-            y = 9
+            lastitem = 9
         End If
         ' Slots 0 to 4 form the left column and 5 to 9 the right, so the list fills downwards and
         ' then across.
-        For x = 0 To y
+        For x = 0 To lastitem
             bmListItems(x) = New Bitmap(picList0.Width, picList0.Height)
             drawmethodbutton(bmListItems(x), catagoriescolours(availablemethodcatagories(alist.topitem + x)), 1, availablemethodnames(alist.topitem + x), (availablemethodnames(alist.topitem + x) = selectedmethod))
             returnpicMenu(x).Image = bmListItems(x)
         Next
 
-        Dim wkg As Graphics
+        Dim g As Graphics
 
-        For x = y + 1 To 9
+        For x = lastitem + 1 To 9
             returnpicMenu(x).Image = Nothing
-            wkg = returnpicMenu(x).CreateGraphics
-            wkg.Clear(mainbackcolour)
-            wkg.Dispose()
+            g = returnpicMenu(x).CreateGraphics
+            g.Clear(mainbackcolour)
+            g.Dispose()
         Next
 
     End Sub
@@ -351,32 +351,32 @@ Partial Public Class frmMethodSelectionB
     End Sub
     Private Sub drawScrollBar()
 
-        Dim wkg As Graphics
-        Dim x As Integer
-        Dim y As Integer
-        wkg = Graphics.FromImage(bmscrollbar)
-        wkg.Clear(mainbackcolour)
+        Dim g As Graphics
+        Dim columns As Integer
+        Dim slots As Integer
+        g = Graphics.FromImage(bmscrollbar)
+        g.Clear(mainbackcolour)
 
         ' Counts 5-item columns, rounded up, and never fewer than one 10-item page. For example,
-        ' 16 methods gives x = 4, so y = 20.
-        x = countavailablemethods() \ 5
+        ' 16 methods gives columns = 4, so slots = 20.
+        columns = countavailablemethods() \ 5
         If countavailablemethods() Mod 5 > 0 Then
-            x = x + 1
+            columns = columns + 1
         End If
-        If x < 2 Then
-            x = 2
+        If columns < 2 Then
+            columns = 2
         End If
-        y = x * 5
+        slots = columns * 5
 
         ' The track leaves an 8 px margin above and below the bar.
-        wkg.FillRectangle(New SolidBrush(Color.FromArgb(10, 10, 64)), 0, 8, picScrollbar.Width - 1, picScrollbar.Height - 1 - 16)
+        g.FillRectangle(New SolidBrush(Color.FromArgb(10, 10, 64)), 0, 8, picScrollbar.Width - 1, picScrollbar.Height - 1 - 16)
 
-        ' The thumb starts at topitem / y and covers 10 / y of the width. With y = 20 and topitem
-        ' 5 on a 256 px bar, it starts at 64 and is 128 wide.
-        wkg.FillRectangle(New SolidBrush(mainbackcolour), CInt(alist.topitem / y * picScrollbar.Width), 8, CInt((alist.topitem + 10) / y * picScrollbar.Width - alist.topitem / y * picScrollbar.Width), picScrollbar.Height - 1 - 16)
-        wkg.DrawRectangle(New Pen(Color.Black), CInt(alist.topitem / y * picScrollbar.Width), 8, CInt((alist.topitem + 10) / y * picScrollbar.Width - alist.topitem / y * picScrollbar.Width), picScrollbar.Height - 1 - 16)
+        ' The thumb starts at topitem / slots and covers 10 / slots of the width. With slots = 20
+        ' and topitem 5 on a 256 px bar, it starts at 64 and is 128 wide.
+        g.FillRectangle(New SolidBrush(mainbackcolour), CInt(alist.topitem / slots * picScrollbar.Width), 8, CInt((alist.topitem + 10) / slots * picScrollbar.Width - alist.topitem / slots * picScrollbar.Width), picScrollbar.Height - 1 - 16)
+        g.DrawRectangle(New Pen(Color.Black), CInt(alist.topitem / slots * picScrollbar.Width), 8, CInt((alist.topitem + 10) / slots * picScrollbar.Width - alist.topitem / slots * picScrollbar.Width), picScrollbar.Height - 1 - 16)
 
-        wkg.DrawRectangle(New Pen(Color.Black), 0, 8, picScrollbar.Width - 1, picScrollbar.Height - 1 - 16)
+        g.DrawRectangle(New Pen(Color.Black), 0, 8, picScrollbar.Width - 1, picScrollbar.Height - 1 - 16)
 
         picScrollbar.Image = bmscrollbar
     End Sub
@@ -384,7 +384,7 @@ Partial Public Class frmMethodSelectionB
     Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
         picHeader.Image = headerbitmap
     End Sub
-    Private Sub frmMenuSetupReadingRecurrance_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmMethodSelectionB_Load(ByVal sender As Object, ByVal e As System.EventArgs)
         selectedmethod = methods.items(methods.selected).name
         alist.topitem = 0
         availablemethods()
