@@ -28,7 +28,7 @@ Public Class frmBlankScreen
         timerDrawInfoHeader.Interval = 1000
     End Sub
 
-    Public Sub timerDrawHeaderInfo_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerDrawInfoHeader.Tick
+    Public Sub timerDrawInfoHeader_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerDrawInfoHeader.Tick
         headerinfographic.Clear(Color.Black)
         drawHeaderUserLoggedIn(headerinfographic)
         drawHeaderTime(headerinfographic, COLOUR_HEADER_SUCCESS)

@@ -454,7 +454,7 @@ Public Class frmMenuSetupSystemTime
 
                             ' Both headers are redrawn now so the shifted hour shows at once
                             ' instead of on the next tick.
-                            frmBlankScreen.timerDrawHeaderInfo_Tick(Nothing, Nothing)
+                            frmBlankScreen.timerDrawInfoHeader_Tick(Nothing, Nothing)
                             timerUpdateHeader_Tick(Nothing, Nothing)
 
                         End If

@@ -91,7 +91,7 @@ Public Class frmMenuSetupSystemTimeSet
         End Try
         If clockset Then
             syslog.add(classsyslog.types.system, "Date and time set to " & newtime.ToString(config.datetime.currentdateformat & " HH:mm") & ".")
-            frmBlankScreen.timerDrawHeaderInfo_Tick(Nothing, Nothing)
+            frmBlankScreen.timerDrawInfoHeader_Tick(Nothing, Nothing)
             menus.action = classmenu.menuaction.quit
         Else
             msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(19, 1), "", classmsgpopup.icontype.warning)
