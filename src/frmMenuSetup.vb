@@ -38,10 +38,10 @@ Public Class frmMenuSetup
         picQuit.Location = New Point(16, 708)
         picQuit.Size = New Size(216, 76)
         ' The mouse and click handlers treat button id -1 as Quit and -2 as Home.
-        picQuit.Tag = -1
+        picQuit.Tag = MENU_BUTTONID_QUIT
         picHome.Location = New Point(248, 708)
         picHome.Size = New Size(216, 76)
-        picHome.Tag = -2
+        picHome.Tag = MENU_BUTTONID_HOME
         picHeader.Location = New Point(0, 0)
         picHeader.Size = New Size(480, 78)
 
@@ -140,25 +140,25 @@ Public Class frmMenuSetup
         noclickevent = False
         ' Ids 0 and up, except 99, are menu rows. -1 is Quit and -2 is Home, matching the Tags set
         ' in SetupForm. State 2 draws the button pressed and state 1 draws it released.
-        If buttonid >= 0 And buttonid <> 99 Then
+        If buttonid >= 0 And buttonid <> MENU_BUTTONID_DISABLED Then
             If menus.valuetouched(e.X, e.Y, sender, buttonid) Then
                 MenuActions()
                 noclickevent = True
             End If
             menus.picMenuUpDown(sender, 2)
-        ElseIf buttonid = -1 Then
+        ElseIf buttonid = MENU_BUTTONID_QUIT Then
             updateQuitButton(2, picQuit)
-        ElseIf buttonid = -2 Then
+        ElseIf buttonid = MENU_BUTTONID_HOME Then
             updateHomeButton(2, picHome)
         End If
     End Sub
     Private Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles picMenu0.MouseUp, picMenu1.MouseUp, picMenu2.MouseUp, picMenu3.MouseUp, picMenu4.MouseUp, picMenu5.MouseUp, picMenu6.MouseUp, picQuit.MouseUp, picHome.MouseUp
         Dim buttonid As Integer = menus.buttonid(sender)
-        If buttonid >= 0 And buttonid <> 99 Then
+        If buttonid >= 0 And buttonid <> MENU_BUTTONID_DISABLED Then
             menus.picMenuUpDown(sender, 1)
-        ElseIf buttonid = -1 Then
+        ElseIf buttonid = MENU_BUTTONID_QUIT Then
             updateQuitButton(1, picQuit)
-        ElseIf buttonid = -2 Then
+        ElseIf buttonid = MENU_BUTTONID_HOME Then
             updateHomeButton(1, picHome)
         End If
     End Sub
@@ -171,12 +171,12 @@ Public Class frmMenuSetup
         buttonid = menus.buttonid(sender)
         ' Home quits like Quit, and also asks every menu level to return to the measurement
         ' display.
-        If buttonid = -1 Then
+        If buttonid = MENU_BUTTONID_QUIT Then
             menus.action = classmenu.menuaction.quit
-        ElseIf buttonid = -2 Then
+        ElseIf buttonid = MENU_BUTTONID_HOME Then
             menus.action = classmenu.menuaction.quit
             menus.quittomeasurementdisplay = True
-        ElseIf buttonid <> 99 Then
+        ElseIf buttonid <> MENU_BUTTONID_DISABLED Then
             menus.curpos = buttonid
             menus.action = classmenu.menuaction.selected
         Else
@@ -184,7 +184,7 @@ Public Class frmMenuSetup
             menus.curpos = 0
             menus.action = classmenu.menuaction.none
         End If
-        If buttonid <> 99 Then
+        If buttonid <> MENU_BUTTONID_DISABLED Then
             MenuActions()
         End If
     End Sub

@@ -47,10 +47,10 @@ Public Class frmMenuSetupSystemTime
         picSeparator.Size = New Point(480, 4)
         picQuit.Location = New Point(16, 800 - 104 + 12)
         picQuit.Size = New Point(216, 76)
-        picQuit.Tag = -1
+        picQuit.Tag = MENU_BUTTONID_QUIT
         picHome.Location = New Point(16 * 2 + 216, 800 - 104 + 12)
         picHome.Size = New Point(216, 76)
-        picHome.Tag = -2
+        picHome.Tag = MENU_BUTTONID_HOME
         picHeader.Location = New Point(0, 0)
         picHeader.Size = New Point(480, 78)
 
@@ -157,7 +157,7 @@ Public Class frmMenuSetupSystemTime
 
         noclickevent = False
         ' Ids 0 and above are menu rows, except 99, which takes no action.
-        If i >= 0 And i <> 99 Then
+        If i >= 0 And i <> MENU_BUTTONID_DISABLED Then
             If menus.valuetouched(e.X, e.Y, sender, i) Then
                 MenuActions()
                 noclickevent = True
@@ -165,12 +165,12 @@ Public Class frmMenuSetupSystemTime
             menus.picMenuUpDown(sender, 2)
 
 
-        ElseIf i = -1 Then
+        ElseIf i = MENU_BUTTONID_QUIT Then
 
             Call updateQuitButton(2, picQuit)
 
 
-        ElseIf i = -2 Then
+        ElseIf i = MENU_BUTTONID_HOME Then
 
             Call updateHomeButton(2, picHome)
 
@@ -195,15 +195,15 @@ Public Class frmMenuSetupSystemTime
                                      picHome.MouseUp, picQuit.MouseUp
 
         Dim i As Integer = menus.buttonid(sender)
-        If i >= 0 And i <> 99 Then
+        If i >= 0 And i <> MENU_BUTTONID_DISABLED Then
 
             menus.picMenuUpDown(sender, 1)
 
-        ElseIf i = -1 Then
+        ElseIf i = MENU_BUTTONID_QUIT Then
 
             Call updateQuitButton(1, picQuit)
 
-        ElseIf i = -2 Then
+        ElseIf i = MENU_BUTTONID_HOME Then
 
             Call updateHomeButton(1, picHome)
 
@@ -229,18 +229,18 @@ Public Class frmMenuSetupSystemTime
 
         Dim i As Integer = menus.buttonid(sender)
 
-        If i = -1 Then
+        If i = MENU_BUTTONID_QUIT Then
 
             menus.action = classmenu.menuaction.quit
 
-        ElseIf i = -2 Then
+        ElseIf i = MENU_BUTTONID_HOME Then
 
             menus.action = classmenu.menuaction.quit
             ' Home quits like Quit and also sets the flag for returning to the measurement
             ' display.
             menus.quittomeasurementdisplay = True
 
-        ElseIf i <> 99 Then
+        ElseIf i <> MENU_BUTTONID_DISABLED Then
 
             menus.curpos = i
             menus.action = classmenu.menuaction.selected
@@ -253,7 +253,7 @@ Public Class frmMenuSetupSystemTime
         End If
 
         ' Id 99 takes no action at all.
-        If i <> 99 Then MenuActions()
+        If i <> MENU_BUTTONID_DISABLED Then MenuActions()
 
     End Sub
 

@@ -313,11 +313,11 @@ Public Class frmMenuSetupUsersCustom
 
         picQuit.Location = New Point(16, 708)
         picQuit.Size = New Size(216, 76)
-        picQuit.Tag = -1
+        picQuit.Tag = MENU_BUTTONID_QUIT
 
         picHome.Location = New Point(248, 708)
         picHome.Size = New Size(216, 76)
-        picHome.Tag = -2
+        picHome.Tag = MENU_BUTTONID_HOME
 
         picHeader.Location = New Point(0, 0)
         picHeader.Size = New Size(480, 78)
@@ -352,11 +352,11 @@ Public Class frmMenuSetupUsersCustom
 
         picButUp.Location = New Point(389, 94)
         picButUp.Size = New Size(76, 76)
-        picButUp.Tag = -3
+        picButUp.Tag = MENU_BUTTONID_UP
 
         picScrollbar.Location = New Point(388, 176)
         picScrollbar.Size = New Size(75, 414)
-        picScrollbar.Tag = -5
+        picScrollbar.Tag = MENU_BUTTONID_SCROLL
 
         ' The scrollbar bitmap takes its size from picScrollbar, so this must come after
         ' picScrollbar is sized.
@@ -364,7 +364,7 @@ Public Class frmMenuSetupUsersCustom
 
         picButDown.Location = New Point(389, 598)
         picButDown.Size = New Size(76, 76)
-        picButDown.Tag = -4
+        picButDown.Tag = MENU_BUTTONID_DOWN
 
 
         Me.Controls.Add(picHeader)
@@ -496,7 +496,7 @@ Public Class frmMenuSetupUsersCustom
         intButID = menus.buttonid(sender)
         noclickevent = False
 
-        If (intButID >= 0) And (intButID <> 99) Then
+        If (intButID >= 0) And (intButID <> MENU_BUTTONID_DISABLED) Then
             If menus.valuetouched(e.X, e.Y, sender, intButID) = True Then
                 MenuActions()
                 noclickevent = True
@@ -504,9 +504,9 @@ Public Class frmMenuSetupUsersCustom
 
             menus.picMenuUpDown(sender, 2)
 
-        ElseIf intButID = -1 Then
+        ElseIf intButID = MENU_BUTTONID_QUIT Then
             updateQuitButton(2, picQuit)
-        ElseIf intButID = -2 Then
+        ElseIf intButID = MENU_BUTTONID_HOME Then
             updateHomeButton(2, picHome)
         End If
     End Sub
@@ -517,13 +517,13 @@ Public Class frmMenuSetupUsersCustom
         intButID = menus.buttonid(sender)
 
 
-        If (intButID >= 0) And (intButID <> 99) Then
+        If (intButID >= 0) And (intButID <> MENU_BUTTONID_DISABLED) Then
 
             menus.picMenuUpDown(sender, 1)
 
-        ElseIf intButID = -1 Then
+        ElseIf intButID = MENU_BUTTONID_QUIT Then
             updateQuitButton(1, picQuit)
-        ElseIf intButID = -2 Then
+        ElseIf intButID = MENU_BUTTONID_HOME Then
             updateHomeButton(1, picHome)
         End If
 
@@ -537,15 +537,15 @@ Public Class frmMenuSetupUsersCustom
 
             intButID = menus.buttonid(sender)
 
-            If intButID = -1 Then
+            If intButID = MENU_BUTTONID_QUIT Then
                 'QUIT (ESCAPE)
                 menus.action = classmenu.menuaction.quit
-            ElseIf intButID = -2 Then
+            ElseIf intButID = MENU_BUTTONID_HOME Then
                 'QUIT TO DISPLAY
                 menus.action = classmenu.menuaction.quit
                 menus.quittomeasurementdisplay = True
 
-            ElseIf intButID <> 99 Then
+            ElseIf intButID <> MENU_BUTTONID_DISABLED Then
                 'SELECT SETTING FOR EDIT
                 menus.curpos = intButID
                 menus.action = classmenu.menuaction.selected
@@ -554,7 +554,7 @@ Public Class frmMenuSetupUsersCustom
                 menus.action = classmenu.menuaction.none
             End If
 
-            If intButID <> 99 Then
+            If intButID <> MENU_BUTTONID_DISABLED Then
                 MenuActions()
             End If
         End If

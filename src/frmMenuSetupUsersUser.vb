@@ -246,10 +246,10 @@ Public Class frmMenuSetupUsersUser
         picQuit.Location = New Point(16, 708)
         picQuit.Size = New Drawing.Size(216, 76)
         ' -1 and -2 are the ids the handlers treat as Quit and Home.
-        picQuit.Tag = -1
+        picQuit.Tag = MENU_BUTTONID_QUIT
         picHome.Location = New Point(248, 708)
         picHome.Size = New Drawing.Size(216, 76)
-        picHome.Tag = -2
+        picHome.Tag = MENU_BUTTONID_HOME
 
         picHeader.Location = New Point(0, 0)
         picHeader.Size = New Drawing.Size(480, 78)
@@ -356,7 +356,7 @@ Public Class frmMenuSetupUsersUser
         Dim buttonid As Integer = menus.buttonid(sender)
         noclickevent = False
         ' 99 (100 - 1) is excluded from menu handling here and in MouseUp and Click.
-        If buttonid >= 0 And buttonid <> 100 - 1 Then
+        If buttonid >= 0 And buttonid <> MENU_BUTTONID_DISABLED Then
             ' A touch on the value area acts on MouseDown. noclickevent then stops the Click that
             ' follows from running the action a second time.
             If menus.valuetouched(e.X, e.Y, sender, buttonid) Then
@@ -364,20 +364,20 @@ Public Class frmMenuSetupUsersUser
                 noclickevent = True
             End If
             menus.picMenuUpDown(sender, 2)
-        ElseIf buttonid = -1 Then
+        ElseIf buttonid = MENU_BUTTONID_QUIT Then
             updateQuitButton(2, picQuit)
-        ElseIf buttonid = -2 Then
+        ElseIf buttonid = MENU_BUTTONID_HOME Then
             updateHomeButton(2, picHome)
         End If
     End Sub
 
     Private Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles picHome.MouseUp, picMenu0.MouseUp, picMenu1.MouseUp, picMenu2.MouseUp, picMenu3.MouseUp, picMenu4.MouseUp, picMenu5.MouseUp, picMenu6.MouseUp, picQuit.MouseUp
         Dim buttonid As Integer = menus.buttonid(sender)
-        If buttonid >= 0 And buttonid <> 100 - 1 Then
+        If buttonid >= 0 And buttonid <> MENU_BUTTONID_DISABLED Then
             menus.picMenuUpDown(sender, 1)
-        ElseIf buttonid = -1 Then
+        ElseIf buttonid = MENU_BUTTONID_QUIT Then
             updateQuitButton(1, picQuit)
-        ElseIf buttonid = -2 Then
+        ElseIf buttonid = MENU_BUTTONID_HOME Then
             updateHomeButton(1, picHome)
         End If
     End Sub
@@ -387,19 +387,19 @@ Public Class frmMenuSetupUsersUser
         If noclickevent Then Exit Sub
 
         buttonid = menus.buttonid(sender)
-        If buttonid = -1 Then
+        If buttonid = MENU_BUTTONID_QUIT Then
             menus.action = classmenu.menuaction.quit
-        ElseIf buttonid = -2 Then
+        ElseIf buttonid = MENU_BUTTONID_HOME Then
             menus.action = classmenu.menuaction.quit
             menus.quittomeasurementdisplay = True
-        ElseIf buttonid <> 100 - 1 Then
+        ElseIf buttonid <> MENU_BUTTONID_DISABLED Then
             menus.curpos = buttonid
             menus.action = classmenu.menuaction.selected
         Else
             menus.curpos = 0
             menus.action = classmenu.menuaction.none
         End If
-        If buttonid <> 100 - 1 Then
+        If buttonid <> MENU_BUTTONID_DISABLED Then
             MenuActions()
         End If
     End Sub
