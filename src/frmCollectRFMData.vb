@@ -107,7 +107,7 @@ Public Class frmCollectRFMData
         stage = stages.failed
         rfmtcpclient.Close()
         showmessage(message)
-        updateRetry(1)
+        updateRetry(BUTTON_UP)
         picRetry.Visible = True
     End Sub
 
@@ -127,7 +127,7 @@ Public Class frmCollectRFMData
     End Sub
 
     Private Sub picRetry_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picRetry.MouseDown
-        updateRetry(2)
+        updateRetry(BUTTON_DOWN)
     End Sub
 
     Private Sub picRetry_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picRetry.MouseUp

@@ -145,21 +145,21 @@ Public Class frmMenuSetup
                 MenuActions()
                 noclickevent = True
             End If
-            menus.picMenuUpDown(sender, 2)
+            menus.picMenuUpDown(sender, BUTTON_DOWN)
         ElseIf buttonid = MENU_BUTTONID_QUIT Then
-            updateQuitButton(2, picQuit)
+            updateQuitButton(BUTTON_DOWN, picQuit)
         ElseIf buttonid = MENU_BUTTONID_HOME Then
-            updateHomeButton(2, picHome)
+            updateHomeButton(BUTTON_DOWN, picHome)
         End If
     End Sub
     Private Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles picMenu0.MouseUp, picMenu1.MouseUp, picMenu2.MouseUp, picMenu3.MouseUp, picMenu4.MouseUp, picMenu5.MouseUp, picMenu6.MouseUp, picQuit.MouseUp, picHome.MouseUp
         Dim buttonid As Integer = menus.buttonid(sender)
         If buttonid >= 0 And buttonid <> MENU_BUTTONID_DISABLED Then
-            menus.picMenuUpDown(sender, 1)
+            menus.picMenuUpDown(sender, BUTTON_UP)
         ElseIf buttonid = MENU_BUTTONID_QUIT Then
-            updateQuitButton(1, picQuit)
+            updateQuitButton(BUTTON_UP, picQuit)
         ElseIf buttonid = MENU_BUTTONID_HOME Then
-            updateHomeButton(1, picHome)
+            updateHomeButton(BUTTON_UP, picHome)
         End If
     End Sub
     Private Sub picMenuItems_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles picMenu0.Click, picMenu1.Click, picMenu2.Click, picMenu3.Click, picMenu4.Click, picMenu5.Click, picMenu6.Click, picQuit.Click, picHome.Click

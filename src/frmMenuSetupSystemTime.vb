@@ -162,17 +162,17 @@ Public Class frmMenuSetupSystemTime
                 MenuActions()
                 noclickevent = True
             End If
-            menus.picMenuUpDown(sender, 2)
+            menus.picMenuUpDown(sender, BUTTON_DOWN)
 
 
         ElseIf i = MENU_BUTTONID_QUIT Then
 
-            Call updateQuitButton(2, picQuit)
+            Call updateQuitButton(BUTTON_DOWN, picQuit)
 
 
         ElseIf i = MENU_BUTTONID_HOME Then
 
-            Call updateHomeButton(2, picHome)
+            Call updateHomeButton(BUTTON_DOWN, picHome)
 
         Else
 
@@ -197,15 +197,15 @@ Public Class frmMenuSetupSystemTime
         Dim i As Integer = menus.buttonid(sender)
         If i >= 0 And i <> MENU_BUTTONID_DISABLED Then
 
-            menus.picMenuUpDown(sender, 1)
+            menus.picMenuUpDown(sender, BUTTON_UP)
 
         ElseIf i = MENU_BUTTONID_QUIT Then
 
-            Call updateQuitButton(1, picQuit)
+            Call updateQuitButton(BUTTON_UP, picQuit)
 
         ElseIf i = MENU_BUTTONID_HOME Then
 
-            Call updateHomeButton(1, picHome)
+            Call updateHomeButton(BUTTON_UP, picHome)
 
         Else
 

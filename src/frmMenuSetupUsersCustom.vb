@@ -400,9 +400,9 @@ Public Class frmMenuSetupUsersCustom
 
         menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
 
-        updateUp(1)
-        updateDown(1)
-        updateScrollbar(1)
+        updateUp(BUTTON_UP)
+        updateDown(BUTTON_UP)
+        updateScrollbar(BUTTON_UP)
 
         ' The header is drawn once now rather than waiting for the first 1000 ms tick.
         timerUpdateHeader_Tick(New System.Object, New System.EventArgs)
@@ -502,12 +502,12 @@ Public Class frmMenuSetupUsersCustom
                 noclickevent = True
             End If
 
-            menus.picMenuUpDown(sender, 2)
+            menus.picMenuUpDown(sender, BUTTON_DOWN)
 
         ElseIf intButID = MENU_BUTTONID_QUIT Then
-            updateQuitButton(2, picQuit)
+            updateQuitButton(BUTTON_DOWN, picQuit)
         ElseIf intButID = MENU_BUTTONID_HOME Then
-            updateHomeButton(2, picHome)
+            updateHomeButton(BUTTON_DOWN, picHome)
         End If
     End Sub
 
@@ -519,12 +519,12 @@ Public Class frmMenuSetupUsersCustom
 
         If (intButID >= 0) And (intButID <> MENU_BUTTONID_DISABLED) Then
 
-            menus.picMenuUpDown(sender, 1)
+            menus.picMenuUpDown(sender, BUTTON_UP)
 
         ElseIf intButID = MENU_BUTTONID_QUIT Then
-            updateQuitButton(1, picQuit)
+            updateQuitButton(BUTTON_UP, picQuit)
         ElseIf intButID = MENU_BUTTONID_HOME Then
-            updateHomeButton(1, picHome)
+            updateHomeButton(BUTTON_UP, picHome)
         End If
 
     End Sub
@@ -642,12 +642,12 @@ Public Class frmMenuSetupUsersCustom
             Case Keys.Down
                 menus.Menu_Down()
                 menus.drawbuttons(picQuit, picHome, picMenuItems, menus.toppos)
-                updateScrollbar(1)
+                updateScrollbar(BUTTON_UP)
 
             Case Keys.Up
                 menus.Menu_Up()
                 menus.drawbuttons(picQuit, picHome, picMenuItems, menus.toppos)
-                updateScrollbar(1)
+                updateScrollbar(BUTTON_UP)
 
             Case Keys.D0 To Keys.D9
                 If e.KeyCode - Keys.D0 <= menus.count And (menus.item(menus.curpos).flags And 4) = 0 Then
@@ -733,20 +733,20 @@ Public Class frmMenuSetupUsersCustom
     Private Sub picScrollbar_MouseDown(sender As Object, e As MouseEventArgs) Handles picScrollbar.MouseDown
 
         If touchedScrollHandle(e) = True Then
-            updateScrollbar(2)
+            updateScrollbar(BUTTON_DOWN)
             scrolldrag = True
             scrolldragholdpos = touchedScrollHoldPos(e)
         ElseIf touchedScrollHanderAbove(e) Then
             ' A touch above or below the handle pages by 7 rows, clamped to the list.
             menus.toppos -= 7
             If menus.toppos < 0 Then menus.toppos = 0
-            updateScrollbar(1)
+            updateScrollbar(BUTTON_UP)
             menus.drawbuttons(picQuit, picHome, picMenuItems, menus.toppos)
         ElseIf touchedScrollHanderBelow(e) Then
             menus.toppos += 7
             ' This clamp keeps the last page full: with 12 items, toppos 14 becomes 5.
             If menus.toppos + 7 > menus.count Then menus.toppos = menus.count - 7
-            updateScrollbar(1)
+            updateScrollbar(BUTTON_UP)
             menus.drawbuttons(picQuit, picHome, picMenuItems, menus.toppos)
         End If
     End Sub
@@ -772,9 +772,9 @@ Public Class frmMenuSetupUsersCustom
             menus.toppos = Math.Round((handletop / (picScrollbar.Height - 4)) * menus.count)
             If previoustoppos <> menus.toppos Then
                 If scrolldrag Then
-                    updateScrollbar(2)
+                    updateScrollbar(BUTTON_DOWN)
                 Else
-                    updateScrollbar(1)
+                    updateScrollbar(BUTTON_UP)
                 End If
                 menus.drawbuttons(picQuit, picHome, picMenuItems, menus.toppos)
             End If
@@ -783,39 +783,39 @@ Public Class frmMenuSetupUsersCustom
     End Sub
 
     Private Sub picScrollbar_MouseUp(sender As Object, e As MouseEventArgs) Handles picScrollbar.MouseUp
-        updateScrollbar(1)
+        updateScrollbar(BUTTON_UP)
         scrolldrag = False
     End Sub
 
     Private Sub picButDown_MouseDown(sender As Object, e As MouseEventArgs) Handles picButDown.MouseDown
-        updateDown(2)
+        updateDown(BUTTON_DOWN)
         If menus.count <= 7 Then Exit Sub
 
         ' The largest top position is count-7, which keeps seven rows filled.
         If menus.toppos < menus.count - 7 Then
             menus.toppos += 1
             menus.drawbuttons(picQuit, picHome, picMenuItems, menus.toppos)
-            updateScrollbar(1)
+            updateScrollbar(BUTTON_UP)
         End If
     End Sub
 
     Private Sub picButDown_MouseUp(sender As Object, e As MouseEventArgs) Handles picButDown.MouseUp
-        updateDown(1)
+        updateDown(BUTTON_UP)
     End Sub
 
     Private Sub picButUp_MouseDown(sender As Object, e As MouseEventArgs) Handles picButUp.MouseDown
-        updateUp(2)
+        updateUp(BUTTON_DOWN)
         If menus.count <= 7 Then Exit Sub
 
         If menus.toppos > 0 Then
             menus.toppos -= 1
             menus.drawbuttons(picQuit, picHome, picMenuItems, menus.toppos)
-            updateScrollbar(1)
+            updateScrollbar(BUTTON_UP)
         End If
     End Sub
 
     Private Sub picButUp_MouseUp(sender As Object, e As MouseEventArgs) Handles picButUp.MouseUp
-        updateUp(1)
+        updateUp(BUTTON_UP)
     End Sub
 
 

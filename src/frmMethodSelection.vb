@@ -115,7 +115,7 @@ Public Class frmMethodSelection
         For idx As Integer = 0 To lastitem
             bmListItems(idx) = New Bitmap(picList0.Width, picList0.Height)
             'drawmenuiconbutton( bm               As Bitmap   /      index          As Integer, categoryitem         As Integer,    image            As Integer,    menutext           As String,      menuitem          As Integer,    ftmenuvaluefont            As Font,     ltvalue             As Integer,        bmmethodstatus    As Bitmap)
-            drawmenuiconbutton(bmListItems(idx), 0, availablemethodcatagories(alist.topitem + idx), 1, availablemethodnames(alist.topitem + idx), idx + 1, ftmenuvalue, 20, Nothing)
+            drawmenuiconbutton(bmListItems(idx), 0, availablemethodcatagories(alist.topitem + idx), BUTTON_UP, availablemethodnames(alist.topitem + idx), idx + 1, ftmenuvalue, 20, Nothing)
             ' Row idx shows entry alist.topitem + idx.
             drawmethodstatus(bmListItems(idx), availablemethodnames(alist.topitem + idx) = selectedmethod)
             returnpicMenu(idx).Image = bmListItems(idx)
@@ -174,7 +174,7 @@ Public Class frmMethodSelection
         buttonreference = CInt(pb.Tag)
         keyheld = "filter" & buttonreference.ToString
         timerKeyheld.Enabled = True
-        drawfilterbutton(buttonreference, buttonreference, 2, filterselected(buttonreference))
+        drawfilterbutton(buttonreference, buttonreference, BUTTON_DOWN, filterselected(buttonreference))
         returnpicButFilter(buttonreference).Image = bmFilter(buttonreference)
     End Sub
     Private Sub picButFilterMouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picButFilter0.MouseUp, picButFilter1.MouseUp, picButFilter2.MouseUp, picButFilter3.MouseUp
@@ -191,7 +191,7 @@ Public Class frmMethodSelection
             availablemethods()
             drawmethodlist()
         End If
-        drawfilterbutton(buttonreference, buttonreference, 1, filterselected(buttonreference))
+        drawfilterbutton(buttonreference, buttonreference, BUTTON_UP, filterselected(buttonreference))
         returnpicButFilter(buttonreference).Image = bmFilter(buttonreference)
     End Sub
     Private Function returnpicButFilter(index As Integer) As PictureBox
@@ -232,12 +232,12 @@ Public Class frmMethodSelection
                 filterselected(buttonreference) = True
             End If
             For idx As Integer = 0 To 3
-                drawfilterbutton(idx, idx, 1, filterselected(idx))
+                drawfilterbutton(idx, idx, BUTTON_UP, filterselected(idx))
                 returnpicButFilter(idx).Image = bmFilter(idx)
             Next
             ' The finger is still down, so the held button is drawn again in state 2. MouseUp
             ' redraws it with 1.
-            drawfilterbutton(buttonreference, buttonreference, 2, filterselected(buttonreference))
+            drawfilterbutton(buttonreference, buttonreference, BUTTON_DOWN, filterselected(buttonreference))
             returnpicButFilter(buttonreference).Image = bmFilter(buttonreference)
             For idx As Integer = 0 To 3
                 returnpicButFilter(idx).Refresh()
@@ -252,20 +252,20 @@ Public Class frmMethodSelection
         alist.topitem = 0
         availablemethods()
         For idx As Integer = 0 To 3
-            drawfilterbutton(idx, idx, 1, filterselected(idx))
+            drawfilterbutton(idx, idx, BUTTON_UP, filterselected(idx))
             returnpicButFilter(idx).Image = bmFilter(idx)
         Next
         drawmethodlist()
         bmquit = New Bitmap(picMenuCaption.Width, picMenuCaption.Height)
-        drawiconbutton(bmquit, 1, lang.dialogs(79), MENUICONS_NONE, True, buttoncolouropt)
+        drawiconbutton(bmquit, BUTTON_UP, lang.dialogs(79), MENUICONS_NONE, True, buttoncolouropt)
         picMenuCaption.Image = bmquit
         bmquit = New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bmquit, 1, "", MENUICONS_REDQUIT, True, buttoncolouropt)
+        drawiconbutton(bmquit, BUTTON_UP, "", MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bmquit
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
         bmquit = New Bitmap(picQuit.Width, picQuit.Height)
-        drawiconbutton(bmquit, 2, "", MENUICONS_REDQUIT, True, buttoncolouropt)
+        drawiconbutton(bmquit, BUTTON_DOWN, "", MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bmquit
     End Sub
     Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp

@@ -147,7 +147,7 @@ Partial Public Class frmMethodSelectionB
         ' then across.
         For x = 0 To lastitem
             bmListItems(x) = New Bitmap(picList0.Width, picList0.Height)
-            drawmethodbutton(bmListItems(x), catagoriescolours(availablemethodcatagories(alist.topitem + x)), 1, availablemethodnames(alist.topitem + x), (availablemethodnames(alist.topitem + x) = selectedmethod))
+            drawmethodbutton(bmListItems(x), catagoriescolours(availablemethodcatagories(alist.topitem + x)), BUTTON_UP, availablemethodnames(alist.topitem + x), (availablemethodnames(alist.topitem + x) = selectedmethod))
             returnpicMenu(x).Image = bmListItems(x)
         Next
 
@@ -232,7 +232,7 @@ Partial Public Class frmMethodSelectionB
         ' timerKeyheld fires after 1000 ms. If it fires before the button is released, the press
         ' counts as a long press.
         timerKeyheld.Enabled = True
-        drawfilterbutton(index, catagoriescolours(index), 2, filterselected(index))
+        drawfilterbutton(index, catagoriescolours(index), BUTTON_DOWN, filterselected(index))
         returnpicButFilter(index).Image = bmFilter(index)
     End Sub
     Private Sub picButFilterMouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picButFilter1.MouseUp, picButFilter3.MouseUp, _
@@ -250,13 +250,13 @@ Partial Public Class frmMethodSelectionB
             ' The filtered list changes length, so the view goes back to the first item.
             alist.topitem = 0
             availablemethods()
-            drawleftbutton(1)
-            drawrightbutton(1)
+            drawleftbutton(BUTTON_UP)
+            drawrightbutton(BUTTON_UP)
             drawScrollBar()
             drawmethodlist()
         End If
 
-        drawfilterbutton(index, catagoriescolours(index), 1, filterselected(index))
+        drawfilterbutton(index, catagoriescolours(index), BUTTON_UP, filterselected(index))
         returnpicButFilter(index).Image = bmFilter(index)
 
     End Sub
@@ -301,12 +301,12 @@ Partial Public Class frmMethodSelectionB
                 filterselected(index) = True
             End If
             For x = 0 To 3
-                drawfilterbutton(x, catagoriescolours(x), 1, filterselected(x))
+                drawfilterbutton(x, catagoriescolours(x), BUTTON_UP, filterselected(x))
                 returnpicButFilter(x).Image = bmFilter(x)
             Next
             ' The held button is drawn pressed again after the reset loop, because the finger is
             ' still on it.
-            drawfilterbutton(index, catagoriescolours(index), 2, filterselected(index))
+            drawfilterbutton(index, catagoriescolours(index), BUTTON_DOWN, filterselected(index))
             returnpicButFilter(index).Image = bmFilter(index)
             ' Refresh repaints the buttons before the slower list rebuild below.
             For x = 0 To 3
@@ -314,8 +314,8 @@ Partial Public Class frmMethodSelectionB
             Next
             alist.topitem = 0
             availablemethods()
-            drawleftbutton(1)
-            drawrightbutton(1)
+            drawleftbutton(BUTTON_UP)
+            drawrightbutton(BUTTON_UP)
             drawScrollBar()
             drawmethodlist()
         End If
@@ -324,30 +324,30 @@ Partial Public Class frmMethodSelectionB
     End Sub
     Private Sub picButRight_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picButRight.MouseDown
         If picButRight.Tag.ToString <> "disabled" Then
-            drawrightbutton(2)
+            drawrightbutton(BUTTON_DOWN)
             ' One step moves the view by 5 items, a whole column.
             alist.topitem = alist.topitem + 5
-            drawleftbutton(1)
+            drawleftbutton(BUTTON_UP)
             drawScrollBar()
             drawmethodlist()
         End If
     End Sub
     Private Sub picButRight_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picButRight.MouseUp
 
-        drawrightbutton(1)
+        drawrightbutton(BUTTON_UP)
 
     End Sub
     Private Sub picButLeft_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picButLeft.MouseDown
         If picButLeft.Tag.ToString <> "disabled" Then
-            drawleftbutton(2)
+            drawleftbutton(BUTTON_DOWN)
             alist.topitem = alist.topitem - 5
-            drawrightbutton(1)
+            drawrightbutton(BUTTON_UP)
             drawScrollBar()
             drawmethodlist()
         End If
     End Sub
     Private Sub picButLeft_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picButLeft.MouseUp
-        drawleftbutton(1)
+        drawleftbutton(BUTTON_UP)
     End Sub
     Private Sub drawScrollBar()
 
@@ -389,21 +389,21 @@ Partial Public Class frmMethodSelectionB
         alist.topitem = 0
         availablemethods()
         For x As Integer = 0 To 3
-            drawfilterbutton(x, catagoriescolours(x), 1, filterselected(x))
+            drawfilterbutton(x, catagoriescolours(x), BUTTON_UP, filterselected(x))
             returnpicButFilter(x).Image = bmFilter(x)
         Next
         bmscrollbar = New Bitmap(picScrollbar.Width, picScrollbar.Height)
-        drawleftbutton(1)
-        drawrightbutton(1)
+        drawleftbutton(BUTTON_UP)
+        drawrightbutton(BUTTON_UP)
         drawScrollBar()
         drawmethodlist()
-        drawiconbutton(bmquit, 1, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
+        drawiconbutton(bmquit, BUTTON_UP, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bmquit
         timerUpdateHeader.Interval = 1000
         timerUpdateHeader.Enabled = True
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        drawiconbutton(bmquit, 2, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
+        drawiconbutton(bmquit, BUTTON_DOWN, lang.keyrefs(1), MENUICONS_REDQUIT, True, buttoncolouropt)
         picQuit.Image = bmquit
     End Sub
     Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -425,15 +425,15 @@ Partial Public Class frmMethodSelectionB
     ''' Disabled (Tag "disabled") when the view is at the first column or shows the last item.
     ''' </summary>
     Private Sub drawleftbutton(ByVal state As Integer)
-        If alist.topitem <= 0 Then state = 0
-        picButLeft.Tag = If(state = 0, "disabled", "")
+        If alist.topitem <= 0 Then state = BUTTON_DISABLED
+        picButLeft.Tag = If(state = BUTTON_DISABLED, "disabled", "")
         bmleft = New Bitmap(picButLeft.Width, picButLeft.Height)
         drawiconbutton(bmleft, state, "", MENUICONS_LEFT, True, buttoncolouropt)
         picButLeft.Image = bmleft
     End Sub
     Private Sub drawrightbutton(ByVal state As Integer)
-        If alist.topitem + 10 >= countavailablemethods() Then state = 0
-        picButRight.Tag = If(state = 0, "disabled", "")
+        If alist.topitem + 10 >= countavailablemethods() Then state = BUTTON_DISABLED
+        picButRight.Tag = If(state = BUTTON_DISABLED, "disabled", "")
         bmright = New Bitmap(picButRight.Width, picButRight.Height)
         drawiconbutton(bmright, state, "", MENUICONS_RIGHT, True, buttoncolouropt)
         picButRight.Image = bmright

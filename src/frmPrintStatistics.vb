@@ -45,7 +45,7 @@ Public Class frmPrintStatistics
             stamps.Add(New String() {result.average.time, result.average.vdate})
         End If
         For Each p As PictureBox In New PictureBox() {picNext, picFinish, picClear}
-            drawbutton(p, 1)
+            drawbutton(p, BUTTON_UP)
         Next
         drawdata()
     End Sub
@@ -156,11 +156,11 @@ Public Class frmPrintStatistics
     End Sub
 
     Private Sub buttons_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
-        drawbutton(sender, 2)
+        drawbutton(sender, BUTTON_DOWN)
     End Sub
 
     Private Sub buttons_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
-        drawbutton(sender, 1)
+        drawbutton(sender, BUTTON_UP)
         If sender Is picNext Then
             nextresult = True
         ElseIf sender Is picFinish Then
@@ -174,7 +174,7 @@ Public Class frmPrintStatistics
     End Sub
 
     Private Sub frmPrintStatistics_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
-        If e.KeyCode = Keys.Enter Then drawbutton(picNext, 2)
+        If e.KeyCode = Keys.Enter Then drawbutton(picNext, BUTTON_DOWN)
     End Sub
 
     Private Sub frmPrintStatistics_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyUp
