@@ -128,7 +128,7 @@ Public Class frmMenuSetupSystemTime
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim tmpbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim tmpgraphics As Graphics = Graphics.FromImage(tmpbitmap)
-        drawiconbutton(tmpbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(tmpbitmap, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         tmpgraphics.Dispose()
         replaceimage(picQuit, tmpbitmap)
     End Sub
@@ -136,7 +136,7 @@ Public Class frmMenuSetupSystemTime
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim tmpbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim tmpgraphics As Graphics = Graphics.FromImage(tmpbitmap)
-        drawiconbutton(tmpbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(tmpbitmap, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         tmpgraphics.Dispose()
         replaceimage(picHome, tmpbitmap)
     End Sub

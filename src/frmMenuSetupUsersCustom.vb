@@ -472,7 +472,7 @@ Public Class frmMenuSetupUsersCustom
         Dim bmquit As New Bitmap(picQuit.Width, picQuit.Height)
         Dim gquit As Graphics = Graphics.FromImage(bmquit)
 
-        Call drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        Call drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         gquit.Dispose()
         replaceimage(picQuit, bmquit)
     End Sub
@@ -481,7 +481,7 @@ Public Class frmMenuSetupUsersCustom
         Dim bmHome As New Bitmap(picHome.Width, picHome.Height)
         Dim gHome As Graphics = Graphics.FromImage(bmHome)
 
-        drawiconbutton(bmHome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmHome, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         gHome.Dispose()
         replaceimage(picHome, bmHome)
     End Sub

@@ -332,7 +332,7 @@ Public Class frmMenuSetupUsersUser
         Dim bitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim graphic As Graphics = Graphics.FromImage(bitmap)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
 
         graphic.Dispose()
         replaceimage(picQuit, bitmap)
@@ -342,7 +342,7 @@ Public Class frmMenuSetupUsersUser
         Dim bitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim graphic As Graphics = Graphics.FromImage(bitmap)
 
-        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmap, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
 
         graphic.Dispose()
         replaceimage(picHome, bitmap)
