@@ -188,12 +188,12 @@ Public Class frmMenuSetupUsersCustom
                 ' own popup. Either one drops the mode back to userpin and clears the quit, so the
                 ' form stays open.
                 If (errstate And &H1) Then
-                    msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(187, 3), "", 9, False, False, False)
+                    msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(187, 3), "", globalicons.stop, False, False, False)
                     users.selectiontype = classusers.selectiontypes.userpin
                     menus.action = classmenu.menuaction.none
                 End If
                 If (errstate And &H2) Then
-                    msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(191, 2), "", 9, False, False, False)
+                    msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(191, 2), "", globalicons.stop, False, False, False)
                     users.selectiontype = classusers.selectiontypes.userpin
                     menus.action = classmenu.menuaction.none
                 End If

@@ -92,7 +92,7 @@ Public Class frmMenuSetupUsersUser
                         msgpopup.showdialog(lang.names(168), lang.dialogs(164), "", 2, False, False, False)
 
                     ElseIf frmMenuSetupUsersUserPairRFID.result = frmMenuSetupUsersUserPairRFID.results.notunique Then
-                        msgpopup.showdialog(lang.names(168), lang.dialogs(165), "", 3, False, False, False)
+                        msgpopup.showdialog(lang.names(168), lang.dialogs(165), "", globalicons.info, False, False, False)
                     End If
                 Case lang.names(59)
                     users.changepin(userindex)
@@ -126,7 +126,7 @@ Public Class frmMenuSetupUsersUser
                 Case lang.names(61)
                     ' Under high_cfr protection a user cannot be deleted from here.
                     If users.protectionlevel = classusers.protectionlevels.high_cfr Then
-                        msgpopup.showdialog(lang.names(61), lang.dialogs(194), lang.keyrefs(16), 3, False, False, False)
+                        msgpopup.showdialog(lang.names(61), lang.dialogs(194), lang.keyrefs(16), globalicons.info, False, False, False)
                     Else
                         If msgpopup.showdialog(lang.names(61), lang.dialogs(2) & lang.dialogs(3), lang.keyrefs(18) & "," & lang.keyrefs(19), 6, False, False, False) = 1 Then
                             ' The record is not removed here. It is only flagged through

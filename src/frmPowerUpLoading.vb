@@ -321,12 +321,12 @@ Public Class frmPowerUpLoading
                     syslog.add(classsyslog.types.config, "Memory restored from backup. (" & bckfolder(mostrecentchoice) & ")")
                 ElseIf notcompatiblefolder Then
                     ' A return value of 1 means yes (retry), and 4 means no.
-                    If msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(524, 1), lang.keyrefs(24), 7, False, False, False) = 1 Then 'NO=4 YES=1 'yes 
+                    If msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(524, 1), lang.keyrefs(24), globalicons.warning, False, False, False) = 1 Then 'NO=4 YES=1 'yes 
                         syslog.add(classsyslog.types.config, "Memory restored failed. (not compatible, " & bckfolder(mostrecentchoice) & ")")
                         retry = True
                     End If
                 Else
-                    If msgpopup.showdialog(lang.dialogs(9), lang.dialogs(526), lang.keyrefs(24), 7, False, False, False) = 1 Then 'NO=4 YES=1 'yes 
+                    If msgpopup.showdialog(lang.dialogs(9), lang.dialogs(526), lang.keyrefs(24), globalicons.warning, False, False, False) = 1 Then 'NO=4 YES=1 'yes 
                         syslog.add(classsyslog.types.config, "Memory restored failed. (" & bckfolder(mostrecentchoice) & ")")
                         retry = True
                     End If
@@ -341,12 +341,12 @@ Public Class frmPowerUpLoading
         drawHeaderTime(headerinfographic, COLOUR_HEADER_SUCCESS, True)
 
         ' A choice of 1 starts the USB restore, and 2 opens the service tools.
-        Dim choice As Integer = msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(481, 5), lang.keyrefsmuli(New Integer() {42, 43}), 9, True, False, False)
+        Dim choice As Integer = msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(481, 5), lang.keyrefsmuli(New Integer() {42, 43}), globalicons.stop, True, False, False)
         If choice = 1 Then
             Dim cancelled As Boolean
             cancelled = False
             Do
-                If msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(487, 3), lang.keyrefs(16), 9, True, False, False) <> 1 Then 'other dialog
+                If msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(487, 3), lang.keyrefs(16), globalicons.stop, True, False, False) <> 1 Then 'other dialog
                     cancelled = True
                 End If
             Loop Until usbdisk.noofusbdisks(True) = 1 Or cancelled

@@ -167,7 +167,7 @@ Public Class frmPrintStatistics
             If optics.statresults.count > 0 Then outputrun()
             endrun()
         ElseIf sender Is picClear Then
-            If msgpopup.showdialog(lang.titles(67), lang.dialogs(688), lang.keyrefsmuli(18, 19), 7, False, False, False) <> 1 Then Exit Sub
+            If msgpopup.showdialog(lang.titles(67), lang.dialogs(688), lang.keyrefsmuli(18, 19), globalicons.warning, False, False, False) <> 1 Then Exit Sub
             endrun()
         End If
         DialogResult = Windows.Forms.DialogResult.OK
