@@ -34,47 +34,47 @@ Public Class frmMenuSetupMethodItem
         Select Case page
             Case 0
                 menus.title = If(titletype = 0, lang.dialogs(156), lang.names(138) & " " & m.name)
-                If titletype = 1 And allowdelete Then addrow(lang.names(741), 1, m.name)
-                addrow(lang.names(29), 1, m.scale)
-                addrow(lang.names(51), 1, m.tc)
-                addrow(lang.names(52), 1, m.settemp.ToString(m.resoltempstring) & " °C")
-                addrow(lang.names(234), 1, m.wavelength.ToString & " nm")
+                If titletype = 1 And allowdelete Then addrow(lang.names(741), classmenu.menuflags.value, m.name)
+                addrow(lang.names(29), classmenu.menuflags.value, m.scale)
+                addrow(lang.names(51), classmenu.menuflags.value, m.tc)
+                addrow(lang.names(52), classmenu.menuflags.value, m.settemp.ToString(m.resoltempstring) & " °C")
+                addrow(lang.names(234), classmenu.menuflags.value, m.wavelength.ToString & " nm")
                 If allowadvanced Then addrow(lang.names(742), 0, "")
                 If allowdelete Then addrow(lang.names(743), 0, "")
             Case 1
                 menus.title = lang.names(742)
-                addrow(lang.names(235), 3, m.scans.ToString)
-                addrow(lang.names(744), 3, m.resol.ToString)
-                addrow(lang.names(745), 3, If(m.resoltemp = 0, "0.1", "0.01") & " °C")
-                addrow(lang.names(746), 1, lang.values(222 + m.stability.mode))
-                addrow(lang.names(747), 1, If(m.limits.items.Count = 0, lang.values(2), m.limits.items.Count.ToString))
-                addrow(lang.names(748), If(constants().Length = 0, 4, 0), "")
+                addrow(lang.names(235), classmenu.menuflags.value Or classmenu.menuflags.showoptions, m.scans.ToString)
+                addrow(lang.names(744), classmenu.menuflags.value Or classmenu.menuflags.showoptions, m.resol.ToString)
+                addrow(lang.names(745), classmenu.menuflags.value Or classmenu.menuflags.showoptions, If(m.resoltemp = 0, "0.1", "0.01") & " °C")
+                addrow(lang.names(746), classmenu.menuflags.value, lang.values(222 + m.stability.mode))
+                addrow(lang.names(747), classmenu.menuflags.value, If(m.limits.items.Count = 0, lang.values(2), m.limits.items.Count.ToString))
+                addrow(lang.names(748), If(constants().Length = 0, classmenu.menuflags.disabled, 0), "")
                 addrow(lang.names(760), 0, "")
             Case 2
                 menus.title = lang.names(746)
-                addrow(lang.names(749), 3, lang.values(222 + m.stability.mode))
-                If m.stability.mode = classmethods.classmethod.classstability.STABDELAY Then addrow(lang.names(750), 1, m.stability.value.ToString & " s")
+                addrow(lang.names(749), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(222 + m.stability.mode))
+                If m.stability.mode = classmethods.classmethod.classstability.STABDELAY Then addrow(lang.names(750), classmenu.menuflags.value, m.stability.value.ToString & " s")
                 If m.stability.mode = classmethods.classmethod.classstability.STABTEMP Then
-                    addrow(lang.names(751), 1, m.stability.value.ToString("0.00") & " °C")
-                    addrow(lang.names(752), 3, m.stability.noof.ToString & " s")
+                    addrow(lang.names(751), classmenu.menuflags.value, m.stability.value.ToString("0.00") & " °C")
+                    addrow(lang.names(752), classmenu.menuflags.value Or classmenu.menuflags.showoptions, m.stability.noof.ToString & " s")
                 End If
             Case 3
                 menus.title = lang.names(747)
                 For p As Integer = 0 To 2
                     Dim l As classmethods.classmethod.classlimits.classlimititem = findlimit(p)
-                    addrow(lang.names(753 + p), 3, If(l Is Nothing, lang.values(2), l.lower.ToString & " - " & l.upper.ToString))
+                    addrow(lang.names(753 + p), classmenu.menuflags.value Or classmenu.menuflags.showoptions, If(l Is Nothing, lang.values(2), l.lower.ToString & " - " & l.upper.ToString))
                 Next
             Case 4
                 menus.title = lang.names(748)
                 For Each c As Double() In constants()
-                    addrow(lang.names(CInt(c(1))).TrimEnd(":"c), 1, m.eqconsts(CInt(c(0))).ToString("0.0000"))
+                    addrow(lang.names(CInt(c(1))).TrimEnd(":"c), classmenu.menuflags.value, m.eqconsts(CInt(c(0))).ToString("0.0000"))
                 Next
             Case 5
                 menus.title = lang.names(760)
-                addrow(lang.names(756), 1, m.tubelength.ToString("0.000") & " dm")
-                addrow(lang.names(757), 1, m.multi.ToString("0.000"))
-                addrow(lang.names(758), 3, If(m.range = 3, lang.values(225), lang.values(90 + m.range)))
-                addrow(lang.names(759), 1, m.comment)
+                addrow(lang.names(756), classmenu.menuflags.value, m.tubelength.ToString("0.000") & " dm")
+                addrow(lang.names(757), classmenu.menuflags.value, m.multi.ToString("0.000"))
+                addrow(lang.names(758), classmenu.menuflags.value Or classmenu.menuflags.showoptions, If(m.range = 3, lang.values(225), lang.values(90 + m.range)))
+                addrow(lang.names(759), classmenu.menuflags.value, m.comment)
         End Select
         globalheadericon = globalicons.settings
     End Sub

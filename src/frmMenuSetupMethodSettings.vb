@@ -8,12 +8,12 @@ Public Class frmMenuSetupMethodSettings
 
     Protected Overrides Sub SetupMenuItems(ByVal init As Boolean)
         ' The other rows only matter while methods are in use.
-        Dim f As Integer = If(methods.usemethods <> 0, 3, 7)
+        Dim f As Integer = If(methods.usemethods <> 0, classmenu.menuflags.value Or classmenu.menuflags.showoptions, classmenu.menuflags.value Or classmenu.menuflags.showoptions Or classmenu.menuflags.disabled)
         menus.title = lang.titles(75)
-        menus.item(0).setup(lang.names(737), 3, lang.values(If(methods.usemethods <> 0, 3, 2)), 0)
+        menus.item(0).setup(lang.names(737), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(If(methods.usemethods <> 0, 3, 2)), 0)
         menus.item(1).setup(lang.names(738), f, lang.values(If(methods.hidenom <> 0, 3, 2)), 0)
         menus.item(2).setup(lang.names(739), f, lang.values(220 + Math.Min(CInt(methods.selectmeth), 1)), 0)
-        menus.item(3).setup(lang.names(740), f And 4, "", 0)
+        menus.item(3).setup(lang.names(740), f And classmenu.menuflags.disabled, "", 0)
         menus.count = 4
         globalheadericon = globalicons.settings
     End Sub

@@ -11,10 +11,10 @@ Public Class frmMenuSetupReading
     Protected Overrides Sub SetupMenuItems(ByVal init As Boolean)
         If init Then readchanged = False : tempchanged = False
         menus.title = lang.names(17)
-        menus.item(0).setup(lang.names(731), 3, lang.values(2 + config.read.recurrence), 0)
+        menus.item(0).setup(lang.names(731), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(2 + config.read.recurrence), 0)
         ' Port 0 means no refractometer is linked, and purity constants are typed in.
-        menus.item(1).setup(lang.names(732), 1, If(config.read.rfmport > 0, config.read.rfmport.ToString, lang.values(2)), 0)
-        menus.item(2).setup(lang.names(733), 3, lang.values(If(config.temp.mode <> 0, 3, 2)), 0)
+        menus.item(1).setup(lang.names(732), classmenu.menuflags.value, If(config.read.rfmport > 0, config.read.rfmport.ToString, lang.values(2)), 0)
+        menus.item(2).setup(lang.names(733), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(If(config.temp.mode <> 0, 3, 2)), 0)
         menus.count = 3
         globalheadericon = globalicons.settings
     End Sub

@@ -14,21 +14,21 @@ Public Class frmMenuSetupRecording
         If init Then changed = False
         If page = 0 Then
             menus.title = lang.names(301)
-            menus.item(0).setup(lang.names(722), 3, lang.values(198 + config.record.mode), 0)
+            menus.item(0).setup(lang.names(722), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(198 + config.record.mode), 0)
             Dim p As String = lang.values(115 + config.record.printer)
             If config.record.printer = 4 Then p = config.record.printeripaddress.ToString
-            menus.item(1).setup(lang.names(723), 1, p, 0)
-            menus.item(2).setup(lang.names(724), 3, lang.values(204 + config.record.csv), 0)
-            menus.item(3).setup(lang.names(725), 3, lang.values(If(config.record.recordafterread <> 0, 3, 2)), 0)
+            menus.item(1).setup(lang.names(723), classmenu.menuflags.value, p, 0)
+            menus.item(2).setup(lang.names(724), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(204 + config.record.csv), 0)
+            menus.item(3).setup(lang.names(725), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(If(config.record.recordafterread <> 0, 3, 2)), 0)
             menus.item(4).setup(lang.names(730), 0, "", 0)
             menus.count = 5
         Else
             menus.title = lang.names(730)
-            menus.item(0).setup(lang.names(726), 3, lang.values(208 + config.glp.loguser), 0)
-            menus.item(1).setup(lang.names(727), 3, lang.values(212 + config.glp.batch), 0)
+            menus.item(0).setup(lang.names(726), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(208 + config.glp.loguser), 0)
+            menus.item(1).setup(lang.names(727), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(212 + config.glp.batch), 0)
             ' Auto-increment only acts on numbered batches.
-            menus.item(2).setup(lang.names(728), If(config.glp.batch = 1, 3, 7), lang.values(If(config.glp.autoincr <> 0, 3, 2)), 0)
-            menus.item(3).setup(lang.names(729), 3, lang.values(216 + config.glp.rememberlast), 0)
+            menus.item(2).setup(lang.names(728), If(config.glp.batch = 1, classmenu.menuflags.value Or classmenu.menuflags.showoptions, classmenu.menuflags.value Or classmenu.menuflags.showoptions Or classmenu.menuflags.disabled), lang.values(If(config.glp.autoincr <> 0, 3, 2)), 0)
+            menus.item(3).setup(lang.names(729), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(216 + config.glp.rememberlast), 0)
             menus.count = 4
         End If
         globalheadericon = globalicons.settings

@@ -8,8 +8,8 @@ Public Class frmMenuSetupSystem
     Protected Overrides Sub SetupMenuItems(ByVal init As Boolean)
         menus.title = lang.names(18)
         menus.item(0).setup(lang.names(734), 0, "", 0)
-        menus.item(1).setup(lang.names(735), 3, lang.values(If(config.service.networkcomms <> 0, 3, 2)), 0)
-        menus.item(2).setup(lang.names(736), 3, lang.values(If(config.service.activesyncenabled <> 0, 3, 2)), 0)
+        menus.item(1).setup(lang.names(735), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(If(config.service.networkcomms <> 0, 3, 2)), 0)
+        menus.item(2).setup(lang.names(736), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(If(config.service.activesyncenabled <> 0, 3, 2)), 0)
         menus.count = 3
         globalheadericon = globalicons.settings
     End Sub

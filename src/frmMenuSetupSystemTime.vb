@@ -312,7 +312,7 @@ Public Class frmMenuSetupSystemTime
             Case Keys.Enter
 
                 ' Items with flag bit 4 set do not react to Enter or digit keys.
-                If (menus.item(menus.curpos).flags And 4) = 0 Then
+                If (menus.item(menus.curpos).flags And classmenu.menuflags.disabled) = 0 Then
 
                     menus.action = classmenu.menuaction.selected
                     MenuActions()
@@ -322,8 +322,8 @@ Public Class frmMenuSetupSystemTime
             Case Keys.Left
 
                 ' Left and Right act only on items with bit 2 set and bit 4 clear.
-                If (menus.item(menus.curpos).flags And 2) <> 0 And _
-                   Not ((menus.item(menus.curpos).flags And 4) <> 0) Then
+                If (menus.item(menus.curpos).flags And classmenu.menuflags.showoptions) <> 0 And _
+                   Not ((menus.item(menus.curpos).flags And classmenu.menuflags.disabled) <> 0) Then
                     menus.action = classmenu.menuaction.left
                     MenuActions()
 
@@ -333,8 +333,8 @@ Public Class frmMenuSetupSystemTime
 
             Case Keys.Right
 
-                If (menus.item(menus.curpos).flags And 2) <> 0 And _
-                   Not ((menus.item(menus.curpos).flags And 4) <> 0) Then
+                If (menus.item(menus.curpos).flags And classmenu.menuflags.showoptions) <> 0 And _
+                   Not ((menus.item(menus.curpos).flags And classmenu.menuflags.disabled) <> 0) Then
                     menus.action = classmenu.menuaction.right
                     MenuActions()
 
@@ -356,7 +356,7 @@ Public Class frmMenuSetupSystemTime
 
                 ' Key 0 also passes this check and acts on the current item.
                 If ((e.KeyCode - Keys.D0) <= menus.count) And _
-                   ((menus.item(menus.curpos).flags And 4) = 0) Then
+                   ((menus.item(menus.curpos).flags And classmenu.menuflags.disabled) = 0) Then
                     Call MenuActions()
                 End If
 
@@ -512,7 +512,7 @@ Public Class frmMenuSetupSystemTime
 
         menus.presetmenu(presetmenuindex, init)
         ' Set after presetmenu, since presetmenu runs first and the flag must end up as 1.
-        menus.item(1).flags = 1
+        menus.item(1).flags = classmenu.menuflags.value
 
         Call UpdateMenuValues()
 

@@ -11,12 +11,12 @@ Public Class frmMenuSetupSystemTimeSet
     Protected Overrides Sub SetupMenuItems(ByVal init As Boolean)
         If init Then newtime = Now.AddSeconds(-Now.Second)
         menus.title = lang.names(38)
-        menus.item(0).setup(lang.names(762), 3, newtime.Day.ToString, 0)
-        menus.item(1).setup(lang.names(763), 3, newtime.Month.ToString, 0)
-        menus.item(2).setup(lang.names(764), 3, newtime.Year.ToString, 0)
-        menus.item(3).setup(lang.names(765), 3, newtime.Hour.ToString("00"), 0)
-        menus.item(4).setup(lang.names(766), 3, newtime.Minute.ToString("00"), 0)
-        menus.item(5).setup(lang.names(767), 1, newtime.ToString(config.datetime.currentdateformat & " HH:mm"), 0)
+        menus.item(0).setup(lang.names(762), classmenu.menuflags.value Or classmenu.menuflags.showoptions, newtime.Day.ToString, 0)
+        menus.item(1).setup(lang.names(763), classmenu.menuflags.value Or classmenu.menuflags.showoptions, newtime.Month.ToString, 0)
+        menus.item(2).setup(lang.names(764), classmenu.menuflags.value Or classmenu.menuflags.showoptions, newtime.Year.ToString, 0)
+        menus.item(3).setup(lang.names(765), classmenu.menuflags.value Or classmenu.menuflags.showoptions, newtime.Hour.ToString("00"), 0)
+        menus.item(4).setup(lang.names(766), classmenu.menuflags.value Or classmenu.menuflags.showoptions, newtime.Minute.ToString("00"), 0)
+        menus.item(5).setup(lang.names(767), classmenu.menuflags.value, newtime.ToString(config.datetime.currentdateformat & " HH:mm"), 0)
         menus.count = 6
         globalheadericon = globalicons.settings
     End Sub

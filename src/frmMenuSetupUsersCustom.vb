@@ -236,13 +236,13 @@ Public Class frmMenuSetupUsersCustom
         ' Flags are rebuilt from 1 on each call. When keeploggedin is 0 and member 2 holds
         ' disablingpin, the row shows a fixed 30 and gets bit 4, which blocks editing. member(2)
         ' must exist for this test.
-        menus.item(2).flags = 1
+        menus.item(2).flags = classmenu.menuflags.value
         If users.keeploggedin <> 0 Then
             menus.item(2).value = users.keeploggedin.ToString & lang.names(205)
         Else
             If users.member(2).pin = users.disablingpin Then
                 menus.item(2).value = "30" & lang.names(205)
-                menus.item(2).flags = menus.item(2).flags Or 4
+                menus.item(2).flags = menus.item(2).flags Or classmenu.menuflags.disabled
             Else
                 'Indefinitely
                 menus.item(2).value = lang.values(0)
@@ -278,9 +278,9 @@ Public Class frmMenuSetupUsersCustom
         ' Bit 4 is what the key handlers test to refuse Enter, Left/Right and digit edits. These
         ' rows are forced to 0 in PIN-only mode.
         If users.selectiontype = classusers.selectiontypes.pinonly Then
-            menus.item(4).flags = menus.item(4).flags Or 4
-            menus.item(5).flags = menus.item(5).flags Or 4
-            menus.item(7).flags = menus.item(7).flags Or 4
+            menus.item(4).flags = menus.item(4).flags Or classmenu.menuflags.disabled
+            menus.item(5).flags = menus.item(5).flags Or classmenu.menuflags.disabled
+            menus.item(7).flags = menus.item(7).flags Or classmenu.menuflags.disabled
         End If
 
 
@@ -618,13 +618,13 @@ Public Class frmMenuSetupUsersCustom
                     picMenuItems_Click(picQuit, Nothing)
                 End If
             Case Keys.Enter
-                If (menus.item(menus.curpos).flags And 4) = 0 Then
+                If (menus.item(menus.curpos).flags And classmenu.menuflags.disabled) = 0 Then
                     menus.action = classmenu.menuaction.selected
                     MenuActions()
                 End If
             Case Keys.Left
                 ' Bit 2 marks rows that can be stepped with Left/Right.
-                If ((menus.item(menus.curpos).flags And 2)) <> 0 And (menus.item(menus.curpos).flags And 4) = 0 Then
+                If ((menus.item(menus.curpos).flags And classmenu.menuflags.showoptions)) <> 0 And (menus.item(menus.curpos).flags And classmenu.menuflags.disabled) = 0 Then
                     'decrement setting
                     menus.action = classmenu.menuaction.left
                     MenuActions()
@@ -632,7 +632,7 @@ Public Class frmMenuSetupUsersCustom
                 End If
 
             Case Keys.Right
-                If ((menus.item(menus.curpos).flags And 2)) <> 0 And (menus.item(menus.curpos).flags And 4) = 0 Then
+                If ((menus.item(menus.curpos).flags And classmenu.menuflags.showoptions)) <> 0 And (menus.item(menus.curpos).flags And classmenu.menuflags.disabled) = 0 Then
                     'increment setting
                     menus.action = classmenu.menuaction.right
                     MenuActions()
@@ -650,7 +650,7 @@ Public Class frmMenuSetupUsersCustom
                 updateScrollbar(BUTTON_UP)
 
             Case Keys.D0 To Keys.D9
-                If e.KeyCode - Keys.D0 <= menus.count And (menus.item(menus.curpos).flags And 4) = 0 Then
+                If e.KeyCode - Keys.D0 <= menus.count And (menus.item(menus.curpos).flags And classmenu.menuflags.disabled) = 0 Then
                     MenuActions()
                 End If
         End Select

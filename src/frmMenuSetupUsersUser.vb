@@ -195,15 +195,15 @@ Public Class frmMenuSetupUsersUser
         ' For users 0 to 4 these items get flag 4, which the key handlers check to refuse Enter,
         ' Left, Right and number activation.
         If userindex <= 4 Then
-            menus.item(0).flags = menus.item(0).flags Or 4
-            menus.item(1).flags = menus.item(1).flags Or 4
-            menus.item(3 + valueoffset).flags = menus.item(3 + valueoffset).flags Or 4
-            menus.item(4 + valueoffset).flags = menus.item(4 + valueoffset).flags Or 4
+            menus.item(0).flags = menus.item(0).flags Or classmenu.menuflags.disabled
+            menus.item(1).flags = menus.item(1).flags Or classmenu.menuflags.disabled
+            menus.item(3 + valueoffset).flags = menus.item(3 + valueoffset).flags Or classmenu.menuflags.disabled
+            menus.item(4 + valueoffset).flags = menus.item(4 + valueoffset).flags Or classmenu.menuflags.disabled
         End If
 
         ' The PIN row carries flag 1 and shows the PIN value only when protection is not high_cfr.
         If users.protectionlevel <> classusers.protectionlevels.high_cfr Then
-            menus.item(3).flags = menus.item(3).flags Or 1
+            menus.item(3).flags = menus.item(3).flags Or classmenu.menuflags.value
             menus.item(3).value = users.member(userindex).pin
         End If
 
@@ -457,19 +457,19 @@ Public Class frmMenuSetupUsersUser
                 End If
             Case Windows.Forms.Keys.Enter
                 ' Flag 4 items cannot be activated from the keyboard.
-                If (menus.item(menus.curpos).flags And 4) = 0 Then
+                If (menus.item(menus.curpos).flags And classmenu.menuflags.disabled) = 0 Then
                     menus.action = classmenu.menuaction.selected
                     MenuActions()
                 End If
             Case Windows.Forms.Keys.Left
                 ' Left and Right act only on items with flag 2 that are not blocked by flag 4.
-                If ((menus.item(menus.curpos).flags And 2) <> 0) And ((menus.item(menus.curpos).flags And 4) = 0) Then
+                If ((menus.item(menus.curpos).flags And classmenu.menuflags.showoptions) <> 0) And ((menus.item(menus.curpos).flags And classmenu.menuflags.disabled) = 0) Then
                     menus.action = classmenu.menuaction.left
                     MenuActions()
                     menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
                 End If
             Case Windows.Forms.Keys.Right
-                If ((menus.item(menus.curpos).flags And 2) <> 0) And ((menus.item(menus.curpos).flags And 4) = 0) Then
+                If ((menus.item(menus.curpos).flags And classmenu.menuflags.showoptions) <> 0) And ((menus.item(menus.curpos).flags And classmenu.menuflags.disabled) = 0) Then
                     menus.action = classmenu.menuaction.right
                     MenuActions()
                     menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
@@ -481,7 +481,7 @@ Public Class frmMenuSetupUsersUser
                 menus.Menu_Up()
                 menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
             Case Windows.Forms.Keys.D0 To Windows.Forms.Keys.D9
-                If (e.KeyCode - 48) <= menus.count And Not ((menus.item(menus.curpos).flags And 4) <> 0) Then
+                If (e.KeyCode - 48) <= menus.count And Not ((menus.item(menus.curpos).flags And classmenu.menuflags.disabled) <> 0) Then
                     MenuActions()
                 End If
         End Select

@@ -7,8 +7,8 @@ Public Class frmMenuSetupWizard
 
     Protected Overrides Sub SetupMenuItems(ByVal init As Boolean)
         menus.title = lang.names(12)
-        menus.item(0).setup(lang.names(720), 1, lang.loaded.ToUpper, 0)
-        menus.item(1).setup(lang.names(721), 3, lang.values(190 + buttoncolouropt), 0)
+        menus.item(0).setup(lang.names(720), classmenu.menuflags.value, lang.loaded.ToUpper, 0)
+        menus.item(1).setup(lang.names(721), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(190 + buttoncolouropt), 0)
         menus.count = 2
         globalheadericon = globalicons.settings
     End Sub
