@@ -431,12 +431,12 @@ Public Class frmMenuSetupUsersUser
                 Else
                     picMenuItems_MouseDown(picQuit, New MouseEventArgs(Windows.Forms.MouseButtons.Left, 0, 0, 0, 0))
                 End If
-            ' KeyCode - 48 gives the digit. For example, D3 (51) gives 3, which selects curpos 2
-            ' if at least 3 items exist. Only the selection and highlight happen here; the action
-            ' runs on KeyUp.
+            ' KeyCode - Keys.D0 gives the digit. For example, D3 (51) gives 3, which selects
+            ' curpos 2 if at least 3 items exist. Only the selection and highlight happen here; the
+            ' action runs on KeyUp.
             Case Windows.Forms.Keys.D1 To Windows.Forms.Keys.D9
-                If (e.KeyCode - 48) <= menus.count Then
-                    menus.curpos = e.KeyCode - 49
+                If (e.KeyCode - Keys.D0) <= menus.count Then
+                    menus.curpos = e.KeyCode - Keys.D1
                     menus.action = classmenu.menuaction.selected
                     menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
                 End If
@@ -481,7 +481,7 @@ Public Class frmMenuSetupUsersUser
                 menus.Menu_Up()
                 menus.drawbuttons(picQuit, picHome, picMenuItems, 0)
             Case Windows.Forms.Keys.D0 To Windows.Forms.Keys.D9
-                If (e.KeyCode - 48) <= menus.count And Not ((menus.item(menus.curpos).flags And classmenu.menuflags.disabled) <> 0) Then
+                If (e.KeyCode - Keys.D0) <= menus.count And Not ((menus.item(menus.curpos).flags And classmenu.menuflags.disabled) <> 0) Then
                     MenuActions()
                 End If
         End Select
