@@ -16,7 +16,7 @@ Public Class frmMenuSetupRecording
             menus.title = lang.names(301)
             menus.item(0).setup(lang.names(722), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(198 + config.record.mode), 0)
             Dim p As String = lang.values(115 + config.record.printer)
-            If config.record.printer = 4 Then p = config.record.printeripaddress.ToString
+            If config.record.printer = classrecord.printertype.network Then p = config.record.printeripaddress.ToString
             menus.item(1).setup(lang.names(723), classmenu.menuflags.value, p, 0)
             menus.item(2).setup(lang.names(724), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(204 + config.record.csv), 0)
             menus.item(3).setup(lang.names(725), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(If(config.record.recordafterread <> 0, 3, 2)), 0)

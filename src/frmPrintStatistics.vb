@@ -136,7 +136,7 @@ Public Class frmPrintStatistics
                 pdfoutput.outputfooter()
                 pdfoutput.outputfinished()
             End If
-        ElseIf printer <> 0 Then
+        ElseIf printer <> classrecord.printertype.none Then
             Dim sb As New StringBuilder
             If printer = classconfig.classrecord.printertype.network Then opennetworkprinterconnection(config.record.printeripaddress)
             print24columnheader(True, result, printer)
