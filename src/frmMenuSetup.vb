@@ -360,7 +360,7 @@ Public Class frmMenuSetup
             alist.items.Clear()
             alist.optAtext = lang.values(35) '"New"
             alist.optAicon = globalicons.tick
-            alist.optAenabled = (methods.items.Count < 200)
+            alist.optAenabled = (methods.items.Count < classmethods.MAXMETHODS)
             alist.optAkey = "N"
             alist.optBtext = lang.names(135) '"Settings"
             alist.optBicon = globalicons.settings
@@ -558,7 +558,7 @@ Public Class frmMenuSetup
             alist.optAkey = "N"
             alist.optAicon = globalicons.tick
             ' At most 50 listed users, which counts members from index 2 on.
-            alist.optAenabled = (users.member.Count - 2) < 50
+            alist.optAenabled = (users.member.Count - 2) < MAXUSERS
             alist.optBenabled = True
             alist.optBtext = lang.names(150) ' "Preferences"
             alist.optBicon = globalicons.settings
