@@ -439,7 +439,7 @@ Public Class frmMenuSetupUsersCustom
         Dim activemenuitems As Integer
 
         'CONTROL VISIBILITY
-        If (menus.count > 7) Then
+        If (menus.count > classmenu.VISIBLEROWS) Then
             scrollbarnecessary = True
         End If
 
@@ -667,7 +667,7 @@ Public Class frmMenuSetupUsersCustom
         ' = 205 pixels. At toppos 7 it starts at 7/14 × 410 = 205. The "/" here divides as
         ' floating point, and the result rounds when stored into an Integer. These four functions
         ' must keep the same formula.
-        handleratio = 7 / (menus.count)
+        handleratio = classmenu.VISIBLEROWS / (menus.count)
         tpos = (menus.toppos / menus.count) * (bmscrollbar.Height - 4)
         Dim height As Integer = tpos + 2
         theight = (handleratio * (bmscrollbar.Height - 4))
@@ -683,7 +683,7 @@ Public Class frmMenuSetupUsersCustom
     Private Function touchedScrollHoldPos(e As MouseEventArgs) As Integer
         Dim tpos, theight As Integer
         Dim handleratio As Single
-        handleratio = 7 / (menus.count)
+        handleratio = classmenu.VISIBLEROWS / (menus.count)
         tpos = (menus.toppos / menus.count) * (bmscrollbar.Height - 4)
         Dim height As Integer = tpos + 2
         theight = (handleratio * (bmscrollbar.Height - 4))
@@ -700,7 +700,7 @@ Public Class frmMenuSetupUsersCustom
     Private Function touchedScrollHanderAbove(e As MouseEventArgs) As Integer
         Dim tpos, theight As Integer
         Dim handleratio As Single
-        handleratio = 7 / (menus.count)
+        handleratio = classmenu.VISIBLEROWS / (menus.count)
         tpos = (menus.toppos / menus.count) * (bmscrollbar.Height - 4)
         Dim height As Integer = tpos + 2
         theight = (handleratio * (bmscrollbar.Height - 4))
@@ -717,7 +717,7 @@ Public Class frmMenuSetupUsersCustom
     Private Function touchedScrollHanderBelow(e As MouseEventArgs) As Integer
         Dim tpos, theight As Integer
         Dim handleratio As Single
-        handleratio = 7 / (menus.count)
+        handleratio = classmenu.VISIBLEROWS / (menus.count)
         tpos = (menus.toppos / menus.count) * (bmscrollbar.Height - 4)
         Dim height As Integer = tpos + 2
         theight = (handleratio * (bmscrollbar.Height - 4))
@@ -738,14 +738,14 @@ Public Class frmMenuSetupUsersCustom
             scrolldragholdpos = touchedScrollHoldPos(e)
         ElseIf touchedScrollHanderAbove(e) Then
             ' A touch above or below the handle pages by 7 rows, clamped to the list.
-            menus.toppos -= 7
+            menus.toppos -= classmenu.VISIBLEROWS
             If menus.toppos < 0 Then menus.toppos = 0
             updateScrollbar(BUTTON_UP)
             menus.drawbuttons(picQuit, picHome, picMenuItems, menus.toppos)
         ElseIf touchedScrollHanderBelow(e) Then
-            menus.toppos += 7
+            menus.toppos += classmenu.VISIBLEROWS
             ' This clamp keeps the last page full: with 12 items, toppos 14 becomes 5.
-            If menus.toppos + 7 > menus.count Then menus.toppos = menus.count - 7
+            If menus.toppos + classmenu.VISIBLEROWS > menus.count Then menus.toppos = menus.count - classmenu.VISIBLEROWS
             updateScrollbar(BUTTON_UP)
             menus.drawbuttons(picQuit, picHome, picMenuItems, menus.toppos)
         End If
@@ -762,7 +762,7 @@ Public Class frmMenuSetupUsersCustom
             handletop = e.Y - scrolldragholdpos
             If handletop < 2 Then handletop = 2
 
-            handleratio = 7 / (menus.count)
+            handleratio = classmenu.VISIBLEROWS / (menus.count)
 
             theight = (handleratio * (bmscrollbar.Height - 4))
             If handletop + theight > picScrollbar.Height - 4 Then handletop = picScrollbar.Height - theight - 2
@@ -789,10 +789,10 @@ Public Class frmMenuSetupUsersCustom
 
     Private Sub picButDown_MouseDown(sender As Object, e As MouseEventArgs) Handles picButDown.MouseDown
         updateDown(BUTTON_DOWN)
-        If menus.count <= 7 Then Exit Sub
+        If menus.count <= classmenu.VISIBLEROWS Then Exit Sub
 
         ' The largest top position is count-7, which keeps seven rows filled.
-        If menus.toppos < menus.count - 7 Then
+        If menus.toppos < menus.count - classmenu.VISIBLEROWS Then
             menus.toppos += 1
             menus.drawbuttons(picQuit, picHome, picMenuItems, menus.toppos)
             updateScrollbar(BUTTON_UP)
@@ -805,7 +805,7 @@ Public Class frmMenuSetupUsersCustom
 
     Private Sub picButUp_MouseDown(sender As Object, e As MouseEventArgs) Handles picButUp.MouseDown
         updateUp(BUTTON_DOWN)
-        If menus.count <= 7 Then Exit Sub
+        If menus.count <= classmenu.VISIBLEROWS Then Exit Sub
 
         If menus.toppos > 0 Then
             menus.toppos -= 1
@@ -838,7 +838,7 @@ Public Class frmMenuSetupUsersCustom
         If menus.count < 1 Then Exit Sub
         Dim g As Graphics = Graphics.FromImage(bmscrollbar)
         Dim tpos As Integer = (menus.toppos / menus.count) * (bmscrollbar.Height - 4)
-        Dim theight As Integer = (7 / menus.count) * (bmscrollbar.Height - 4)
+        Dim theight As Integer = (classmenu.VISIBLEROWS / menus.count) * (bmscrollbar.Height - 4)
         g.Clear(mainbackcolour)
         g.DrawRectangle(New Pen(sbtextonform.Color), 0, 0, bmscrollbar.Width - 1, bmscrollbar.Height - 1)
         Dim handle As New Bitmap(bmscrollbar.Width - 4, Math.Max(26, theight))
