@@ -39,7 +39,7 @@ Partial Public Class frmMethodSelectionB
 
     'filter
     Dim catagoriesnames() As String = {"normal", "production", "trial run", "test only"}
-    Dim catagoriescolours() As Integer = {1, 2, 3, 4}
+    Dim catagoriescolours() As Integer = {BUTTONCOLOUR_BLUE, BUTTONCOLOUR_GREEN, BUTTONCOLOUR_ORANGE, BUTTONCOLOUR_RED}
     Dim filterselected() As Boolean = {True, True, True, True}
 
     Dim selectedmethod As String
