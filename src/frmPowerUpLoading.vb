@@ -98,7 +98,7 @@ Public Class frmPowerUpLoading
         ' a MouseUp resets it to 0.
         If backuprestordown = 1 Then Invoke(New MethodInvoker(AddressOf backuprestoresettings))
         backuprestordown = 2
-        instrument.load("\SDMemory\ADP600\Databases\instrument.sdf", False)
+        instrument.load(classMaintenance.INSTRUMENTFILE, False)
         maintenance.load(0, False)
         maintenance.serviceinspection.load_recommendedfrequency()
         syslog.load_lastbackup()
