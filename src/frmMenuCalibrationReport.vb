@@ -127,7 +127,7 @@ Public Class frmMenuCalibrationReport
         Dim datetimeprinted As DateTime
 
         datetimeprinted = Now
-        Dim datestring As New Text.StringBuilder
+        Dim line As New Text.StringBuilder
 
         Dim wavelenarray() As String
         wavelenarray = galravel.filters.available
@@ -164,16 +164,16 @@ Public Class frmMenuCalibrationReport
                     sendstringtoprinter("------------------\r\n", config.record.printer)
                     ' Substring(3) drops the first three characters of the model. A model shorter
                     ' than three characters throws here, before anything else is printed.
-                    datestring.AppendFormat("ADP{0} Serial No {1}" & "\r\n\r\n", instrument.model.Substring(3), instrument.serialno)
-                    sendstringtoprinter(datestring.ToString, config.record.printer)
+                    line.AppendFormat("ADP{0} Serial No {1}" & "\r\n\r\n", instrument.model.Substring(3), instrument.serialno)
+                    sendstringtoprinter(line.ToString, config.record.printer)
                     ' The builder is reused for every line, so it must be emptied after each send
                     ' or earlier text is printed again.
-                    datestring.Length = 0
+                    line.Length = 0
                     datetext = datetimeprinted.ToString(config.datetime.currentdateformat) & " " & datetimeprinted.ToString("HH:mm")
 
-                    datestring.AppendFormat("Printed {0}" & "\r\n\r\n", datetext)
-                    sendstringtoprinter(datestring.ToString, config.record.printer)
-                    datestring.Length = 0
+                    line.AppendFormat("Printed {0}" & "\r\n\r\n", datetext)
+                    sendstringtoprinter(line.ToString, config.record.printer)
+                    line.Length = 0
 
                     For i = 0 To wavelenarray.Count - 1
 
@@ -188,20 +188,20 @@ Public Class frmMenuCalibrationReport
                         ' with no batch or user lines.
                         If Not newcalib.returncalibwavelen(lambda).current_zero_date.ToLower = "factory set" Then
                             sendstringtoprinter(" Date:\r\n", config.record.printer)
-                            datestring.AppendFormat("  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_zero_date_regional)
-                            sendstringtoprinter(datestring.ToString, config.record.printer)
-                            datestring.Length = 0
+                            line.AppendFormat("  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_zero_date_regional)
+                            sendstringtoprinter(line.ToString, config.record.printer)
+                            line.Length = 0
 
                             If config.glp.batch > 0 Then
-                                datestring.AppendFormat(" Batch:\r\n  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_zero_batch)
-                                sendstringtoprinter(datestring.ToString, config.record.printer)
-                                datestring.Length = 0
+                                line.AppendFormat(" Batch:\r\n  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_zero_batch)
+                                sendstringtoprinter(line.ToString, config.record.printer)
+                                line.Length = 0
                             End If
 
                             If config.glp.loguser > 0 Then
-                                datestring.AppendFormat(" User:\r\n  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_zero_user)
-                                sendstringtoprinter(datestring.ToString, config.record.printer)
-                                datestring.Length = 0
+                                line.AppendFormat(" User:\r\n  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_zero_user)
+                                sendstringtoprinter(line.ToString, config.record.printer)
+                                line.Length = 0
                             End If
                         Else
                             sendstringtoprinter(" Factory set\r\n", config.record.printer)
@@ -210,28 +210,28 @@ Public Class frmMenuCalibrationReport
 
                         If Not newcalib.returncalibwavelen(lambda).current_span_date.ToLower = "factory set" Then
                             sendstringtoprinter(" Date:\r\n", config.record.printer)
-                            datestring.AppendFormat("  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_span_date_regional)
-                            sendstringtoprinter(datestring.ToString, config.record.printer)
-                            datestring.Length = 0
+                            line.AppendFormat("  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_span_date_regional)
+                            sendstringtoprinter(line.ToString, config.record.printer)
+                            line.Length = 0
 
                             If config.glp.batch > 0 Then
-                                datestring.AppendFormat(" Batch:\r\n  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_span_batch)
-                                sendstringtoprinter(datestring.ToString, config.record.printer)
-                                datestring.Length = 0
+                                line.AppendFormat(" Batch:\r\n  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_span_batch)
+                                sendstringtoprinter(line.ToString, config.record.printer)
+                                line.Length = 0
                             End If
 
                             ' Details are printed for span only. Zero calibrations have no details
                             ' field here.
                             sendstringtoprinter(" Details:\r\n", config.record.printer)
-                            datestring.AppendFormat("  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_span_details)
-                            sendstringtoprinter(datestring.ToString, config.record.printer)
-                            datestring.Length = 0
+                            line.AppendFormat("  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_span_details)
+                            sendstringtoprinter(line.ToString, config.record.printer)
+                            line.Length = 0
 
 
                             If config.glp.loguser > 0 Then
-                                datestring.AppendFormat(" User:\r\n  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_span_user)
-                                sendstringtoprinter(datestring.ToString, config.record.printer)
-                                datestring.Length = 0
+                                line.AppendFormat(" User:\r\n  {0}" & "\r\n", newcalib.returncalibwavelen(lambda).current_span_user)
+                                sendstringtoprinter(line.ToString, config.record.printer)
+                                line.Length = 0
                             End If
                         Else
                             sendstringtoprinter(" Factory set\r\n", config.record.printer)
@@ -276,58 +276,58 @@ Public Class frmMenuCalibrationReport
     Private Sub frmMenuCalibrationReport_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         Dim lambda As Integer
-        Dim wavelen As String = ""
+        Dim caldate As String = ""
 
         Dim wavelenarray() As String
         wavelenarray = galravel.filters.available
 
-        Dim lbl As Integer
+        Dim xwavelength As Integer
         Dim i As Integer
-        Dim wrd As Integer
-        Dim val As Integer
-        Dim ystart As Integer
+        Dim xlabel As Integer
+        Dim xvalue As Integer
+        Dim y As Integer
 
         Dim f As Font, f2 As Font
         ' The heading row is at y=94, and each wavelength adds two 38-pixel rows. With n
         ' wavelengths the last row is at 94+76n. For n=6 that is 550, but for n=7 it is 626, which
         ' runs past the Print button at y=611.
-        ystart = 94
-        lbl = 24
+        y = 94
+        xwavelength = 24
         ' Column x positions: 24 for the wavelength, 115 for the zero or span label, and 185 for
         ' the value.
-        wrd = 115
-        val = 185
+        xlabel = 115
+        xvalue = 185
 
         f = CreateFont(ftmenuvalue.Name, 14, LogFontWeight.Normal, LogFontQuality.ClearType)
         f2 = CreateFont(stdwestfontface, 14, LogFontWeight.Normal, LogFontQuality.ClearType)
-        e.Graphics.DrawString(trimendofstring(lang.names(244), 1), f, stdbrushblack, lbl, ystart)
-        e.Graphics.DrawString(lang.names(199), f, stdbrushblack, wrd, ystart)
-        e.Graphics.DrawString(lang.names(246), f, stdbrushblack, val, ystart)
+        e.Graphics.DrawString(trimendofstring(lang.names(244), 1), f, stdbrushblack, xwavelength, y)
+        e.Graphics.DrawString(lang.names(199), f, stdbrushblack, xlabel, y)
+        e.Graphics.DrawString(lang.names(246), f, stdbrushblack, xvalue, y)
 
         For i = 0 To wavelenarray.Count - 1
-            ystart = ystart + (38)
+            y = y + (38)
             lambda = wavelenarray(i)
-            e.Graphics.DrawString(lambda.ToString & " nm", f2, stdbrushblack, lbl, ystart)
+            e.Graphics.DrawString(lambda.ToString & " nm", f2, stdbrushblack, xwavelength, y)
 
             'zero date display
-            e.Graphics.DrawString(lang.names(6), f, stdbrushblack, wrd, ystart)
-            wavelen = newcalib.returncalibwavelen(lambda).current_zero_date
+            e.Graphics.DrawString(lang.names(6), f, stdbrushblack, xlabel, y)
+            caldate = newcalib.returncalibwavelen(lambda).current_zero_date
 
-            If Not wavelen.ToLower = "factory set" Then
-                e.Graphics.DrawString(newcalib.returncalibwavelen(lambda).current_zero_date_regional, f2, stdbrushblack, val, ystart)
+            If Not caldate.ToLower = "factory set" Then
+                e.Graphics.DrawString(newcalib.returncalibwavelen(lambda).current_zero_date_regional, f2, stdbrushblack, xvalue, y)
             Else
-                e.Graphics.DrawString(lang.names(259), f, stdbrushblack, val, ystart)
+                e.Graphics.DrawString(lang.names(259), f, stdbrushblack, xvalue, y)
             End If
-            ystart = ystart + (38)
+            y = y + (38)
             'span date display
-            e.Graphics.DrawString(lang.names(247), f, stdbrushblack, wrd, ystart)
+            e.Graphics.DrawString(lang.names(247), f, stdbrushblack, xlabel, y)
 
-            wavelen = newcalib.returncalibwavelen(lambda).current_span_date
-            If Not wavelen.ToLower = "factory set" Then
+            caldate = newcalib.returncalibwavelen(lambda).current_span_date
+            If Not caldate.ToLower = "factory set" Then
                 ' Span shows its date and details joined by ", ". Zero shows only the date.
-                e.Graphics.DrawString(newcalib.returncalibwavelen(lambda).current_span_date_regional & ", " & newcalib.returncalibwavelen(lambda).current_span_details, f2, stdbrushblack, val, ystart)
+                e.Graphics.DrawString(newcalib.returncalibwavelen(lambda).current_span_date_regional & ", " & newcalib.returncalibwavelen(lambda).current_span_details, f2, stdbrushblack, xvalue, y)
             Else
-                e.Graphics.DrawString(lang.names(259), f, stdbrushblack, val, ystart)
+                e.Graphics.DrawString(lang.names(259), f, stdbrushblack, xvalue, y)
             End If
         Next
 

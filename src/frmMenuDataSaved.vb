@@ -18,11 +18,11 @@ Partial Public Class frmMenuDataSaved
 
     ''' <summary>
     ''' Maps each listview row to the result id (column i) shown on it, so row n always shows
-    ''' idata(n). View loads idata(listviewpos). The array is sized from maxnoofitemsshown as it
+    ''' rowresultids(n). View loads rowresultids(listviewpos). The array is sized from maxnoofitemsshown as it
     ''' stands at construction, 32, giving 33 slots (0 to 32). Load later changes maxnoofitemsshown
     ''' but does not resize this array.
     ''' </summary>
-    Private idata(maxnoofitemsshown) As Int64 'Datastructure needs to match 1 more than the total number of results displayed.  
+    Private rowresultids(maxnoofitemsshown) As Int64 'Datastructure needs to match 1 more than the total number of results displayed.  
     Public loadedresult As New classresult
     Dim includeod As Byte = 0 'Set to 0 on Base or to 1 on Detta to include a column showing ovality degree in the listview object
 
@@ -270,7 +270,7 @@ Partial Public Class frmMenuDataSaved
             AddResultToListView(listviewResults, loadedresult)
 
             'Insert this resultid into array
-            idata(x) = resultid
+            rowresultids(x) = resultid
             x = x + 1
 
             'Add the rest of the results 
@@ -282,7 +282,7 @@ Partial Public Class frmMenuDataSaved
                 End If
 
                 'Insert this resultid into array
-                idata(x) = resultid
+                rowresultids(x) = resultid
 
                 loadedresult.loadfromdatabase(resultid, False, True)
                 AddResultToListView(listviewResults, loadedresult)
@@ -503,8 +503,8 @@ Partial Public Class frmMenuDataSaved
                     'cursor position to top and increment listview object by 1
 
                     'Shift all elements up in array by 1; thereby discarding the last element.
-                    For i As Integer = idata.Length - 2 To 1 Step -1
-                        idata(i) = idata(i - 1)
+                    For i As Integer = rowresultids.Length - 2 To 1 Step -1
+                        rowresultids(i) = rowresultids(i - 1)
                     Next
 
                     'Open the database connection
@@ -525,15 +525,15 @@ Partial Public Class frmMenuDataSaved
                     'Select the smallest 
                     'This result will thereby show what was previously the second result in the listview object
                     If filter = "" Then
-                        ' idata(1) now holds the previous top row, so the smallest i above it is
+                        ' rowresultids(1) now holds the previous top row, so the smallest i above it is
                         ' the next newer result.
-                        idata(0) = SQL.Min("results", "i", "i > " & idata(1).ToString)
+                        rowresultids(0) = SQL.Min("results", "i", "i > " & rowresultids(1).ToString)
                     Else
-                        idata(0) = SQL.Min("results", "i", filter & "AND i > " & idata(1).ToString)
+                        rowresultids(0) = SQL.Min("results", "i", filter & "AND i > " & rowresultids(1).ToString)
                     End If
 
                     'Upload this measurement data into the results class...
-                    loadedresult.loadfromdatabase(idata(0), False, False)
+                    loadedresult.loadfromdatabase(rowresultids(0), False, False)
 
                     'Zero the cursor position and listview position
                     listviewResults.Items(0).Selected = False
@@ -598,8 +598,8 @@ Partial Public Class frmMenuDataSaved
                     'cursor position to bottom and decrement listview object by 1
 
                     'Shift all elements down in array by 1; thereby discarding the 1st element.
-                    For i = 0 To idata.Length - 2 Step 1
-                        idata(i) = idata(i + 1)
+                    For i = 0 To rowresultids.Length - 2 Step 1
+                        rowresultids(i) = rowresultids(i + 1)
                     Next
 
                     filter = ""
@@ -614,14 +614,14 @@ Partial Public Class frmMenuDataSaved
                     End If
                     DB_Open(True, "\SDMemory\ADP600\Databases\results.sdf", "DATABASE_PASSWORD_PLACEHOLDER")
                     If filter = "" Then
-                        ' idata(maxnoofitemsshown - 2) now holds the previous bottom row, so the
+                        ' rowresultids(maxnoofitemsshown - 2) now holds the previous bottom row, so the
                         ' largest i below it is the next older result.
-                        idata(maxnoofitemsshown - 1) = SQL.Max("results", "i", "i < " & idata(maxnoofitemsshown - 2).ToString)
+                        rowresultids(maxnoofitemsshown - 1) = SQL.Max("results", "i", "i < " & rowresultids(maxnoofitemsshown - 2).ToString)
                     Else
-                        idata(maxnoofitemsshown - 1) = SQL.Max("results", "i", filter & "AND i < " & idata(maxnoofitemsshown - 2).ToString)
+                        rowresultids(maxnoofitemsshown - 1) = SQL.Max("results", "i", filter & "AND i < " & rowresultids(maxnoofitemsshown - 2).ToString)
                     End If
 
-                    loadedresult.loadfromdatabase(idata(maxnoofitemsshown - 1), False, False)
+                    loadedresult.loadfromdatabase(rowresultids(maxnoofitemsshown - 1), False, False)
 
                     ' listviewpos stays on the last row index, and the row added after RemoveAt(0)
                     ' lands there, so the same index is highlighted again.
@@ -657,7 +657,7 @@ Partial Public Class frmMenuDataSaved
     Private Sub picOption_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picOption.MouseUp
         'Local Variables
         Dim previousfilterdate As String = filterdate
-        Dim exportresult As Boolean = False
+        Dim clearconfirmed As Boolean = False
 
         ' RFID polling stays off while the options dialog is open, so a scan cannot repopulate
         ' behind it.
@@ -703,7 +703,7 @@ Partial Public Class frmMenuDataSaved
                         'Or if filterdate is blank...
                         If filterdate = "" Then
                             'Are you sure you want to clear all stored measurement data?
-                            If msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(250, 1), lang.keyrefs(18) & "," & lang.keyrefs(19), 4, False, False, False) = 1 Then exportresult = True
+                            If msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(250, 1), lang.keyrefs(18) & "," & lang.keyrefs(19), 4, False, False, False) = 1 Then clearconfirmed = True
                         End If
                     End If
 
@@ -711,11 +711,11 @@ Partial Public Class frmMenuDataSaved
                     'Build the question to be asked...
                     Dim question As String = lang.dialogs(37) & lang.dialogs(38)
                     'Option to Delete this filtered date...
-                    If msgpopup.showdialog(lang.dialogs(9), question, lang.keyrefs(18) & "," & lang.keyrefs(19), 4, False, False, False) = 1 Then exportresult = True
+                    If msgpopup.showdialog(lang.dialogs(9), question, lang.keyrefs(18) & "," & lang.keyrefs(19), 4, False, False, False) = 1 Then clearconfirmed = True
                 End If
 
                 'Delete all measurement stored in database
-                If exportresult = True Then
+                If clearconfirmed = True Then
                     ' Reached only when clearing was confirmed. The list is emptied and the form
                     ' closes with OK.
                     loadedresult.clearall()
@@ -744,7 +744,7 @@ Partial Public Class frmMenuDataSaved
     Private Sub updatelabStatus()
         'Local Variables
         Dim statuslabelstr As String = "" 'Number of results
-        Dim filter As String = "" 'Number of results
+        Dim counttext As String = "" 'Number of results
 
         'Update the label with the cursor position and update the title with the corresponding 
         'filename or dataupload date.
@@ -757,7 +757,7 @@ Partial Public Class frmMenuDataSaved
             End If
             ' Keeps the count text without the filter prefix as the fallback when the full text is
             ' too wide.
-            filter = statuslabelstr
+            counttext = statuslabelstr
 
             If filterdate <> "" And filteruser = "" Then
                 statuslabelstr = lang.dialogs(308) & config.datetime.datestrformat(filterdate) & " - " & statuslabelstr
@@ -775,7 +775,7 @@ Partial Public Class frmMenuDataSaved
         Dim sg As Graphics = Me.CreateGraphics
         ' With the designer label width of 463, the limit is 443 pixels.
         If stringwidth(statuslabelstr, labStatus.Font, sg) > labStatus.Width - 20 Then
-            statuslabelstr = lang.names(204) & " - " & filter
+            statuslabelstr = lang.names(204) & " - " & counttext
         End If
         sg.Dispose()
         labStatus.Text = statuslabelstr
@@ -792,7 +792,7 @@ Partial Public Class frmMenuDataSaved
         Else
             timerCheckRFID.Enabled = False
             ' The second argument differs from the True/False/True used when loading list rows.
-            loadedresult.loadfromdatabase(idata(listviewpos), True, False)
+            loadedresult.loadfromdatabase(rowresultids(listviewpos), True, False)
             loadedresult.calcaverage(False, False, False)
 
             frmMenuDataSavedResult.ShowDialog()

@@ -228,58 +228,58 @@ Public Class frmMenuDataSavedOptions
     End Sub
 
     Private Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMenu0.MouseDown, picMenu1.MouseDown, picMenu2.MouseDown, picMenu3.MouseDown, picMenu4.MouseDown, picMenu5.MouseDown, picMenu6.MouseDown, picQuit.MouseDown, picHome.MouseDown
-        Dim touchp As Integer = menus.buttonid(sender)
+        Dim itemnumber As Integer = menus.buttonid(sender)
 
         ' When MouseDown has already run the action for a value touch, it sets this flag so the
         ' following Click does not run it a second time.
         noclickevent = False
 
         ' Id 99 is handled only in Click, where it resets curpos to 0 without an action.
-        If touchp >= 0 And touchp <> 99 Then
+        If itemnumber >= 0 And itemnumber <> 99 Then
             'pressed an item in the menu
-            If menus.valuetouched(e.X, e.Y, sender, touchp) Then
+            If menus.valuetouched(e.X, e.Y, sender, itemnumber) Then
                 MenuActions()
                 noclickevent = True
             End If
             menus.picMenuUpDown(sender, 2)
-        ElseIf touchp = -1 Then
+        ElseIf itemnumber = -1 Then
             updateQuitButton(2, picQuit)
-        ElseIf touchp = -2 Then
+        ElseIf itemnumber = -2 Then
             updateHomeButton(2, picHome)
         End If
     End Sub
 
     Private Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles picMenu0.MouseUp, picMenu1.MouseUp, picMenu2.MouseUp, picMenu3.MouseUp, picMenu4.MouseUp, picMenu5.MouseUp, picMenu6.MouseUp, picQuit.MouseUp, picHome.MouseUp
-        Dim touchp As Integer = menus.buttonid(sender)
+        Dim itemnumber As Integer = menus.buttonid(sender)
 
-        If touchp >= 0 And touchp <> 99 Then
+        If itemnumber >= 0 And itemnumber <> 99 Then
             'pressed an item in the menu
             menus.picMenuUpDown(sender, 1)
-        ElseIf touchp = -1 Then
+        ElseIf itemnumber = -1 Then
             updateQuitButton(1, picQuit)
-        ElseIf touchp = -2 Then
+        ElseIf itemnumber = -2 Then
             updateHomeButton(1, picHome)
         End If
     End Sub
 
     Private Sub picMenuItems_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles picMenu0.Click, picMenu1.Click, picMenu2.Click, picMenu3.Click, picMenu4.Click, picMenu5.Click, picMenu6.Click, picQuit.Click, picHome.Click
         If noclickevent Then Exit Sub
-        Dim touchp As Integer = menus.buttonid(sender)
-        If touchp = -1 Then
+        Dim itemnumber As Integer = menus.buttonid(sender)
+        If itemnumber = -1 Then
             'quit button
             menus.action = classmenu.menuaction.quit
-        ElseIf touchp = -2 Then
+        ElseIf itemnumber = -2 Then
             'home button
             menus.action = classmenu.menuaction.quit
             menus.quittomeasurementdisplay = True
-        ElseIf touchp = 99 Then
+        ElseIf itemnumber = 99 Then
             menus.curpos = 0
             menus.action = classmenu.menuaction.none
         Else
-            menus.curpos = touchp
+            menus.curpos = itemnumber
             menus.action = classmenu.menuaction.selected
         End If
-        If touchp <> 99 Then MenuActions()
+        If itemnumber <> 99 Then MenuActions()
     End Sub
 
     Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick

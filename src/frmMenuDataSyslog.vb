@@ -25,7 +25,7 @@ Public Class frmMenuDataSyslog
 
     Private Sub frmMenuToolsSyslog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim liststats As Font
+        Dim listfont As Font
         Dim i As Int64 = 0
         Dim listwidth As Integer
 
@@ -38,7 +38,7 @@ Public Class frmMenuDataSyslog
 
         'Set quantity of events that can be seen at once in the menu
         If lang.loaded.ToLower = "chinese" Or lang.loaded.ToLower = "japanese" Then
-            liststats = CreateFont(stdchinfontface, 12, LogFontWeight.Normal, LogFontQuality.ClearType)
+            listfont = CreateFont(stdchinfontface, 12, LogFontWeight.Normal, LogFontQuality.ClearType)
             ' Both language branches show 28 rows; only the font and the widths of the first four
             ' columns differ.
             maxnoofeventsshown = 28
@@ -48,7 +48,7 @@ Public Class frmMenuDataSyslog
             listviewEvents.Columns.Add(lang.names(200), 80, HorizontalAlignment.Center)
 
         Else
-            liststats = CreateFont(stdwestfontface, 12, LogFontWeight.Normal, LogFontQuality.ClearType)
+            listfont = CreateFont(stdwestfontface, 12, LogFontWeight.Normal, LogFontQuality.ClearType)
             maxnoofeventsshown = 28
             listviewEvents.Columns.Add(lang.names(136).Trim(":"c, "："c), 60, HorizontalAlignment.Center)
             listviewEvents.Columns.Add(lang.names(89).Trim(":"c, "："c), 65, HorizontalAlignment.Center)
@@ -56,7 +56,7 @@ Public Class frmMenuDataSyslog
             listviewEvents.Columns.Add(lang.names(200), 80, HorizontalAlignment.Center)
         End If
 
-        listviewEvents.Font = liststats
+        listviewEvents.Font = listfont
 
         ' Get list width
         listwidth = 0
@@ -82,7 +82,7 @@ Public Class frmMenuDataSyslog
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
 
-        labStatus.Font = liststats
+        labStatus.Font = listfont
         labStatus.ForeColor = sbtextonform.Color
 
         updatelabStatus()

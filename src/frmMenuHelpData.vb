@@ -205,9 +205,9 @@ Public Class frmMenuHelpData
 
     End Sub
 
-    Private Sub drawinfo(ByVal e As System.Drawing.Graphics)
+    Private Sub drawinfo(ByVal g As System.Drawing.Graphics)
 
-        Dim descx As Integer = 30
+        Dim rowstep As Integer = 30
         Dim descy As Integer = 0
         Dim stringSize As SizeF
         Dim seperator() As String = {"70-057-03 to 05", "70-057-06+", "61-A45"}
@@ -230,66 +230,66 @@ Public Class frmMenuHelpData
             ' The rule runs from 8 px right of the heading text to x = 448, at the vertical middle
             ' of the text.
             grfx.DrawLine(New Pen(Color.Black), CInt(24 + stringSize.Width + 8), CInt(descy + stringSize.Height / 2), 448, CInt(descy + stringSize.Height / 2))
-            ' Each row moves descy down by descx, which is 30 px.
-            descy = descy + descx
+            ' Each row moves descy down by rowstep, which is 30 px.
+            descy = descy + rowstep
 
             drawVersionData(grfx, descy, "Serial No:", instrument.serialno, "")
-            descy = descy + descx
+            descy = descy + rowstep
 
             drawVersionData(grfx, descy, "Model:", instrument.model, "")
-            descy = descy + descx
+            descy = descy + rowstep
 
             drawVersionData(grfx, descy, "Chassis:", instrument.chassis, "")
-            descy = descy + descx
+            descy = descy + rowstep
 
             ' A second step leaves a blank row before the next section.
-            descy = descy + descx
+            descy = descy + rowstep
 
             ''Software title
             grfx.DrawString("Software", ftmenubutton, sbtextonform, 24, descy)
             stringSize = grfx.MeasureString("Software", ftmenubutton)
             grfx.DrawLine(New Pen(Color.Black), CInt(24 + stringSize.Width + 8), CInt(descy + stringSize.Height / 2), 448, CInt(descy + stringSize.Height / 2))
-            descy = descy + descx
+            descy = descy + rowstep
 
             'application version
             drawVersionData(grfx, descy, "Application:", instrument.softwareinfo.application.outputcodever, "Rev. " + instrument.softwareinfo.application.outputrev(True))
-            descy = descy + descx
+            descy = descy + rowstep
 
             'hardware version
             drawVersionData(grfx, descy, "Hardware Driver:", instrument.softwareinfo.hardware.outputcodever, "Rev. " + instrument.softwareinfo.hardware.outputrev(True))
-            descy = descy + descx
+            descy = descy + rowstep
 
             ' Keypad version
             drawVersionData(grfx, descy, "Keypad Driver:", instrument.softwareinfo.keypad.outputcodever, "")
-            descy = descy + descx
+            descy = descy + rowstep
 
             ' detector version
             drawVersionData(grfx, descy, "Detector Driver:", instrument.softwareinfo.detector.outputcodever, "Rev. " + instrument.softwareinfo.detector.outputrev(True))
-            descy = descy + descx
+            descy = descy + rowstep
 
             'polarimeter version
             drawVersionData(grfx, descy, "Polarimeter Controller:", instrument.softwareinfo.polboard.outputcodever, "Rev. " + instrument.softwareinfo.polboard.outputrev(True))
-            descy = descy + descx
+            descy = descy + rowstep
 
             'Platform version
             drawVersionData(grfx, descy, "Software Platform:", instrument.softwareinfo.platform.outputcodever, "Rev. " + instrument.softwareinfo.platform.outputrev(True))
-            descy = descy + descx
+            descy = descy + rowstep
 
             'language version
             drawVersionData(grfx, descy, "Language:", lang.code + "-" + lang.version, "Rev. " + lang.revision)
-            descy = descy + descx
+            descy = descy + rowstep
 
-            descy = descy + descx
+            descy = descy + rowstep
 
             'Network Title
             grfx.DrawString("Network", ftmenubutton, sbtextonform, 24, descy)
             stringSize = grfx.MeasureString("Network", ftmenubutton)
             grfx.DrawLine(New Pen(Color.Black), CInt(24 + stringSize.Width + 8), CInt(descy + stringSize.Height / 2), 448, CInt(descy + stringSize.Height / 2))
-            descy = descy + descx
+            descy = descy + rowstep
 
             'DHCP status
             drawVersionData(grfx, descy, "DHCP:", dhcpenabled, "")
-            descy = descy + descx
+            descy = descy + rowstep
 
             drawVersionData(grfx, descy, "IP Address:", ipadd, "")
 
@@ -298,18 +298,18 @@ Public Class frmMenuHelpData
             grfx.DrawString("Hardware", ftmenubutton, sbtextonform, 24, descy)
             stringSize = grfx.MeasureString("Hardware", ftmenubutton)
             grfx.DrawLine(New Pen(Color.Black), CInt(24 + stringSize.Width + 8), CInt(descy + stringSize.Height / 2), 448, CInt(descy + stringSize.Height / 2))
-            descy = descy + descx
+            descy = descy + rowstep
 
             'Adding any optional notes from the instrument information file.	
             additionalnotes = instrument.modlist.Replace(vbTab, "," & vbCrLf)
             drawVersionData(grfx, descy, "Additional Notes:", additionalnotes, "")
-            descy = descy + descx
+            descy = descy + rowstep
 
         End If
 
 
         ' done
-        e.DrawImage(bmp, 0, 94)
+        g.DrawImage(bmp, 0, 94)
         grfx.Dispose()
         bmp.Dispose()
 
@@ -327,7 +327,7 @@ Public Class frmMenuHelpData
         Dim RawNotes As String
         Dim serialmessage As New StringBuilder
         Dim printsuccess As Boolean = True
-        Dim ROPdata() As String
+        Dim notelines() As String
         Dim loopa As Integer
 
         ' With all storage disabled nothing is printed or saved. The button is still redrawn up
@@ -375,10 +375,10 @@ Public Class frmMenuHelpData
                 If instrument.modlist <> "none" Then
                     ' Split on tabs so each note prints on its own line. Only the first line gets
                     ' the "Add Notes:" label. If there is no tab, a single line is printed.
-                    ROPdata = instrument.modlist.Split(vbTab)
-                    sendstringtoprinter(format24coldata("Add Notes:", ROPdata(0), 0, 10), config.record.printer)
-                    For loopa = 1 To ROPdata.Count - 1
-                        sendstringtoprinter(format24coldata("", ROPdata(loopa), 0, 10), config.record.printer)
+                    notelines = instrument.modlist.Split(vbTab)
+                    sendstringtoprinter(format24coldata("Add Notes:", notelines(0), 0, 10), config.record.printer)
+                    For loopa = 1 To notelines.Count - 1
+                        sendstringtoprinter(format24coldata("", notelines(loopa), 0, 10), config.record.printer)
                     Next
                 End If
 

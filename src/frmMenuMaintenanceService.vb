@@ -153,13 +153,13 @@ Public Class frmMenuMaintenanceService
 
     Private Sub frmMenuInfoMaintenance_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim textstr As String = ""
-        Dim ctr As Integer = 94
-        Dim ldata1 As Integer = 24
+        Dim y As Integer = 94
+        Dim marginx As Integer = 24
         Dim ldata2 As Integer = 115
         Dim ldata3 As Integer = 185
         Dim sfont As Font = CreateFont(stdwestfontface, CInt(ftmenuvalue.Size - 1), LogFontWeight.Regular, LogFontQuality.ClearType)
         Dim accreditation As Integer = 24
-        Dim accreditationImagewidth = 0
+        Dim accreditationtilex = 0
         Dim sbtextreverse As New SolidBrush(Color.White)
         Dim blackpen As New Pen(Color.Black)
         Dim lineheight As Integer = 30
@@ -167,78 +167,78 @@ Public Class frmMenuMaintenanceService
 
         'Draw a line across screen indicating service status
         Dim sbtextstatus As SolidBrush = sbtextonform
-        Dim servicind As Color = COLOUR_HEADER_SUCCESS
+        Dim duecolour As Color = COLOUR_HEADER_SUCCESS
         If maintenance.serviceinspection.overdue Then
-            servicind = COLOUR_HEADER_DANGER
+            duecolour = COLOUR_HEADER_DANGER
         ElseIf maintenance.serviceinspection.soon(New TimeSpan(14, 0, 0, 0)) Then
-            servicind = COLOUR_HEADER_WARNING
+            duecolour = COLOUR_HEADER_WARNING
         End If
 
         ' Draw Accreditation icon
         If (maintenance.serviceinspection.lastservice.engineerauthorisation = classMaintenance.classServiceInspection.classEvent.enumengineerauthorisation.authorised) Then
-            accreditationImagewidth = 30
+            accreditationtilex = 30
         ElseIf (maintenance.serviceinspection.lastservice.engineerauthorisation = classMaintenance.classServiceInspection.classEvent.enumengineerauthorisation.official) Then
-            accreditationImagewidth = 60
+            accreditationtilex = 60
         End If
 
-        gfx.DrawString(lang.dialogs(428), ftmenubutton, sbtextonform, ldata1, ctr) 'Accreditation
+        gfx.DrawString(lang.dialogs(428), ftmenubutton, sbtextonform, marginx, y) 'Accreditation
         Dim Txtsize As SizeF = gfx.MeasureString(lang.dialogs(428), ftmenubutton)
 
         ' The source tile is picked by x offset in the symbol bitmap: 0 for no accreditation, 30
         ' for authorised, 60 for official, always 30x30 at y=90.
-        Dim srcrect As New Rectangle(accreditationImagewidth, 90, 30, 30)
-        Dim destRect As New Rectangle(CInt(ldata1 + Txtsize.Width + 8), ctr, 30, 30)
+        Dim srcrect As New Rectangle(accreditationtilex, 90, 30, 30)
+        Dim destRect As New Rectangle(CInt(marginx + Txtsize.Width + 8), y, 30, 30)
 
         gfx.DrawImage(My.Resources.bm_serviceauthsymbol, destRect, srcrect, GraphicsUnit.Pixel)
         ' The rule starts after the label, an 8 px gap, the 30 px icon and another 8 px gap, and
         ' ends 24 px from the right edge (456).
-        gfx.DrawLine(blackpen, CInt(ldata1 + Txtsize.Width + 8 + 8 + 30), CInt(ctr + Txtsize.Height / 2), 480 - ldata1, CInt(ctr + Txtsize.Height / 2))
-        ctr += lineheight
+        gfx.DrawLine(blackpen, CInt(marginx + Txtsize.Width + 8 + 8 + 30), CInt(y + Txtsize.Height / 2), 480 - marginx, CInt(y + Txtsize.Height / 2))
+        y += lineheight
 
-        drawVersionData(gfx, ctr, lang.names(136), maintenance.serviceinspection.lastservice.timedate.ToString(config.datetime.currentdateformat & " HH:mm:ss"), "") 'Last service
-        ctr += lineheight
-        drawVersionData(gfx, ctr, lang.names(292) & ":", maintenance.serviceinspection.lastservice.reportno, "") 'Report no
-        ctr += lineheight
-        drawVersionData(gfx, ctr, lang.names(293) & ":", maintenance.serviceinspection.lastservice.engineer, "") 'Serviced by
-        ctr += lineheight
-        drawVersionData(gfx, ctr, lang.names(294) & ":", maintenance.serviceinspection.lastservice.engineercompany, "") 'Company
-        ctr += lineheight
-        drawVersionData(gfx, ctr, lang.names(286) & ":", maintenance.serviceinspection.lastservice.engineercontact, "") 'Contact
-        ctr += lineheight
-        drawVersionData(gfx, ctr, lang.names(295) & ":", maintenance.serviceinspection.recommendedfrequencystring(99, False), "") 'Interval
-        ctr += lineheight
+        drawVersionData(gfx, y, lang.names(136), maintenance.serviceinspection.lastservice.timedate.ToString(config.datetime.currentdateformat & " HH:mm:ss"), "") 'Last service
+        y += lineheight
+        drawVersionData(gfx, y, lang.names(292) & ":", maintenance.serviceinspection.lastservice.reportno, "") 'Report no
+        y += lineheight
+        drawVersionData(gfx, y, lang.names(293) & ":", maintenance.serviceinspection.lastservice.engineer, "") 'Serviced by
+        y += lineheight
+        drawVersionData(gfx, y, lang.names(294) & ":", maintenance.serviceinspection.lastservice.engineercompany, "") 'Company
+        y += lineheight
+        drawVersionData(gfx, y, lang.names(286) & ":", maintenance.serviceinspection.lastservice.engineercontact, "") 'Contact
+        y += lineheight
+        drawVersionData(gfx, y, lang.names(295) & ":", maintenance.serviceinspection.recommendedfrequencystring(99, False), "") 'Interval
+        y += lineheight
 
         'Service due info, perhaps with a red background
-        If servicind.ToArgb <> COLOUR_HEADER_SUCCESS.ToArgb Then
+        If duecolour.ToArgb <> COLOUR_HEADER_SUCCESS.ToArgb Then
             sbtextstatus = sbtextreverse
-            Dim sbservice As New SolidBrush(servicind)
+            Dim sbservice As New SolidBrush(duecolour)
             ' 48 is the 24 px margin on each side; wider text gets a two-line band (60 px),
             ' otherwise one line plus 8 (38 px).
             If gfx.MeasureString(maintenance.serviceinspection.daysuntilnextdue(False), ftmenubutton).Width > (screenwidth - 48) Then
                 ' take 2 lines
-                gfx.FillRectangle(sbservice, 0, ctr, screenwidth, lineheight * 2)
+                gfx.FillRectangle(sbservice, 0, y, screenwidth, lineheight * 2)
 
             Else
                 ' 1 line
-                gfx.FillRectangle(sbservice, 0, ctr, screenwidth, lineheight + 8)
+                gfx.FillRectangle(sbservice, 0, y, screenwidth, lineheight + 8)
             End If
             sbservice.Dispose()
         End If
         ' 30 / 4 gives 7.5, which is rounded back to an Integer, e.g. 304 becomes 312.
-        ctr += lineheight / 4
+        y += lineheight / 4
         ' When the due text takes a second line, the following rows move down one more line.
-        If wraptext(maintenance.serviceinspection.daysuntilnextdue(False), ldata1, ctr, screenwidth - 48, ftmenubutton, sbtextstatus, e) Then
-            ctr += lineheight
+        If wraptext(maintenance.serviceinspection.daysuntilnextdue(False), marginx, y, screenwidth - 48, ftmenubutton, sbtextstatus, e) Then
+            y += lineheight
         End If
-        ctr += lineheight / 2
-        ctr += lineheight
-        gfx.DrawString(lang.dialogs(430), ftmenubutton, sbtextonform, ldata1, ctr) 'USB backup
+        y += lineheight / 2
+        y += lineheight
+        gfx.DrawString(lang.dialogs(430), ftmenubutton, sbtextonform, marginx, y) 'USB backup
         Txtsize = gfx.MeasureString(lang.dialogs(430), ftmenubutton)
-        gfx.DrawLine(blackpen, CInt(ldata1 + Txtsize.Width + 8), CInt(ctr + Txtsize.Height / 2), 480 - ldata1, CInt(ctr + Txtsize.Height / 2))
+        gfx.DrawLine(blackpen, CInt(marginx + Txtsize.Width + 8), CInt(y + Txtsize.Height / 2), 480 - marginx, CInt(y + Txtsize.Height / 2))
 
-        ctr += lineheight
-        drawVersionData(gfx, ctr, lang.names(136), config.datetime.datestrformat(syslog.lastbackup).Substring(0, 8) & config.datetime.datestrformat(syslog.lastbackup).Substring(8), "") 'Last backup
-        ctr += lineheight
+        y += lineheight
+        drawVersionData(gfx, y, lang.names(136), config.datetime.datestrformat(syslog.lastbackup).Substring(0, 8) & config.datetime.datestrformat(syslog.lastbackup).Substring(8), "") 'Last backup
+        y += lineheight
 
         sfont.Dispose()
         sbtextreverse.Dispose()
