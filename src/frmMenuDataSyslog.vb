@@ -404,7 +404,7 @@ Public Class frmMenuDataSyslog
 
     Private Sub updatelabStatus()
         If _noofevents > 0 Then
-            labStatus.Text = lang.dialogs(204) & String.Format(lang.dialogs(206).ToString, icursor + 1, _noofevents) 'Selected Result  1 of 20
+            labStatus.Text = lang.dialogs(204) & String.Format(lang.dialogs(206), icursor + 1, _noofevents) 'Selected Result  1 of 20
         Else
             labStatus.Text = lang.dialogs(204) & lang.dialogs(205) 'Selected Result  No Results
         End If

@@ -411,7 +411,7 @@ Public Class frmMenuDataSyslogOptions
                 globals.menus.drawbuttons(Me.picQuit, Me.picHome, Me.picMenuItems, 0)
 
             Case Keys.D0, Keys.D1, Keys.D2, Keys.D3, Keys.D4, Keys.D5, Keys.D6, Keys.D7, Keys.D8, Keys.D9
-                If CInt(e.KeyCode - Keys.D0) <= globals.menus.count And Not ((globals.menus.item(globals.menus.curpos).flags And 4) <> 0) Then
+                If e.KeyCode - Keys.D0 <= globals.menus.count And Not ((globals.menus.item(globals.menus.curpos).flags And 4) <> 0) Then
                     MenuActions()
                 End If
 
