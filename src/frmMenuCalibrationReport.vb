@@ -132,7 +132,6 @@ Public Class frmMenuCalibrationReport
         Dim wavelenarray() As String
         wavelenarray = galravel.filters.available
 
-        Dim datetext As String
         Dim i As Integer
 
         ' In modes 0 and 2 nothing is printed or saved; the button is only drawn back in its
@@ -169,9 +168,8 @@ Public Class frmMenuCalibrationReport
                     ' The builder is reused for every line, so it must be emptied after each send
                     ' or earlier text is printed again.
                     line.Length = 0
-                    datetext = datetimeprinted.ToString(config.datetime.currentdateformat) & " " & datetimeprinted.ToString("HH:mm")
 
-                    line.AppendFormat("Printed {0}" & "\r\n\r\n", datetext)
+                    line.AppendFormat("Printed {0}" & "\r\n\r\n", datetimeprinted.ToString(config.datetime.currentdateformat) & " " & datetimeprinted.ToString("HH:mm"))
                     sendstringtoprinter(line.ToString, config.record.printer)
                     line.Length = 0
 

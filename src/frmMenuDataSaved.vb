@@ -308,12 +308,10 @@ Partial Public Class frmMenuDataSaved
 
     Private Sub AddResultToListView(ByRef listviewobject As ListView, ByRef result As classresult)
         Dim pdata As String() 'Carries the resultformatted "for the grid" data to be added to the listview object 
-        Dim objListViewItem As ListViewItem
 
         pdata = New String(8) {}
         result.tostringarray(pdata, False)
-        objListViewItem = New ListViewItem(pdata)
-        listviewobject.Items.Add(objListViewItem)
+        listviewobject.Items.Add(New ListViewItem(pdata))
     End Sub
 
 #End Region
@@ -543,11 +541,9 @@ Partial Public Class frmMenuDataSaved
 
                     'Insert a new listviewitem at the start
                     Dim pdata() As String
-                    Dim objListViewItem As ListViewItem
                     pdata = New String(8) {}
                     loadedresult.tostringarray(pdata, False)
-                    objListViewItem = New ListViewItem(pdata)
-                    listviewResults.Items.Insert(0, objListViewItem)
+                    listviewResults.Items.Insert(0, New ListViewItem(pdata))
                     listviewResults.Items(0).Selected = True
 
                     'Decrease cursor counter
@@ -709,9 +705,8 @@ Partial Public Class frmMenuDataSaved
 
                 ElseIf frmMenuDataSavedOptions.clearresults = True Then
                     'Build the question to be asked...
-                    Dim question As String = lang.dialogs(37) & lang.dialogs(38)
                     'Option to Delete this filtered date...
-                    If msgpopup.showdialog(lang.dialogs(9), question, lang.keyrefs(18) & "," & lang.keyrefs(19), 4, False, False, False) = 1 Then clearconfirmed = True
+                    If msgpopup.showdialog(lang.dialogs(9), lang.dialogs(37) & lang.dialogs(38), lang.keyrefs(18) & "," & lang.keyrefs(19), 4, False, False, False) = 1 Then clearconfirmed = True
                 End If
 
                 'Delete all measurement stored in database

@@ -215,7 +215,6 @@ Public Class frmMenuHelpData
         ' example, a screenheight of 640 gives a 480 x 558 bitmap.
         Dim bmp As New Bitmap(480, screenheight - 78 - 4)
         Dim grfx As Graphics = Graphics.FromImage(bmp)
-        Dim additionalnotes As String = ""
 
 
 
@@ -301,8 +300,7 @@ Public Class frmMenuHelpData
             descy = descy + rowstep
 
             'Adding any optional notes from the instrument information file.	
-            additionalnotes = instrument.modlist.Replace(vbTab, "," & vbCrLf)
-            drawVersionData(grfx, descy, "Additional Notes:", additionalnotes, "")
+            drawVersionData(grfx, descy, "Additional Notes:", instrument.modlist.Replace(vbTab, "," & vbCrLf), "")
             descy = descy + rowstep
 
         End If
@@ -324,7 +322,6 @@ Public Class frmMenuHelpData
        Handles picPrint.MouseUp
 
         Dim timenow As System.DateTime = Now
-        Dim RawNotes As String
         Dim serialmessage As New StringBuilder
         Dim printsuccess As Boolean = True
         Dim notelines() As String
@@ -355,9 +352,8 @@ Public Class frmMenuHelpData
                 sendstringtoprinter("----------------------\r\n", config.record.printer)
 
                 ' Print current Date/Time.
-                RawNotes = timenow.ToString(config.datetime.currentdateformat) & " " & _
-                            timenow.ToString("HH:mm")
-                serialmessage.AppendFormat("Printed {0}\r\n\r\n", RawNotes)
+                serialmessage.AppendFormat("Printed {0}\r\n\r\n", timenow.ToString(config.datetime.currentdateformat) & " " & _
+                            timenow.ToString("HH:mm"))
 
                 sendstringtoprinter(serialmessage.ToString, config.record.printer)
                 ' Clear the builder so it can be reused for later messages.

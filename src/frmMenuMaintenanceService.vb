@@ -88,8 +88,7 @@ Public Class frmMenuMaintenanceService
                 sendstringtoprinter("Maintenance Report\r\n", config.record.printer)
                 sendstringtoprinter("------------------\r\n", config.record.printer)
                 ' Date follows the configured format; time is always 24-hour without seconds.
-                Dim strtime As String = tm.ToString(config.datetime.currentdateformat) & " " & tm.ToString("HH:mm")
-                sb.AppendFormat("Printed {0}\r\n\r\n", strtime)
+                sb.AppendFormat("Printed {0}\r\n\r\n", tm.ToString(config.datetime.currentdateformat) & " " & tm.ToString("HH:mm"))
                 sendstringtoprinter(sb.ToString, config.record.printer)
                 ' The builder is emptied and reused for the next line.
                 sb.Length = 0
