@@ -53,7 +53,7 @@ Public Class frmMenu
     ''' display closes, and the start's poweroff stops the read and switches TEC, lamp and fans off.
     ''' </summary>
     Private Sub switchoff()
-        If msgpopup.showdialogicons(lang.dialogs(10), lang.dialogsnext(31), lang.keyrefsmuli(18, 19), 5, True, , , 25, 26) = 1 Then
+        If msgpopup.showdialogicons(lang.dialogs(10), lang.dialogsnext(31), lang.keyrefsmuli(18, 19), 5, True, , , MENUICONS_GREENTICK, MENUICONS_REDCROSS) = 1 Then
             syslog.add(classsyslog.types.system, "Instrument switched OFF.")
             menus.quittomeasurementdisplay = True
             ' The display closes as soon as its Menu handler returns, as at the end of a held Menu.

@@ -56,7 +56,7 @@ Public Class frmMenuCalibration
         Dim aim As Double = spanaim
         Dim spanmethod As classmethods.classmethod = methods.items(METHOD_SPAN)
         If ftdi_pol_handle = 0 Or optics.autozero <> 0 Or Not (galravelfullread.stage = classThreadFullRead.stages.idle Or galravelfullread.stage >= classThreadFullRead.stages.finished) Then
-            msgpopup.showdialog(lang.names(694), lang.dialogs(689), lang.keyrefs(16), 7, False, False, False)
+            msgpopup.showdialog(lang.names(694), lang.dialogs(689), lang.keyrefs(16), globalicons.warning, False, False, False)
             Exit Sub
         End If
         If Not collecttraceabilitydetails(5) Then Exit Sub
@@ -80,7 +80,7 @@ Public Class frmMenuCalibration
                 menus.quittomeasurementdisplay = True
             End If
         Else
-            msgpopup.showdialog(lang.names(694), lang.dialogs(683), lang.keyrefs(16), 7, False, False, False)
+            msgpopup.showdialog(lang.names(694), lang.dialogs(683), lang.keyrefs(16), globalicons.warning, False, False, False)
         End If
         methods.selected = methods.previousselected
         If Not accepted Then

@@ -55,7 +55,7 @@ Public Class frmMenuCalibrationReport
 
         Call updateQuit(1, picQuit)
         Call updateHome(1, picHome)
-        Call drawiconbutton(picPrint, 1, lang.keyrefs(5), 10, True, buttoncolouropt)
+        Call drawiconbutton(picPrint, 1, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
 
 
         ' update and print header only once
@@ -83,7 +83,7 @@ Public Class frmMenuCalibrationReport
         bmpicon = New Bitmap(picQuit.Width, picQuit.Height)
         grphsurface = Graphics.FromImage(bmpicon)
 
-        drawiconbutton(bmpicon, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmpicon, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
 
         grphsurface.Dispose()
         replaceimage(picQuit, bmpicon)
@@ -95,7 +95,7 @@ Public Class frmMenuCalibrationReport
         bmpicon = New Bitmap(picHome.Width, picHome.Height)
         grphsurface = Graphics.FromImage(bmpicon)
 
-        drawiconbutton(bmpicon, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmpicon, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
 
         grphsurface.Dispose()
         replaceimage(picHome, bmpicon)
@@ -117,7 +117,7 @@ Public Class frmMenuCalibrationReport
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
     Private Sub picPrint_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picPrint.MouseDown
-        Call drawiconbutton(picPrint, 2, lang.keyrefs(5), 10, True, buttoncolouropt)
+        Call drawiconbutton(picPrint, 2, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
 
     End Sub
 
@@ -138,7 +138,7 @@ Public Class frmMenuCalibrationReport
         ' released state.
         If config.record.mode = 0 Or config.record.mode = 2 Then
 
-            Call drawiconbutton(picPrint, 1, lang.keyrefs(5), 10, True, buttoncolouropt)
+            Call drawiconbutton(picPrint, 1, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
         Else
 
             If printerthere() Then
@@ -261,7 +261,7 @@ Public Class frmMenuCalibrationReport
                 Me.Refresh()
 
             End If
-            Call drawiconbutton(picPrint, 1, lang.keyrefs(5), 10, True, buttoncolouropt)
+            Call drawiconbutton(picPrint, 1, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
 
             ' If the flag is set by the time printing ends, the form closes at once instead of
             ' staying open.

@@ -69,7 +69,7 @@ Public Class frmMenuData
             syslog.add(classsyslog.types.LOGENTRY_INFO, "PDF files exported to USB. (" & count.ToString & " files)")
             msgpopup.showdialog(lang.dialogs(9), lang.dialogs(687), lang.keyrefs(16), 2, False, False, False)
         Catch ex As Exception
-            msgpopup.showdialog(lang.dialogs(9), lang.dialogs(282), "", 9, False, False, False)
+            msgpopup.showdialog(lang.dialogs(9), lang.dialogs(282), "", globalicons.stop, False, False, False)
         End Try
     End Sub
 
@@ -93,7 +93,7 @@ Public Class frmMenuData
             syslog.add(classsyslog.types.config, "Memory backed up to USB. (" & alphain.text & ")")
             msgpopup.showdialog(lang.dialogs(9), lang.dialogs(685), lang.keyrefs(16), 2, False, False, False)
         Else
-            msgpopup.showdialog(lang.dialogs(9), lang.dialogs(686), "", 9, False, False, False)
+            msgpopup.showdialog(lang.dialogs(9), lang.dialogs(686), "", globalicons.stop, False, False, False)
         End If
     End Sub
 End Class

@@ -398,14 +398,14 @@ Partial Public Class frmMenuDataSaved
     Private Sub updateQuit(ByVal buttonstate As Integer)
         Dim quitbutton As New Bitmap(picQuit.Width, picQuit.Height)
         Dim imggr As Graphics = Graphics.FromImage(quitbutton)
-        drawiconbutton(quitbutton, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(quitbutton, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         picQuit.Image = quitbutton
     End Sub
 
     Private Sub updateHome(ByVal buttonstate As Integer)
         Dim homebutton As New Bitmap(picHome.Width, picHome.Height)
         Dim imggr As Graphics = Graphics.FromImage(homebutton)
-        drawiconbutton(homebutton, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(homebutton, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         picHome.Image = homebutton
     End Sub
 

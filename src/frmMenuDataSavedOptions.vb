@@ -214,7 +214,7 @@ Public Class frmMenuDataSavedOptions
     Private Sub updateQuitButton(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim bmpBuffer As New Bitmap(picQuit.Width, picQuit.Height)
         Dim g As Graphics = Graphics.FromImage(bmpBuffer)
-        Call drawiconbutton(bmpBuffer, buttonstate, lang.keyrefs(1), &H17, True, buttoncolouropt)
+        Call drawiconbutton(bmpBuffer, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         g.Dispose()
         replaceimage(picQuit, bmpBuffer)
     End Sub
@@ -222,7 +222,7 @@ Public Class frmMenuDataSavedOptions
     Private Sub updateHomeButton(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim bmpBuffer As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(bmpBuffer)
-        Call drawiconbutton(bmpBuffer, buttonstate, lang.keyrefs(&H23), &HE, True, buttoncolouropt)
+        Call drawiconbutton(bmpBuffer, buttonstate, lang.keyrefs(&H23), globalicons.home, True, buttoncolouropt)
         g.Dispose()
         replaceimage(picHome, bmpBuffer)
     End Sub

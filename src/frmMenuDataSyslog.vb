@@ -130,7 +130,7 @@ Public Class frmMenuDataSyslog
         Dim buttonbitmap As New Bitmap(picQuit.Width, picQuit.Height)
         Dim drawsurface As System.Drawing.Graphics = Graphics.FromImage(buttonbitmap)
 
-        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         drawsurface.Dispose()
         replaceimage(picQuit, buttonbitmap)
 
@@ -141,7 +141,7 @@ Public Class frmMenuDataSyslog
         Dim buttonbitmap As New Bitmap(picHome.Width, picHome.Height)
         Dim drawsurface As System.Drawing.Graphics = Graphics.FromImage(buttonbitmap)
 
-        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(buttonbitmap, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         drawsurface.Dispose()
         replaceimage(picHome, buttonbitmap)
 

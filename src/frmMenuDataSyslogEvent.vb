@@ -112,7 +112,7 @@ Public Class frmMenuDataSyslogEvent
         Dim bitmapquit As New Bitmap(picQuit.Width, picQuit.Height)
         Dim grfxquit As Graphics = Graphics.FromImage(bitmapquit)
 
-        drawiconbutton(bitmapquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bitmapquit, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         grfxquit.Dispose()
 
         replaceimage(picQuit, bitmapquit)
@@ -124,7 +124,7 @@ Public Class frmMenuDataSyslogEvent
         Dim bitmaphome As New Bitmap(picHome.Width, picHome.Height)
         Dim grfxhome As Graphics = Graphics.FromImage(bitmaphome)
 
-        drawiconbutton(bitmaphome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bitmaphome, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         grfxhome.Dispose()
 
         replaceimage(picHome, bitmaphome)

@@ -255,7 +255,7 @@ Public Class frmMenuDataSyslogOptions
         Dim g As Graphics
         buttonBitmap = New Bitmap(picQuit.Width, picQuit.Height)
         g = Graphics.FromImage(buttonBitmap)
-        globals.drawiconbutton(buttonBitmap, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        globals.drawiconbutton(buttonBitmap, buttonstate, globals.lang.keyrefs(1), globalicons.back, True, globals.buttoncolouropt)
         g.Dispose()
         replaceimage(picQuit, buttonBitmap)
     End Sub
@@ -266,7 +266,7 @@ Public Class frmMenuDataSyslogOptions
         Dim g As Graphics
         buttonBitmap = New Bitmap(picHome.Width, picHome.Height)
         g = Graphics.FromImage(buttonBitmap)
-        globals.drawiconbutton(buttonBitmap, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        globals.drawiconbutton(buttonBitmap, buttonstate, globals.lang.keyrefs(35), globalicons.home, True, globals.buttoncolouropt)
         g.Dispose()
         replaceimage(picHome, buttonBitmap)
     End Sub

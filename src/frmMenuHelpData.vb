@@ -99,7 +99,7 @@ Public Class frmMenuHelpData
         updateHome(ButtonState.up, picHome)
         updateAddInfo(ButtonState.up)
 
-        drawiconbutton(picPrint, ButtonState.up, lang.keyrefs(5), 10, True, buttoncolouropt)
+        drawiconbutton(picPrint, ButtonState.up, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
 
         ' Run one tick straight away so the header and info appear on load instead of after the
         ' first 1000 ms interval.
@@ -138,7 +138,7 @@ Public Class frmMenuHelpData
         Dim bmp As New Bitmap(picQuit.Width, picQuit.Height)
         Dim grfx As Graphics = Graphics.FromImage(bmp)
 
-        drawiconbutton(bmp, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmp, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         picQuit.Image = bmp
 
     End Sub
@@ -147,7 +147,7 @@ Public Class frmMenuHelpData
         Dim bmp As New Bitmap(picHome.Width, picHome.Height)
         Dim grfx As Graphics = Graphics.FromImage(bmp)
 
-        drawiconbutton(bmp, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmp, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         picHome.Image = bmp
 
     End Sub
@@ -156,7 +156,7 @@ Public Class frmMenuHelpData
         Dim bmp As New Bitmap(picAddInfo.Width, picAddInfo.Height)
         Dim grfx As Graphics = Graphics.FromImage(bmp)
 
-        drawiconbutton(bmp, buttonstate, lang.keyrefs(39), 8, True, buttoncolouropt)
+        drawiconbutton(bmp, buttonstate, lang.keyrefs(39), MENUICONS_INFO, True, buttoncolouropt)
         picAddInfo.Image = bmp
 
     End Sub
@@ -315,7 +315,7 @@ Public Class frmMenuHelpData
 
 
     Private Sub picPrint_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picPrint.MouseDown
-        drawiconbutton(picPrint, ButtonState.down, lang.keyrefs(5), 10, True, buttoncolouropt)
+        drawiconbutton(picPrint, ButtonState.down, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
     End Sub
 
     Private Sub picPrint_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _
@@ -330,7 +330,7 @@ Public Class frmMenuHelpData
         ' With all storage disabled nothing is printed or saved. The button is still redrawn up
         ' because MouseDown left it drawn down.
         If config.record.mode = RECORDINGMODE.nostoragealldisabled Then
-            drawiconbutton(picPrint, ButtonState.up, lang.keyrefs(5), 10, True, buttoncolouropt)
+            drawiconbutton(picPrint, ButtonState.up, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
             Exit Sub
         End If
 
@@ -412,7 +412,7 @@ Public Class frmMenuHelpData
             msgpopup.showdialog(lang.names(4), lang.dialogs(431), lang.keyrefs(16), MENUSGN.info, False, False, False)
         End If
 
-        drawiconbutton(picPrint, ButtonState.up, lang.keyrefs(5), 10, True, buttoncolouropt)
+        drawiconbutton(picPrint, ButtonState.up, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
 
         ' If a return to the measurement display is flagged, close this form once printing is
         ' finished.

@@ -18,7 +18,7 @@ Public Class frmMenuMaintenanceService
         'Get a gfx context for the bitmap
         Dim gfxQuit As Graphics = Graphics.FromImage(bmQuit)
         'Draw the button into the bitmap, then draw that to the picture box
-        drawiconbutton(bmQuit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmQuit, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         gfxQuit.Dispose()
         replaceimage(picQuit, bmQuit)
     End Sub
@@ -30,7 +30,7 @@ Public Class frmMenuMaintenanceService
         'Get a gfx context for the bitmap
         Dim gfxHome As Graphics = Graphics.FromImage(bmHome)
         'Draw the button into the bitmap, then draw that to the picture box
-        drawiconbutton(bmHome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmHome, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         gfxHome.Dispose()
         replaceimage(picHome, bmHome)
     End Sub
@@ -39,7 +39,7 @@ Public Class frmMenuMaintenanceService
         'Only update button if not in standby mode
         If standbymode = False Then
             ' In standby the Print button is neither drawn nor visible.
-            drawiconbutton(picPrint, buttonstate, lang.keyrefs(5), 10, True, buttoncolouropt)
+            drawiconbutton(picPrint, buttonstate, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
         End If
     End Sub
 
@@ -248,7 +248,7 @@ Public Class frmMenuMaintenanceService
         Me.BackColor = mainbackcolour
         picSeparator.BackColor = separatorcolor
 
-        globalheadericon = 6
+        globalheadericon = MENUICONS_TOOLS
         updateQuit(1, picQuit)
         updateHome(1, picHome)
         updatePrint(1)
