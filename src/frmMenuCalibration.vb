@@ -133,11 +133,11 @@ Public Class frmMenuCalibration
             picPanel.SetBounds(16, 94, 448, 200)
             picCancel.SetBounds(16, 708, 448, 76)
             Controls.AddRange(New Control() {picHeader, picPanel, picCancel})
-            AddHandler picCancel.MouseDown, Sub(s As Object, e As MouseEventArgs) drawcancel(2)
+            AddHandler picCancel.MouseDown, Sub(s As Object, e As MouseEventArgs) drawcancel(BUTTON_DOWN)
             AddHandler picCancel.MouseUp, Sub(s As Object, e As MouseEventArgs) cancelread()
             AddHandler KeyUp, Sub(s As Object, e As KeyEventArgs) If e.KeyCode = Keys.Escape Then cancelread()
             AddHandler Load, Sub(s As Object, e As EventArgs)
-                                 drawcancel(1)
+                                 drawcancel(BUTTON_UP)
                                  timerPoll_Tick(Nothing, Nothing)
                                  timerPoll.Interval = 250
                                  timerPoll.Enabled = True
@@ -145,14 +145,14 @@ Public Class frmMenuCalibration
         End Sub
 
         Private Sub drawcancel(ByVal state As Integer)
-            drawiconbutton(picCancel, If(cancelled, 0, state), lang.keyrefs(17), MENUICONS_REDCROSS, True, buttoncolouropt)
+            drawiconbutton(picCancel, If(cancelled, BUTTON_DISABLED, state), lang.keyrefs(17), MENUICONS_REDCROSS, True, buttoncolouropt)
         End Sub
 
         Private Sub cancelread()
             If cancelled Then Exit Sub
             cancelled = True
             galravelfullread.cancel = True
-            drawcancel(0)
+            drawcancel(BUTTON_DISABLED)
         End Sub
 
         Private Sub timerPoll_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timerPoll.Tick

@@ -53,9 +53,9 @@ Public Class frmMenuCalibrationReport
 
         picSeparator.BackColor = separatorcolor
 
-        Call updateQuit(1, picQuit)
-        Call updateHome(1, picHome)
-        Call drawiconbutton(picPrint, 1, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
+        Call updateQuit(BUTTON_UP, picQuit)
+        Call updateHome(BUTTON_UP, picHome)
+        Call drawiconbutton(picPrint, BUTTON_UP, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
 
 
         ' update and print header only once
@@ -103,21 +103,21 @@ Public Class frmMenuCalibrationReport
     End Sub
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
 
-        Call updateQuit(2, picQuit)
+        Call updateQuit(BUTTON_DOWN, picQuit)
 
     End Sub
     Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
     Private Sub picHome_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseDown
-        Call updateHome(2, picHome)
+        Call updateHome(BUTTON_DOWN, picHome)
     End Sub
     Private Sub picHome_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseUp
         menus.quittomeasurementdisplay = True
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
     Private Sub picPrint_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picPrint.MouseDown
-        Call drawiconbutton(picPrint, 2, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
+        Call drawiconbutton(picPrint, BUTTON_DOWN, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
 
     End Sub
 
@@ -138,7 +138,7 @@ Public Class frmMenuCalibrationReport
         ' released state.
         If config.record.mode = 0 Or config.record.mode = 2 Then
 
-            Call drawiconbutton(picPrint, 1, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
+            Call drawiconbutton(picPrint, BUTTON_UP, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
         Else
 
             If printerthere() Then
@@ -261,7 +261,7 @@ Public Class frmMenuCalibrationReport
                 Me.Refresh()
 
             End If
-            Call drawiconbutton(picPrint, 1, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
+            Call drawiconbutton(picPrint, BUTTON_UP, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
 
             ' If the flag is set by the time printing ends, the form closes at once instead of
             ' staying open.

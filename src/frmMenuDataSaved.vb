@@ -199,7 +199,7 @@ Partial Public Class frmMenuDataSaved
         updatelabStatus()
 
         'Update the Up and Down Buttons
-        updateButtons(0)
+        updateButtons(BUTTON_DISABLED)
 
         'Update the header
         timerUpdateHeader_Tick(sender, e)
@@ -302,7 +302,7 @@ Partial Public Class frmMenuDataSaved
         updatelabStatus()
 
         'Update Buttons
-        updateButtons(1)
+        updateButtons(BUTTON_UP)
 
     End Sub
 
@@ -413,7 +413,7 @@ Partial Public Class frmMenuDataSaved
         ' MouseUp acts only when buttondown is set. A release without a press on this form, since
         ' Load reset the flag, does not close it.
         buttondown = True
-        updateQuit(2)
+        updateQuit(BUTTON_DOWN)
     End Sub
 
     Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp
@@ -422,7 +422,7 @@ Partial Public Class frmMenuDataSaved
 
     Private Sub picHome_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseDown
         buttondown = True
-        updateHome(2)
+        updateHome(BUTTON_DOWN)
     End Sub
 
     Private Sub picHome_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseUp
@@ -438,7 +438,7 @@ Partial Public Class frmMenuDataSaved
     Private Sub picUp_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picUp.MouseDown
         timerUpHeld.Interval = 1000
         timerUpHeld.Enabled = True
-        updateUp(2)
+        updateUp(BUTTON_DOWN)
     End Sub
 
     Private Sub picUp_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picUp.MouseUp
@@ -451,13 +451,13 @@ Partial Public Class frmMenuDataSaved
             moveup()
             timerCloseDatabase.Enabled = True
         End If
-        updateUp(1)
+        updateUp(BUTTON_UP)
     End Sub
 
     Private Sub picDown_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picDown.MouseDown
         timerDownHeld.Interval = 1000
         timerDownHeld.Enabled = True
-        updateDown(2)
+        updateDown(BUTTON_DOWN)
     End Sub
 
     Private Sub picDown_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picDown.MouseUp
@@ -468,7 +468,7 @@ Partial Public Class frmMenuDataSaved
             movedown()
             timerCloseDatabase.Enabled = True
         End If
-        updateDown(1)
+        updateDown(BUTTON_UP)
     End Sub
 
     Private Sub moveup()
@@ -647,7 +647,7 @@ Partial Public Class frmMenuDataSaved
 #End Region
 
     Private Sub picOption_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picOption.MouseDown
-        updateOption(2)
+        updateOption(BUTTON_DOWN)
     End Sub
 
     Private Sub picOption_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picOption.MouseUp
@@ -722,7 +722,7 @@ Partial Public Class frmMenuDataSaved
 
         End If
 
-        updateOption(1)
+        updateOption(BUTTON_UP)
         timerCheckRFID.Enabled = True
 
         'Quit to Measurement Display
@@ -779,7 +779,7 @@ Partial Public Class frmMenuDataSaved
     End Sub
 
     Private Sub picView_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picView.MouseDown
-        updateView(2)
+        updateView(BUTTON_DOWN)
     End Sub
 
     Private Sub picView_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picView.MouseUp
@@ -801,7 +801,7 @@ Partial Public Class frmMenuDataSaved
         If menus.quittomeasurementdisplay = True Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
         Else
-            updateView(1)
+            updateView(BUTTON_UP)
         End If
     End Sub
 
@@ -817,7 +817,7 @@ Partial Public Class frmMenuDataSaved
         'Populate results
         populateresultlist()
         updatelabStatus()
-        updateButtons(1)
+        updateButtons(BUTTON_UP)
         'Hide popup
         picPopup.Visible = False
     End Sub

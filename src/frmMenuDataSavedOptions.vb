@@ -241,11 +241,11 @@ Public Class frmMenuDataSavedOptions
                 MenuActions()
                 noclickevent = True
             End If
-            menus.picMenuUpDown(sender, 2)
+            menus.picMenuUpDown(sender, BUTTON_DOWN)
         ElseIf itemnumber = -1 Then
-            updateQuitButton(2, picQuit)
+            updateQuitButton(BUTTON_DOWN, picQuit)
         ElseIf itemnumber = -2 Then
-            updateHomeButton(2, picHome)
+            updateHomeButton(BUTTON_DOWN, picHome)
         End If
     End Sub
 
@@ -254,11 +254,11 @@ Public Class frmMenuDataSavedOptions
 
         If itemnumber >= 0 And itemnumber <> 99 Then
             'pressed an item in the menu
-            menus.picMenuUpDown(sender, 1)
+            menus.picMenuUpDown(sender, BUTTON_UP)
         ElseIf itemnumber = -1 Then
-            updateQuitButton(1, picQuit)
+            updateQuitButton(BUTTON_UP, picQuit)
         ElseIf itemnumber = -2 Then
-            updateHomeButton(1, picHome)
+            updateHomeButton(BUTTON_UP, picHome)
         End If
     End Sub
 

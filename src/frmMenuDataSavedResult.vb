@@ -19,7 +19,7 @@ Public Class frmMenuDataSavedResult
     End Function
 
     Protected Overrides Sub startdialog()
-        drawprint(1)
+        drawprint(BUTTON_UP)
         drawresult()
     End Sub
 
@@ -29,7 +29,7 @@ Public Class frmMenuDataSavedResult
 
     ''' <summary>State 2 draws Print pressed, 1 released; it is disabled without a printer.</summary>
     Private Sub drawprint(ByVal state As Integer)
-        drawiconbutton(picPrint, If(config.record.printer = 0, 0, state), lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
+        drawiconbutton(picPrint, If(config.record.printer = 0, BUTTON_DISABLED, state), lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
     End Sub
 
     Private Sub drawresult()
@@ -63,17 +63,17 @@ Public Class frmMenuDataSavedResult
     End Sub
 
     Private Sub picPrint_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picPrint.MouseDown
-        drawprint(2)
+        drawprint(BUTTON_DOWN)
     End Sub
 
     Private Sub picPrint_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picPrint.MouseUp
-        drawprint(1)
+        drawprint(BUTTON_UP)
         printresult()
         If menus.quittomeasurementdisplay Then DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
     Private Sub frmMenuDataSavedResult_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
-        If e.KeyCode = Keys.Enter Then drawprint(2)
+        If e.KeyCode = Keys.Enter Then drawprint(BUTTON_DOWN)
     End Sub
 
     Private Sub frmMenuDataSavedResult_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyUp

@@ -86,12 +86,12 @@ Public Class frmMenuDataSyslog
         labStatus.ForeColor = sbtextonform.Color
 
         updatelabStatus()
-        updateQuit(1, picQuit)
-        updateHome(1, picHome)
-        updateUp(1)
-        updateDown(1)
-        updateOption(1)
-        updateView(1)
+        updateQuit(BUTTON_UP, picQuit)
+        updateHome(BUTTON_UP, picHome)
+        updateUp(BUTTON_UP)
+        updateDown(BUTTON_UP)
+        updateOption(BUTTON_UP)
+        updateView(BUTTON_UP)
 
         ' Init timerUpdateHeader
 
@@ -430,7 +430,7 @@ Public Class frmMenuDataSyslog
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
 
-        updateQuit(2, picQuit)
+        updateQuit(BUTTON_DOWN, picQuit)
 
     End Sub
 
@@ -443,7 +443,7 @@ Public Class frmMenuDataSyslog
 
     Private Sub picHome_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseDown
 
-        updateHome(2, picHome)
+        updateHome(BUTTON_DOWN, picHome)
 
     End Sub
 
@@ -462,7 +462,7 @@ Public Class frmMenuDataSyslog
         ' moves exactly one row.
         timerUpHeld.Interval = 1000
         timerUpHeld.Enabled = True
-        updateUp(2)
+        updateUp(BUTTON_DOWN)
 
     End Sub
 
@@ -470,7 +470,7 @@ Public Class frmMenuDataSyslog
 
         timerUpHeld.Enabled = False
         uppressed()
-        updateUp(1)
+        updateUp(BUTTON_UP)
 
     End Sub
 
@@ -478,7 +478,7 @@ Public Class frmMenuDataSyslog
 
         timerDownHeld.Interval = 1000
         timerDownHeld.Enabled = True
-        updateDown(2)
+        updateDown(BUTTON_DOWN)
 
     End Sub
 
@@ -486,14 +486,14 @@ Public Class frmMenuDataSyslog
 
         timerDownHeld.Enabled = False
         downpressed()
-        updateDown(1)
+        updateDown(BUTTON_UP)
 
     End Sub
 
 
     Private Sub picOption_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picOption.MouseDown
 
-        updateOption(2)
+        updateOption(BUTTON_DOWN)
 
     End Sub
 
@@ -548,7 +548,7 @@ Public Class frmMenuDataSyslog
             Me.DialogResult = Windows.Forms.DialogResult.OK
         Else
             If frmMenuDataSyslogOptions.repopulatelist = True Then populateeventslist()
-            updateOption(1)
+            updateOption(BUTTON_UP)
 
             If frmMenuDataSyslogOptions.exporttousb = True Then
                 ' Repaints the form before the export starts, so the screen is current while it
@@ -562,7 +562,7 @@ Public Class frmMenuDataSyslog
 
     Private Sub picView_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picView.MouseDown
 
-        updateView(2)
+        updateView(BUTTON_DOWN)
 
     End Sub
 
@@ -585,7 +585,7 @@ Public Class frmMenuDataSyslog
         If menus.quittomeasurementdisplay = True Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
         Else
-            updateView(1)
+            updateView(BUTTON_UP)
         End If
 
     End Sub

@@ -22,8 +22,8 @@ Public Class frmMenuDataSyslogEvent
 
         picSeparator.BackColor = separatorcolor
 
-        updateQuit(1, picQuit)
-        updateHome(1, picHome)
+        updateQuit(BUTTON_UP, picQuit)
+        updateHome(BUTTON_UP, picHome)
 
         ' Draw the header once now so it appears at once instead of after the first one-second
         ' tick.
@@ -131,7 +131,7 @@ Public Class frmMenuDataSyslogEvent
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
-        updateQuit(2, picQuit)
+        updateQuit(BUTTON_DOWN, picQuit)
     End Sub
 
     Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp
@@ -139,7 +139,7 @@ Public Class frmMenuDataSyslogEvent
     End Sub
 
     Private Sub picHome_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseDown
-        updateHome(2, picHome)
+        updateHome(BUTTON_DOWN, picHome)
     End Sub
 
     Private Sub picHome_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseUp

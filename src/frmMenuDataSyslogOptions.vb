@@ -283,22 +283,22 @@ Public Class frmMenuDataSyslogOptions
                 MenuActions()
                 noclickevent = True
             End If
-            globals.menus.picMenuUpDown(CType(sender, PictureBox), 2)
+            globals.menus.picMenuUpDown(CType(sender, PictureBox), globals.BUTTON_DOWN)
         ElseIf itemnumber = -1 Then
-            updateQuitButton(2, Me.picQuit)
+            updateQuitButton(globals.BUTTON_DOWN, Me.picQuit)
         ElseIf itemnumber = -2 Then
-            updateHomeButton(2, Me.picHome)
+            updateHomeButton(globals.BUTTON_DOWN, Me.picHome)
         End If
     End Sub
 
     Private Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles picMenu0.MouseUp, picMenu1.MouseUp, picMenu2.MouseUp, picMenu3.MouseUp, picMenu4.MouseUp, picMenu5.MouseUp, picMenu6.MouseUp, picQuit.MouseUp, picHome.MouseUp
         Dim itemnumber As Integer = globals.menus.buttonid(sender)
         If itemnumber >= 0 And itemnumber <> 99 Then
-            globals.menus.picMenuUpDown(CType(sender, PictureBox), 1)
+            globals.menus.picMenuUpDown(CType(sender, PictureBox), globals.BUTTON_UP)
         ElseIf itemnumber = -1 Then
-            updateQuitButton(1, Me.picQuit)
+            updateQuitButton(globals.BUTTON_UP, Me.picQuit)
         ElseIf itemnumber = -2 Then
-            updateHomeButton(1, Me.picHome)
+            updateHomeButton(globals.BUTTON_UP, Me.picHome)
         End If
 
 

@@ -44,7 +44,7 @@ Public Class frmMenuMaintenanceService
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
-        updateQuit(2, picQuit)
+        updateQuit(BUTTON_DOWN, picQuit)
     End Sub
 
     Private Sub picQuit_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp
@@ -53,7 +53,7 @@ Public Class frmMenuMaintenanceService
     End Sub
 
     Private Sub picHome_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseDown
-        updateHome(2, picHome)
+        updateHome(BUTTON_DOWN, picHome)
     End Sub
 
     Private Sub picHome_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseUp
@@ -63,7 +63,7 @@ Public Class frmMenuMaintenanceService
     End Sub
 
     Private Sub picPrint_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picPrint.MouseDown
-        updatePrint(2)
+        updatePrint(BUTTON_DOWN)
     End Sub
 
     Private Sub picPrint_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picPrint.MouseUp
@@ -74,7 +74,7 @@ Public Class frmMenuMaintenanceService
         ' Printing is refused in standby and when data logging is off or cyclic; the button is
         ' still redrawn up because MouseDown drew it pressed.
         If standbymode Or config.record.mode = enumdatalogmode.off Or config.record.mode = enumdatalogmode.cyclic Then
-            updatePrint(1)
+            updatePrint(BUTTON_UP)
             Exit Sub
         End If
         If config.record.printer = enumprinters.pdf Then
@@ -136,7 +136,7 @@ Public Class frmMenuMaintenanceService
         End If
         ' The confirmation is shown only when the PDF or printer output reported success.
         If printresult Then msgpopup.showdialog(lang.names(289), lang.dialogs(431), lang.keyrefs(16), 2, False, False, False)
-        updatePrint(1)
+        updatePrint(BUTTON_UP)
         ' If the home flag is set by this point, the form closes after printing instead of staying
         ' open.
         If menus.quittomeasurementdisplay Then DialogResult = Windows.Forms.DialogResult.OK
@@ -249,9 +249,9 @@ Public Class frmMenuMaintenanceService
         picSeparator.BackColor = separatorcolor
 
         globalheadericon = MENUICONS_TOOLS
-        updateQuit(1, picQuit)
-        updateHome(1, picHome)
-        updatePrint(1)
+        updateQuit(BUTTON_UP, picQuit)
+        updateHome(BUTTON_UP, picHome)
+        updatePrint(BUTTON_UP)
         ' Draws the header at once so it is not blank for the first second before the timer fires.
         Call timerUpdateHeader_Tick(sender, e)
         timerUpdateHeader.Interval = 1000
