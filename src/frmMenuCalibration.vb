@@ -17,9 +17,9 @@ Public Class frmMenuCalibration
         menus.item(0).setup(lang.names(694), 0, "", 0)
         menus.item(1).setup(lang.dialogs(110), 0, "", 0)
         If config.calib.warningfreq = 0 Then
-            menus.item(2).setup(lang.names(690), 1, lang.values(2), 0)
+            menus.item(2).setup(lang.names(690), classmenu.menuflags.value, lang.values(2), 0)
         Else
-            menus.item(2).setup(lang.names(690), 1, config.calib.warningfreq.ToString & " " & lang.names(692), 0)
+            menus.item(2).setup(lang.names(690), classmenu.menuflags.value, config.calib.warningfreq.ToString & " " & lang.names(692), 0)
         End If
         menus.count = 3
         globalheadericon = MENUICONS_CALIB

@@ -11,7 +11,7 @@ Public Class frmMenuData
         menus.item(0).setup(lang.names(13), 0, "", 0)
         menus.item(1).setup(lang.names(196), 0, "", 0)
         ' Flag 4 greys the row out when there is nothing to export.
-        menus.item(2).setup(lang.names(688), If(pdfoutput.localfilesavailable, 0, 4), "", 0)
+        menus.item(2).setup(lang.names(688), If(pdfoutput.localfilesavailable, 0, classmenu.menuflags.disabled), "", 0)
         menus.item(3).setup(lang.names(689), 0, "", 0)
         menus.count = 4
         globalheadericon = MENUICONS_DATA

@@ -101,7 +101,7 @@ Public Class frmMenuDataSavedOptions
     Public Sub SetupMenuItems(Optional ByVal init As Boolean = False)
         'setup menu items
 
-        menus.item(0).setup(lang.names(256), 1, "", 0)
+        menus.item(0).setup(lang.names(256), classmenu.menuflags.value, "", 0)
         menus.item(1).setup(lang.names(232), 0, "", 0)
         menus.item(2).setup(lang.names(233), 0, "", 0)
         ' Only 3 items exist, so picMenu3 to picMenu6 stay hidden and only digit keys 1 to 3

@@ -105,8 +105,8 @@ Public Class frmMenuDataSyslogOptions
     End Sub
 
     Sub SetupMenuItems(Optional ByVal init As Boolean = False)
-        globals.menus.item(0).setup(globals.lang.names(203), 3, "", 0)
-        globals.menus.item(1).setup(globals.lang.names(204), 1, "", 0)
+        globals.menus.item(0).setup(globals.lang.names(203), classmenu.menuflags.value Or classmenu.menuflags.showoptions, "", 0)
+        globals.menus.item(1).setup(globals.lang.names(204), classmenu.menuflags.value, "", 0)
         globals.menus.item(2).setup(globals.lang.names(232), 0, "", 0)
         globals.menus.count = 3
 
@@ -133,13 +133,13 @@ Public Class frmMenuDataSyslogOptions
         End If
         ' Flag bit 4 makes menu_KeyUp ignore Enter, Left/Right and digit keys on the item.
         If Me.repopulatelist Then
-            globals.menus.item(2).flags = 4 ' empty or full of values
-            globals.menus.item(3).flags = 4 ' empty or full of values
+            globals.menus.item(2).flags = classmenu.menuflags.disabled ' empty or full of values
+            globals.menus.item(3).flags = classmenu.menuflags.disabled ' empty or full of values
         End If
 
 
         If Me.repopulatelist Then
-            globals.menus.item(2).flags = 4 ' empty or full of values
+            globals.menus.item(2).flags = classmenu.menuflags.disabled ' empty or full of values
         End If
     End Sub
 
@@ -381,7 +381,7 @@ Public Class frmMenuDataSyslogOptions
 
             Case Keys.Enter
                 ' Enter is ignored on items with flag bit 4.
-                If (globals.menus.item(globals.menus.curpos).flags And 4) = 0 Then
+                If (globals.menus.item(globals.menus.curpos).flags And classmenu.menuflags.disabled) = 0 Then
                     globals.menus.action = classmenu.menuaction.selected
                     MenuActions()
                 End If
@@ -389,14 +389,14 @@ Public Class frmMenuDataSyslogOptions
 
             Case Keys.Left
                 ' Left/Right act only on items that have bit 2 and lack bit 4.
-                If (globals.menus.item(globals.menus.curpos).flags And 2) <> 0 And Not ((globals.menus.item(globals.menus.curpos).flags And 4) <> 0) Then
+                If (globals.menus.item(globals.menus.curpos).flags And classmenu.menuflags.showoptions) <> 0 And Not ((globals.menus.item(globals.menus.curpos).flags And classmenu.menuflags.disabled) <> 0) Then
                     globals.menus.action = classmenu.menuaction.left
                     MenuActions()
                     globals.menus.drawbuttons(Me.picQuit, Me.picHome, Me.picMenuItems, 0)
 
                 End If
             Case Keys.Right
-                If (globals.menus.item(globals.menus.curpos).flags And 2) <> 0 And Not ((globals.menus.item(globals.menus.curpos).flags And 4) <> 0) Then
+                If (globals.menus.item(globals.menus.curpos).flags And classmenu.menuflags.showoptions) <> 0 And Not ((globals.menus.item(globals.menus.curpos).flags And classmenu.menuflags.disabled) <> 0) Then
                     globals.menus.action = classmenu.menuaction.right
                     MenuActions()
                     globals.menus.drawbuttons(Me.picQuit, Me.picHome, Me.picMenuItems, 0)
@@ -411,7 +411,7 @@ Public Class frmMenuDataSyslogOptions
                 globals.menus.drawbuttons(Me.picQuit, Me.picHome, Me.picMenuItems, 0)
 
             Case Keys.D0, Keys.D1, Keys.D2, Keys.D3, Keys.D4, Keys.D5, Keys.D6, Keys.D7, Keys.D8, Keys.D9
-                If e.KeyCode - Keys.D0 <= globals.menus.count And Not ((globals.menus.item(globals.menus.curpos).flags And 4) <> 0) Then
+                If e.KeyCode - Keys.D0 <= globals.menus.count And Not ((globals.menus.item(globals.menus.curpos).flags And classmenu.menuflags.disabled) <> 0) Then
                     MenuActions()
                 End If
 

@@ -21,7 +21,7 @@ Public Class frmMenuDataSyslogOptionsFilter
         menus.title = lang.names(204)
         For i As Integer = 0 To 5
             ' Names 680-685 follow the bit order; values(2)/(3) are the off/on labels.
-            menus.item(i).setup(lang.names(680 + i), 3, lang.values(2 + ((filter >> i) And 1)), 0)
+            menus.item(i).setup(lang.names(680 + i), classmenu.menuflags.value Or classmenu.menuflags.showoptions, lang.values(2 + ((filter >> i) And 1)), 0)
         Next
         menus.count = 6
         globalheadericon = globalicons.settings
