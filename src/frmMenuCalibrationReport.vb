@@ -136,20 +136,20 @@ Public Class frmMenuCalibrationReport
 
         ' In modes 0 and 2 nothing is printed or saved; the button is only drawn back in its
         ' released state.
-        If config.record.mode = 0 Or config.record.mode = 2 Then
+        If config.record.mode = classrecord.resultstoragetype.turnedoff Or config.record.mode = classrecord.resultstoragetype.saved_results Then
 
             Call drawiconbutton(picPrint, BUTTON_UP, lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
         Else
 
             If printerthere() Then
-                If config.record.printer = 3 Then
+                If config.record.printer = classrecord.printertype.pdf Then
                     ' Printer setting 3 writes a PDF instead of printing. The file name is the
                     ' serial number, the date and time as yyMMdd_HHmmss, then "_CalibReport.pdf".
                     pdfoutput.outputcalibreport("", instrument.serialno & "_" & Now.ToString("yyMMdd_HHmmss") & "_CalibReport.pdf")
 
                 Else
                     ' if network printer open connection here
-                    If config.record.printer = 4 Then
+                    If config.record.printer = classrecord.printertype.network Then
                         ' The network connection opens before any text is sent and is closed only
                         ' after the form feed. Any early exit between the two would leave it open.
                         opennetworkprinterconnection(config.record.printeripaddress)
@@ -250,7 +250,7 @@ Public Class frmMenuCalibrationReport
                     sendformfeedtoprinter(config.record.printer)
 
                     ' if network printer close connection 
-                    If config.record.printer = 4 Then
+                    If config.record.printer = classrecord.printertype.network Then
                         closenetworkprinterconnection()
                     End If
                 End If

@@ -29,7 +29,7 @@ Public Class frmMenuDataSavedResult
 
     ''' <summary>State 2 draws Print pressed, 1 released; it is disabled without a printer.</summary>
     Private Sub drawprint(ByVal state As Integer)
-        drawiconbutton(picPrint, If(config.record.printer = 0, BUTTON_DISABLED, state), lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
+        drawiconbutton(picPrint, If(config.record.printer = classrecord.printertype.none, BUTTON_DISABLED, state), lang.keyrefs(5), MENUICONS_PRINT, True, buttoncolouropt)
     End Sub
 
     Private Sub drawresult()
@@ -53,7 +53,7 @@ Public Class frmMenuDataSavedResult
 
     Private Sub printresult()
         Dim r As classresult = frmMenuDataSaved.loadedresult
-        If config.record.printer = 0 Then Exit Sub
+        If config.record.printer = classrecord.printertype.none Then Exit Sub
         If config.record.printer = classconfig.classrecord.printertype.pdf Then
             pdfoutput.createsingle(r, "", pdfoutput.createfilename(r.average.datenum, r.batch))
         Else

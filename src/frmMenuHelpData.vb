@@ -336,7 +336,7 @@ Public Class frmMenuHelpData
 
         ' Printer setting 3 writes a PDF instead of printing. The name is the serial number, then
         ' a yyMMdd_HHmmss timestamp, then "_InformationReport.pdf".
-        If config.record.printer = 3 Then
+        If config.record.printer = classrecord.printertype.pdf Then
             printsuccess = pdfoutput.outputinstrumentinforeport("", _
                                instrument.serialno & "_" & Now.ToString("yyMMdd_HHmmss") & "_InformationReport.pdf", _
                                instrument.softwareinfo, dhcpenabled, ipadd)
