@@ -530,7 +530,7 @@ Public Class frmMenuDataSyslog
 
         timerUpdateHeader.Enabled = True
 
-        ' This reverses the packing at 619: bits 0-3 stay and bits 4-5 move back up to 6-7, so
+        ' This reverses the packing above: bits 0-3 stay and bits 4-5 move back up to 6-7, so
         ' &H35 becomes &HC5. Bits 4-5 of the stored result are always zero afterwards.
         config.record.syslogfilter = frmMenuDataSyslogOptions.filter And &HFL Or (frmMenuDataSyslogOptions.filter And (&H30L)) << 2
         config.record.syslogorder = frmMenuDataSyslogOptions.order
