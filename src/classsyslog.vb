@@ -284,7 +284,7 @@ Public Class classsyslog
     ''' </summary>
     Public Function load(ByVal index As Long, Optional ByVal leavedbopen As Boolean = False) As Boolean
         Dim noofsyslogentries As Long
-        Dim params As String = ""
+        Dim queryresult As String = ""
 
         ' Opens the syslog database only when no database is open at all.
         If SQL.SQL_Database_Filename = "" Then
@@ -293,13 +293,13 @@ Public Class classsyslog
 
         noofsyslogentries = SQL.Count("syslog", "i", "")
         If index < noofsyslogentries Then
-            SQL.Get_Text_Generic("min(i)", "syslog", "i >= 0", params) 'first index
-            noofsyslogentries = Convert.ToInt32(params)
+            SQL.Get_Text_Generic("min(i)", "syslog", "i >= 0", queryresult) 'first index
+            noofsyslogentries = Convert.ToInt32(queryresult)
             noofsyslogentries += index
-            SQL.Get_Text_Generic("type,datetime,datestr,timestr,username,text", "syslog", "i=" & noofsyslogentries.ToString, params)
+            SQL.Get_Text_Generic("type,datetime,datestr,timestr,username,text", "syslog", "i=" & noofsyslogentries.ToString, queryresult)
 
             ' The fields come back tab-separated, in the same order as the column list above.
-            Dim values() As String = params.Split(vbTab)
+            Dim values() As String = queryresult.Split(vbTab)
             Me.type = CType(Convert.ToInt32(values(0)), types)
             Me.datetime = CDate(values(1))
             Me.datestr = values(2)
@@ -339,10 +339,10 @@ Public Class classsyslog
         Dim noofrecs As Long
         Dim success, error_opening_file As Boolean
         Dim recindex, eventindex As Long
-        Dim SQL_Command As String
-        Dim params, usbdiskname As String
+        Dim wherecondition As String
+        Dim queryresult, usbdiskname As String
         Dim values() As String
-        Dim paramvalue As Integer
+        Dim typeindex As Integer
         Dim filestream As System.IO.StreamWriter
         Dim ex_dir, ex_file As Exception
 
@@ -350,10 +350,10 @@ Public Class classsyslog
         success = False
         error_opening_file = False
         filestream = Nothing
-        params = ""
-        SQL_Command = ""
+        queryresult = ""
+        wherecondition = ""
         eventindex = 0
-        paramvalue = 0
+        typeindex = 0
         recindex = 0
         eventindex = 0
         ' The row count is taken before the export starts and sets how many rows the loop writes.
@@ -407,29 +407,29 @@ Public Class classsyslog
                     drawprogress(picprogress, picboxIcon, lang.names(303) & (recindex + 1).ToString & lang.names(88) & noofrecs.ToString)
 
                     If sortorder = 0 Then
-                        SQL_Command = "(" & syslog.wheretext(filtering) & ") and i >= " & eventindex.ToString
-                        SQL.Get_Text_Generic("min(i)", "syslog", SQL_Command, params) 'next index
+                        wherecondition = "(" & syslog.wheretext(filtering) & ") and i >= " & eventindex.ToString
+                        SQL.Get_Text_Generic("min(i)", "syslog", wherecondition, queryresult) 'next index
                     Else
-                        SQL_Command = "(" & syslog.wheretext(filtering) & ") and i <= " & eventindex.ToString
-                        SQL.Get_Text_Generic("max(i)", "syslog", SQL_Command, params) 'previous index
+                        wherecondition = "(" & syslog.wheretext(filtering) & ") and i <= " & eventindex.ToString
+                        SQL.Get_Text_Generic("max(i)", "syslog", wherecondition, queryresult) 'previous index
                     End If
 
                     ' The index just found becomes the search bound. The step at the end of the
                     ' loop moves past it, so the next search finds the next matching row.
-                    eventindex = Convert.ToInt32(params)
+                    eventindex = Convert.ToInt32(queryresult)
 
-                    SQL.Get_Text_Generic("datestr,timestr,type,username,text", "syslog", "i=" & eventindex.ToString, params)
+                    SQL.Get_Text_Generic("datestr,timestr,type,username,text", "syslog", "i=" & eventindex.ToString, queryresult)
 
-                    values = params.Split(vbTab)
+                    values = queryresult.Split(vbTab)
                     ' values(2) is the type column. Types 5 and 6 map to the empty label, and
                     ' types 7 and 8 shift down to 5 and 6 to match the typetext tables.
-                    paramvalue = Convert.ToInt16(values(2))
-                    If paramvalue = 5 Or paramvalue = 6 Then
-                        paramvalue = 0
-                    ElseIf paramvalue = 7 Or paramvalue = 8 Then
-                        paramvalue -= 2
+                    typeindex = Convert.ToInt16(values(2))
+                    If typeindex = 5 Or typeindex = 6 Then
+                        typeindex = 0
+                    ElseIf typeindex = 7 Or typeindex = 8 Then
+                        typeindex -= 2
                     End If
-                    values(2) = syslog.typetext(paramvalue, True)
+                    values(2) = syslog.typetext(typeindex, True)
 
                     Try
                         ' The Index column is the row's position in the file starting from 0, not

@@ -216,17 +216,17 @@ Public Class frm_UIAlphaEntryFull
     ''' blocked.
     ''' </summary>
     Private Sub txtValue_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtValue.KeyPress
-        Dim restoutc As String
+        Dim allowedletters As String
         If alphain.allowfilerestricted Then
-            restoutc = "abcdefghijklmnopqrstuvwxyz.,#!'£$%^&*?()[]<>/0123456789+- "
+            allowedletters = "abcdefghijklmnopqrstuvwxyz.,#!'£$%^&*?()[]<>/0123456789+- "
         Else
-            restoutc = "abcdefghijklmnopqrstuvwxyz.,#!'£$%^&()[]0123456789+- "
+            allowedletters = "abcdefghijklmnopqrstuvwxyz.,#!'£$%^&()[]0123456789+- "
         End If
         If alphain.allowcase Then
-            restoutc = restoutc & restoutc.ToUpper
+            allowedletters = allowedletters & allowedletters.ToUpper
         End If
 
-        If restoutc.IndexOf(e.KeyChar) = -1 Then
+        If allowedletters.IndexOf(e.KeyChar) = -1 Then
             e.Handled = True
         End If
         If txtValue.Text.Length >= alphain.maxtextlen Then
@@ -499,12 +499,12 @@ Public Class frm_UIAlphaEntryFull
     End Sub
 
     Private Sub frmAlphaEntryFull_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        Dim myvalue As String = alphain.caption
+        Dim caption As String = alphain.caption
         Dim g As Graphics = Me.CreateGraphics
-        Dim offset As SizeF = g.MeasureString(myvalue, ftmenuvalue)
+        Dim captionlength As SizeF = g.MeasureString(caption, ftmenuvalue)
         ' The caption is right-aligned so it ends at x = 170, just left of the value box at x =
         ' 193.
-        g.DrawString(myvalue, ftmenuvalue, sbtextonform, 170 - offset.Width, 152)
+        g.DrawString(caption, ftmenuvalue, sbtextonform, 170 - captionlength.Width, 152)
         If alphain.note <> "" Then
             ' A note with a CR after its first character is drawn 21 px higher so both lines fit
             ' above the keys. A CR at index 0 counts as single-line.

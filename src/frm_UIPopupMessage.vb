@@ -221,7 +221,7 @@ Public Class frm_UIPopupMessage
         Dim g As Graphics = Graphics.FromImage(tmpbitmap)
         Dim sizef As SizeF = g.MeasureString("ty", _font)
         Dim linefound, thislinefound As Boolean
-        Dim cy, ty, lastgap As Integer
+        Dim backgroundargb, row, lastinkrow As Integer
         ' A blank line doubles the gap allowance, so the gap between paragraphs is not taken as
         ' the end of the text.
         If text.Contains(Microsoft.VisualBasic.vbCr & Microsoft.VisualBasic.vbCr) Or text.Contains(Microsoft.VisualBasic.vbCr & Microsoft.VisualBasic.vbLf) Then
@@ -231,16 +231,16 @@ Public Class frm_UIPopupMessage
         g.Clear(mainbackcolour)
         ' The reference colour is read back from the bitmap. This way it matches the stored pixel
         ' format exactly, not the colour as requested.
-        cy = tmpbitmap.GetPixel(0, 0).ToArgb ' get background color reference
+        backgroundargb = tmpbitmap.GetPixel(0, 0).ToArgb ' get background color reference
         g.DrawString(text, _font, New SolidBrush(Color.White), tmprect, New StringFormat)
 
         linefound = False
-        ty = 0
+        row = 0
         Dim x As Integer
         ' Rows are scanned downward. The last row with ink is kept, and the scan stops once a gap
         ' taller than one line height follows it.
         While Not (linefound)
-            If ty > 400 Then ' no trapped losed size arguments
+            If row > 400 Then ' no trapped losed size arguments
                 linefound = True
             Else
                 thislinefound = False
@@ -248,25 +248,25 @@ Public Class frm_UIPopupMessage
                 ' width is 356.
                 For x = 0 To width / 4 - 1
 
-                    If tmpbitmap.GetPixel(x, ty).ToArgb <> cy Then
+                    If tmpbitmap.GetPixel(x, row).ToArgb <> backgroundargb Then
                         thislinefound = True
-                        lastgap = ty
+                        lastinkrow = row
 
                         Exit For
                     End If
 
                 Next
             End If
-            ty += 1
-            If ty - lastgap > sizef.Height Then linefound = True
+            row += 1
+            If row - lastinkrow > sizef.Height Then linefound = True
 
 
         End While
 
         If text.Contains(Microsoft.VisualBasic.vbCr & Microsoft.VisualBasic.vbCr) Then
-            Return lastgap + sizef.Height / 2
+            Return lastinkrow + sizef.Height / 2
         Else
-            Return lastgap + sizef.Height
+            Return lastinkrow + sizef.Height
         End If
 
     End Function
