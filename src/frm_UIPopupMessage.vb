@@ -171,7 +171,7 @@ Public Class frm_UIPopupMessage
         If msgpopup.exitonrfid Then
             Dim rfidstring As String = ""
             ' Any successful read closes the popup. The tag text is not used here.
-            If ftdi.ReadRFID(CInt(ftdi_rfid_handle), rfidstring) Then
+            If ftdi.ReadRFID(ftdi_rfid_handle, rfidstring) Then
                 msgpopup.result = 64
                 Me.DialogResult = Windows.Forms.DialogResult.OK
             End If
