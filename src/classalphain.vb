@@ -21,9 +21,7 @@ Public Class classalphain
     Public allowfilerestricted As Boolean = True
     Public loggedinrfid As Boolean
     Public Function showdialog() As System.Windows.Forms.DialogResult
-        Dim result As System.Windows.Forms.DialogResult
         ' Opens the shared default form instance; this method never sets action itself.
-        result = My.Forms.frm_UIAlphaEntryFull.ShowDialog()
-        Return result
+        Return My.Forms.frm_UIAlphaEntryFull.ShowDialog()
     End Function
 End Class

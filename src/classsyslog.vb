@@ -200,19 +200,14 @@ Public Class classsyslog
     End Function
 
     Public Function count(Optional ByVal filter As Long = 255, Optional ByVal leaveopen As Boolean = False) As Long
-        Dim wherefilter As String
-
         ' keep handle to database open
         If Not (SQL.SQL_Database_Filename = "\SDMemory\ADP600\Databases\syslog.sdf" And SQL.SQL_Connection.State = ConnectionState.Open) Then
             SQL.DB_Open(False, "", "")
             SQL.DB_Open(True, "\SDMemory\ADP600\Databases\syslog.sdf", "<SYSLOG_DB_PASSWORD>")
         End If
 
-        ' Build filter
-        wherefilter = wheretext(filter)
-
         ' count syslog entries of the desired type
-        count = SQL.Count("syslog", "i", wherefilter)
+        count = SQL.Count("syslog", "i", wheretext(filter))
 
         ' close handle to syslog database
         If Not leaveopen Then

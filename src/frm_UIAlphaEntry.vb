@@ -143,8 +143,7 @@ Public Class frm_UIAlphaEntry
         ' cycling the digit.
         lastkeyindex = -1
         ' Adds copy of the key up bitmap over the existing down bitmap
-        Dim pic As PictureBox = returnPicAlphaXY(keyindex)
-        pic.Image = globals.bmcomqwertyup(keyindex, caseopt)
+        returnPicAlphaXY(keyindex).Image = globals.bmcomqwertyup(keyindex, caseopt)
         ' Überschreibt das letzte Zeichen im Text-Textbox mit den "aktuell gehaltene Taste" variable
         ' Overwrites the last character in the text box text with the current "key held" variable
         txtValue.Text = txtValue.Text.Substring(0, txtValue.Text.Length - 1)

@@ -321,16 +321,14 @@ Public Class frm_UIAlphaEntryFull
                 Else
                     useshift = SHIFTOPT_LOWER
                 End If
-                Dim mychar As String = keyopts(useshift, rowindex).Substring(colindex, 1)
-                keycap = mychar
+                keycap = keyopts(useshift, rowindex).Substring(colindex, 1)
             End If
         Else
             If name.Length = 8 Then
                 name = name.Substring(6, 2)
                 rowindex = CDbl(name.Substring(1, 1)) - 1
                 colindex = Asc(name.Substring(0, 1)) - 65 'ascii - uppercase A
-                Dim mychar As String = numopts(shiftopt, rowindex).Substring(colindex, 1)
-                keycap = mychar
+                keycap = numopts(shiftopt, rowindex).Substring(colindex, 1)
             End If
         End If
         Return keycap
@@ -348,8 +346,7 @@ Public Class frm_UIAlphaEntryFull
                 name = name.Substring(8, 2)
                 Dim rowindex As Byte = CDbl(name.Substring(1, 1)) - 1
                 Dim colindex As Byte = Asc(name.Substring(0, 1)) - 65 'ascii - uppercase A
-                Dim mychar As String = keyhelds(rowindex).Substring(colindex, 1)
-                keycap = mychar
+                keycap = keyhelds(rowindex).Substring(colindex, 1)
             End If
         End If
         Return keycap

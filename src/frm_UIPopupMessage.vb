@@ -317,11 +317,9 @@ Public Class frm_UIPopupMessage
         picHeader.Image = headerbitmap
     End Sub
     Private Sub picOption_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picOption0.MouseDown, picOption1.MouseDown, picOption2.MouseDown
-        Dim ob As PictureBox
         Dim optionnumber As Integer
 
-        ob = CType(sender, PictureBox)
-        optionnumber = ob.Tag
+        optionnumber = CType(sender, PictureBox).Tag
 
         Select Case optionnumber
             Case 0
@@ -335,11 +333,9 @@ Public Class frm_UIPopupMessage
 
     End Sub
     Private Sub picOption_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picOption0.MouseUp, picOption1.MouseUp, picOption2.MouseUp
-        Dim ob As PictureBox
         Dim optionnumber As Integer
 
-        ob = CType(sender, PictureBox)
-        optionnumber = ob.Tag
+        optionnumber = CType(sender, PictureBox).Tag
 
         Select Case optionnumber
             Case 0
