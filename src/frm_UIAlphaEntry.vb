@@ -61,11 +61,11 @@ Public Class frm_UIAlphaEntry
         bmcase = New Bitmap(picCase.Width, picCase.Height)
         bmbackspace = New Bitmap(picBackspace.Width, picBackspace.Height)
         bmselect = New Bitmap(picSelect.Width, picSelect.Height)
-        updateQuitButton(1)
-        updateHomeButton(1)
-        globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), 25, 1, True)  ' "Select"
-        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, 1, True)  ' "Back"
-        updateCase(1)
+        updateQuitButton(BUTTON_UP)
+        updateHomeButton(BUTTON_UP)
+        globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), 25, BUTTON_UP, True)  ' "Select"
+        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, BUTTON_UP, True)  ' "Back"
+        updateCase(BUTTON_UP)
         picBackspace.Image = bmbackspace
         picSelect.Image = bmselect
         ' Format the value text box.
@@ -162,7 +162,7 @@ Public Class frm_UIAlphaEntry
     Private Sub timerBackspaceHeld_Tick() Handles timerBackspaceHeld.Tick
         timerBackspaceHeld.Enabled = False
         ' Up the delete button.
-        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, 1, True)
+        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, BUTTON_UP, True)
         picBackspace.Image = bmbackspace
         ' Empty the text box.
         txtValue.Text = ""
@@ -404,14 +404,14 @@ Public Class frm_UIAlphaEntry
 
     Private Sub picCase_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picCase.MouseDown
         If globals.alphain.allowcase Then
-            updateCase(2)
+            updateCase(BUTTON_DOWN)
         End If
     End Sub
 
     Private Sub picCase_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picCase.MouseUp
         ' Changes between Upper and lower case (toggle).
         If globals.alphain.allowcase Then
-            updateCase(1)
+            updateCase(BUTTON_UP)
             ' caseopt toggles 0 (upper) and 1 (lower) by wrapping 2 back to 0.
             caseopt += 1
             If caseopt = 2 Then
@@ -423,7 +423,7 @@ Public Class frm_UIAlphaEntry
     End Sub
 
     Private Sub picSelect_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picSelect.MouseDown
-        globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), 25, 2, True)  ' "Select"
+        globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), 25, BUTTON_DOWN, True)  ' "Select"
         picSelect.Image = bmselect
     End Sub
 
@@ -451,13 +451,13 @@ Public Class frm_UIAlphaEntry
             ' Stopping the timer here keeps it from firing after a refused select.
             timerKeyTimeout.Enabled = False
             ' Up the button.
-            globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), 25, 1, True)
+            globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), 25, BUTTON_UP, True)
             picSelect.Image = bmselect
         End If
     End Sub
 
     Private Sub picBackspace_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picBackspace.MouseDown
-        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, 2, True)
+        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, BUTTON_DOWN, True)
         picBackspace.Image = bmbackspace
         ifdefault()
         ' The next key press starts a new character.
@@ -473,14 +473,14 @@ Public Class frm_UIAlphaEntry
     End Sub
 
     Private Sub picBackspace_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picBackspace.MouseUp
-        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, 1, True)
+        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, BUTTON_UP, True)
         picBackspace.Image = bmbackspace
         ' Releasing within 1000 ms cancels the clear, so only one character is removed.
         timerBackspaceHeld.Enabled = False
     End Sub
 
     Private Sub picHome_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseDown
-        updateHomeButton(2)
+        updateHomeButton(BUTTON_DOWN)
     End Sub
 
     Private Sub picHome_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseUp
@@ -518,7 +518,7 @@ Public Class frm_UIAlphaEntry
         ' which returns to the measurement display with Cancel.
         timerQuitHeld.Interval = 1000
         timerQuitHeld.Enabled = True
-        updateQuitButton(2)
+        updateQuitButton(BUTTON_DOWN)
     End Sub
 
     Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp

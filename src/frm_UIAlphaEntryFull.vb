@@ -173,12 +173,12 @@ Public Class frm_UIAlphaEntryFull
         ' because keycaption reads them.
         hideshowbuttons()
 
-        updateQuitButton(1)
-        updateHomeButton(1)
-        updateSelectButton(1)
-        updateBackspaceButton(1)
-        updateCase(1)
-        updateCharsetButton(1)
+        updateQuitButton(BUTTON_UP)
+        updateHomeButton(BUTTON_UP)
+        updateSelectButton(BUTTON_UP)
+        updateBackspaceButton(BUTTON_UP)
+        updateCase(BUTTON_UP)
+        updateCharsetButton(BUTTON_UP)
 
         ' A full redraw also draws the hidden numeric pad and the bottom row, so both pads are
         ' ready before the first charset toggle.
@@ -357,8 +357,8 @@ Public Class frm_UIAlphaEntryFull
         Dim rowindex As Byte = 0
         Dim colindex As Byte = 0
         mychar = keycaption(sender, rowindex, colindex)
-        ' Nothing happens unless updatekey(sender, 2) returns True.
-        If updatekey(sender, 2) Then
+        ' Nothing happens unless updatekey(sender, BUTTON_DOWN) returns True.
+        If updatekey(sender, BUTTON_DOWN) Then
             keyheld = mychar
             keyheldpic = sender
             timerKeyHeld.Interval = 1000 'how long initial delay is before autorepeat starts for held key (ms)
@@ -419,9 +419,9 @@ Public Class frm_UIAlphaEntryFull
         If shiftopt = 0 And caselock = CASELOCK_OFF Then
             shiftopt = 1
             initialisekeyboard()
-            updateCase(1)
+            updateCase(BUTTON_UP)
         Else
-            updatekey(sender, 1)
+            updatekey(sender, BUTTON_UP)
         End If
     End Sub
 
@@ -439,7 +439,7 @@ Public Class frm_UIAlphaEntryFull
             Else
                 txtValue.SelectionStart = txtValue.Text.Length
             End If
-            updatekey(keyheldpic, 1)
+            updatekey(keyheldpic, BUTTON_UP)
         Else
             Dim strp As String
             Dim strf As String
@@ -457,9 +457,9 @@ Public Class frm_UIAlphaEntryFull
             If shiftopt = SHIFTOPT_UPPER And caselock = CASELOCK_OFF Then
                 shiftopt = SHIFTOPT_LOWER
                 initialisekeyboard(False)
-                updateCase(1)
+                updateCase(BUTTON_UP)
             Else
-                updatekey(keyheldpic, 1)
+                updatekey(keyheldpic, BUTTON_UP)
             End If
         End If
 
@@ -534,7 +534,7 @@ Public Class frm_UIAlphaEntryFull
     End Sub
 
     Private Sub picBackspace_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picBackspace.MouseDown
-        updateBackspaceButton(2)
+        updateBackspaceButton(BUTTON_DOWN)
         ' The first backspace on the untouched default text clears it completely.
         ifdefault(True)
         If txtValue.Text <> "" Then
@@ -549,7 +549,7 @@ Public Class frm_UIAlphaEntryFull
         ' Backspace also cancels a pending one-shot shift.
         If caselock = CASELOCK_OFF AndAlso shiftopt = 0 Then
             shiftopt = 1
-            updateCase(1)
+            updateCase(BUTTON_UP)
             initialisekeyboard()
         End If
         ' Holding backspace for 1000 ms clears the whole text; see timerBackspaceHeld_Tick.
@@ -558,7 +558,7 @@ Public Class frm_UIAlphaEntryFull
     End Sub
 
     Private Sub picBackspace_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picBackspace.MouseUp
-        updateBackspaceButton(1)
+        updateBackspaceButton(BUTTON_UP)
         timerBackspaceHeld.Enabled = False
     End Sub
 
@@ -566,7 +566,7 @@ Public Class frm_UIAlphaEntryFull
         ' The case key only does anything with allowcase or on the numeric pad, where it switches
         ' between the two numeric layouts.
         If alphain.allowcase Or charset = CHARSET_NUMBERS Then
-            updateCase(2)
+            updateCase(BUTTON_DOWN)
             ' A hold can only start caps lock from lowercase. Holding while shifted just toggles
             ' on release.
             If shiftopt = 1 Then
@@ -584,12 +584,12 @@ Public Class frm_UIAlphaEntryFull
             If caselock = CASELOCK_LOCKED Then
                 caselock = CASELOCK_OFF
                 shiftopt = SHIFTOPT_LOWER
-                updateCase(1)
+                updateCase(BUTTON_UP)
                 initialisekeyboard(True)
             ElseIf caselock = CASELOCK_OFF Then
                 ' Xor 1 swaps 0 and 1.
                 shiftopt = shiftopt Xor 1
-                updateCase(1)
+                updateCase(BUTTON_UP)
                 initialisekeyboard(True)
             Else
                 caselock = CASELOCK_LOCKED
@@ -600,7 +600,7 @@ Public Class frm_UIAlphaEntryFull
     Private Sub timerBackspaceHeld_Tick() Handles timerBackspaceHeld.Tick
         ' Fires once after a 1000 ms hold. Releasing earlier stops it in picBackspace_MouseUp.
         timerBackspaceHeld.Enabled = False
-        updateBackspaceButton(1)
+        updateBackspaceButton(BUTTON_UP)
         txtValue.Text = ""
     End Sub
 
@@ -609,7 +609,7 @@ Public Class frm_UIAlphaEntryFull
         ' Upper case is shown at once. The lock itself is confirmed when the key is released.
         caselock = CASELOCK_WAITING
         shiftopt = SHIFTOPT_UPPER
-        updateCase(1)
+        updateCase(BUTTON_UP)
         initialisekeyboard(True)
     End Sub
 
@@ -664,30 +664,30 @@ Public Class frm_UIAlphaEntryFull
     End Sub
 
     Private Sub picCharset_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picCharset.MouseDown
-        updateCharsetButton(2)
+        updateCharsetButton(BUTTON_DOWN)
     End Sub
 
     Private Sub picCharset_Mouseup(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picCharset.MouseUp
         ' Xor 1 swaps letters and numbers.
         charset = charset Xor 1
         hideshowbuttons()
-        updateCharsetButton(1)
+        updateCharsetButton(BUTTON_UP)
         If charset = CHARSET_NUMBERS Then
             ' Entering the numeric pad drops a pending one-shot shift, but not caps lock.
             If caselock <> CASELOCK_LOCKED Then
                 If shiftopt = 0 Then
                     shiftopt = 1
-                    updateCase(1)
+                    updateCase(BUTTON_UP)
                 End If
             End If
             ' Without allowcase the case key is drawn with state 1 on the numeric pad and state 0
             ' on the letter pad, where it has no effect.
             If Not alphain.allowcase Then
-                updateCase(1)
+                updateCase(BUTTON_UP)
             End If
         Else
             If Not alphain.allowcase Then
-                updateCase(0)
+                updateCase(BUTTON_DISABLED)
             End If
         End If
         initialisekeyboard(True)
@@ -698,7 +698,7 @@ Public Class frm_UIAlphaEntryFull
         Dim rowindex As Byte = 0
         Dim colindex As Byte = 0
         mychar = keycaption(sender, rowindex, colindex)
-        If updatekey(sender, 2) Then
+        If updatekey(sender, BUTTON_DOWN) Then
             ifdefault(True)
             If txtValue.Text.Length < alphain.maxtextlen Then
                 Dim spos As Integer = txtValue.SelectionStart
@@ -715,14 +715,14 @@ Public Class frm_UIAlphaEntryFull
         If shiftopt = SHIFTOPT_UPPER And caselock = CASELOCK_OFF Then
             shiftopt = SHIFTOPT_LOWER
             initialisekeyboard()
-            updateCase(1)
+            updateCase(BUTTON_UP)
         Else
-            updatekey(sender, 1)
+            updatekey(sender, BUTTON_UP)
         End If
     End Sub
 
     Private Sub picSelect_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picSelect.MouseDown
-        updateSelectButton(2)
+        updateSelectButton(BUTTON_DOWN)
     End Sub
 
     Private Sub picSelect_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picSelect.MouseUp
@@ -745,12 +745,12 @@ Public Class frm_UIAlphaEntryFull
             Me.DialogResult = Windows.Forms.DialogResult.OK
         Else
             keyindex = 0
-            updateSelectButton(1)
+            updateSelectButton(BUTTON_UP)
         End If
     End Sub
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
-        updateQuitButton(2)
+        updateQuitButton(BUTTON_DOWN)
     End Sub
 
     Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp
@@ -759,7 +759,7 @@ Public Class frm_UIAlphaEntryFull
     End Sub
 
     Private Sub picHome_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseDown
-        updateHomeButton(2)
+        updateHomeButton(BUTTON_DOWN)
     End Sub
 
     ''' <summary>

@@ -55,8 +55,8 @@ Public Class frm_UIDialogBase
             BackColor = mainbackcolour
             picSeparator.BackColor = separatorcolor
             pressed = Nothing
-            drawquithome(picQuit, 1)
-            drawquithome(picHome, 1)
+            drawquithome(picQuit, BUTTON_UP)
+            drawquithome(picHome, BUTTON_UP)
             startdialog()
             timerUpdateHeader_Tick(Nothing, Nothing)
             timerUpdateHeader.Enabled = True
@@ -81,7 +81,7 @@ Public Class frm_UIDialogBase
 
     Private Sub quithome_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picQuit.MouseDown, picHome.MouseDown
         pressed = sender
-        drawquithome(sender, 2)
+        drawquithome(sender, BUTTON_DOWN)
         timerQuitHeld.Enabled = sender Is picQuit And quitheldhome
     End Sub
 
@@ -105,7 +105,7 @@ Public Class frm_UIDialogBase
         showcursor = True
         If e.KeyCode = Keys.Escape And pressed Is Nothing Then
             pressed = If(e.Shift, picHome, picQuit)
-            drawquithome(pressed, 2)
+            drawquithome(pressed, BUTTON_DOWN)
         End If
         MyBase.OnKeyDown(e)
     End Sub

@@ -127,21 +127,21 @@ Public Class frm_UIMenuTemplate
                 MenuActions()
                 noclickevent = True
             End If
-            menus.picMenuUpDown(sender, 2)
+            menus.picMenuUpDown(sender, BUTTON_DOWN)
         ElseIf buttonid = -1 Then
-            updateQuitButton(2)
+            updateQuitButton(BUTTON_DOWN)
         ElseIf buttonid = -2 Then
-            updateHomeButton(2)
+            updateHomeButton(BUTTON_DOWN)
         End If
     End Sub
     Protected Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim buttonid As Integer = menus.buttonid(sender)
         If buttonid >= 0 And buttonid <> 99 Then
-            menus.picMenuUpDown(sender, 1)
+            menus.picMenuUpDown(sender, BUTTON_UP)
         ElseIf buttonid = -1 Then
-            updateQuitButton(1)
+            updateQuitButton(BUTTON_UP)
         ElseIf buttonid = -2 Then
-            updateHomeButton(1)
+            updateHomeButton(BUTTON_UP)
         End If
     End Sub
     Protected Sub picMenuItems_Click(ByVal sender As Object, ByVal e As System.EventArgs)

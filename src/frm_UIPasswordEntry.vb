@@ -68,7 +68,7 @@ Public Class frm_UIPasswordEntry
         pressed = -1
         pads(KEYCHANGE).Visible = showchange
         For i As Integer = 0 To KEYCHANGE
-            drawkey(i, 1)
+            drawkey(i, BUTTON_UP)
         Next
         Dim bm As New Bitmap(picCaption.Width, picCaption.Height)
         Using g As Graphics = Graphics.FromImage(bm)
@@ -127,12 +127,12 @@ Public Class frm_UIPasswordEntry
 
     Private Sub key_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
         pressed = CInt(CType(sender, PictureBox).Tag)
-        drawkey(pressed, 2)
+        drawkey(pressed, BUTTON_DOWN)
     End Sub
 
     Private Sub key_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
         Dim index As Integer = CInt(CType(sender, PictureBox).Tag)
-        drawkey(index, 1)
+        drawkey(index, BUTTON_UP)
         ' Only a key pressed on this pad counts, so the release of a held button is ignored.
         If index = pressed Then keyaction(index)
         pressed = -1

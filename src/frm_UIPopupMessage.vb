@@ -139,8 +139,8 @@ Public Class frm_UIPopupMessage
 
 
         bmquit = New Bitmap(picQuit.Width, picQuit.Height)
-        updateQuit(1, picQuit)
-        updateHome(1, picHome)
+        updateQuit(BUTTON_UP, picQuit)
+        updateHome(BUTTON_UP, picHome)
 
         If noofoptions > 0 Then bmoption0 = New Bitmap(picOption0.Width, picOption0.Height)
         If noofoptions > 1 Then bmoption1 = New Bitmap(picOption1.Width, picOption1.Height)
@@ -188,19 +188,19 @@ Public Class frm_UIPopupMessage
 
         ' The focus highlight appears only after a key has set showcursor.
         If showcursor And curpos = 0 Then
-            drawOption0(2)
+            drawOption0(BUTTON_DOWN)
         Else
-            drawOption0(1)
+            drawOption0(BUTTON_UP)
         End If
         If showcursor And curpos = 1 Then
-            drawOption1(2)
+            drawOption1(BUTTON_DOWN)
         Else
-            drawOption1(1)
+            drawOption1(BUTTON_UP)
         End If
         If showcursor And curpos = 2 Then
-            drawOption2(2)
+            drawOption2(BUTTON_DOWN)
         Else
-            drawOption2(1)
+            drawOption2(BUTTON_UP)
         End If
 
     End Sub
@@ -302,7 +302,7 @@ Public Class frm_UIPopupMessage
         ' The 27 marks that the press started on this button, so MouseUp acts only after a
         ' matching MouseDown or Escape.
         keydownvalue = 27
-        updateQuit(2, picQuit)
+        updateQuit(BUTTON_DOWN, picQuit)
     End Sub
     Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp
 
@@ -323,11 +323,11 @@ Public Class frm_UIPopupMessage
 
         Select Case optionnumber
             Case 0
-                drawOption0(2)
+                drawOption0(BUTTON_DOWN)
             Case 1
-                drawOption1(2)
+                drawOption1(BUTTON_DOWN)
             Case 2
-                drawOption2(2)
+                drawOption2(BUTTON_DOWN)
         End Select
 
 
@@ -339,11 +339,11 @@ Public Class frm_UIPopupMessage
 
         Select Case optionnumber
             Case 0
-                drawOption0(1)
+                drawOption0(BUTTON_UP)
             Case 1
-                drawOption1(1)
+                drawOption1(BUTTON_UP)
             Case 2
-                drawOption2(1)
+                drawOption2(BUTTON_UP)
         End Select
 
         ' A release on an option at or beyond the counted number gives no result.
@@ -356,7 +356,7 @@ Public Class frm_UIPopupMessage
     End Sub
     Private Sub picHome_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseDown
         keydownvalue = 27
-        updateHome(2, picHome)
+        updateHome(BUTTON_DOWN, picHome)
     End Sub
     Private Sub picHome_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseUp
         If keydownvalue = 27 Then
