@@ -63,8 +63,8 @@ Public Class frm_UIAlphaEntry
         bmselect = New Bitmap(picSelect.Width, picSelect.Height)
         updateQuitButton(BUTTON_UP)
         updateHomeButton(BUTTON_UP)
-        globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), 25, BUTTON_UP, True)  ' "Select"
-        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, BUTTON_UP, True)  ' "Back"
+        globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), MENUICONS_GREENTICK, BUTTON_UP, True)  ' "Select"
+        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), MENUICONS_BACKSPACE, BUTTON_UP, True)  ' "Back"
         updateCase(BUTTON_UP)
         picBackspace.Image = bmbackspace
         picSelect.Image = bmselect
@@ -162,7 +162,7 @@ Public Class frm_UIAlphaEntry
     Private Sub timerBackspaceHeld_Tick() Handles timerBackspaceHeld.Tick
         timerBackspaceHeld.Enabled = False
         ' Up the delete button.
-        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, BUTTON_UP, True)
+        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), MENUICONS_BACKSPACE, BUTTON_UP, True)
         picBackspace.Image = bmbackspace
         ' Empty the text box.
         txtValue.Text = ""
@@ -260,7 +260,7 @@ Public Class frm_UIAlphaEntry
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
         ' 1 = up, 2 = down
         Dim gfx As Graphics = Graphics.FromImage(bmquit)
-        globals.drawiconbutton(bmquit, buttonstate, globals.lang.keyrefs(1), 23, True, globals.buttoncolouropt)
+        globals.drawiconbutton(bmquit, buttonstate, globals.lang.keyrefs(1), globalicons.back, True, globals.buttoncolouropt)
         gfx.Dispose()
         picQuit.Image = bmquit
     End Sub
@@ -268,7 +268,7 @@ Public Class frm_UIAlphaEntry
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
         ' 1 = up, 2 = down
         Dim gfx As Graphics = Graphics.FromImage(bmhome)
-        globals.drawiconbutton(bmhome, buttonstate, globals.lang.keyrefs(35), 14, True, globals.buttoncolouropt)
+        globals.drawiconbutton(bmhome, buttonstate, globals.lang.keyrefs(35), globalicons.home, True, globals.buttoncolouropt)
         gfx.Dispose()
         picHome.Image = bmhome
     End Sub
@@ -423,7 +423,7 @@ Public Class frm_UIAlphaEntry
     End Sub
 
     Private Sub picSelect_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picSelect.MouseDown
-        globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), 25, BUTTON_DOWN, True)  ' "Select"
+        globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), MENUICONS_GREENTICK, BUTTON_DOWN, True)  ' "Select"
         picSelect.Image = bmselect
     End Sub
 
@@ -451,13 +451,13 @@ Public Class frm_UIAlphaEntry
             ' Stopping the timer here keeps it from firing after a refused select.
             timerKeyTimeout.Enabled = False
             ' Up the button.
-            globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), 25, BUTTON_UP, True)
+            globals.drawbuttonwithimageright(bmselect, globals.lang.keyrefs(8), MENUICONS_GREENTICK, BUTTON_UP, True)
             picSelect.Image = bmselect
         End If
     End Sub
 
     Private Sub picBackspace_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picBackspace.MouseDown
-        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, BUTTON_DOWN, True)
+        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), MENUICONS_BACKSPACE, BUTTON_DOWN, True)
         picBackspace.Image = bmbackspace
         ifdefault()
         ' The next key press starts a new character.
@@ -473,7 +473,7 @@ Public Class frm_UIAlphaEntry
     End Sub
 
     Private Sub picBackspace_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picBackspace.MouseUp
-        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), 24, BUTTON_UP, True)
+        globals.drawbuttonwithimageright(bmbackspace, globals.lang.keyrefs(15), MENUICONS_BACKSPACE, BUTTON_UP, True)
         picBackspace.Image = bmbackspace
         ' Releasing within 1000 ms cancels the clear, so only one character is removed.
         timerBackspaceHeld.Enabled = False

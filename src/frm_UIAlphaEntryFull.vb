@@ -774,7 +774,7 @@ Public Class frm_UIAlphaEntryFull
     Private Sub updateQuitButton(ByVal buttonstate As Integer)
         Dim g As Graphics
         g = Graphics.FromImage(bmquit)
-        drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(bmquit, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
         g.Dispose()
         picQuit.Image = bmquit
     End Sub
@@ -782,13 +782,13 @@ Public Class frm_UIAlphaEntryFull
     Private Sub updateHomeButton(ByVal buttonstate As Integer)
         Dim g As Graphics
         g = Graphics.FromImage(bmhome)
-        drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(bmhome, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
         g.Dispose()
         picHome.Image = bmhome
     End Sub
 
     Private Sub updateSelectButton(ByVal buttonstate As Integer)
-        drawbuttonwithimageright(bmselect, lang.keyrefs(8), 25, buttonstate, True)
+        drawbuttonwithimageright(bmselect, lang.keyrefs(8), MENUICONS_GREENTICK, buttonstate, True)
         picSelect.Image = bmselect
     End Sub
 
@@ -817,7 +817,7 @@ Public Class frm_UIAlphaEntryFull
     End Sub
 
     Private Sub updateBackspaceButton(ByVal buttonstate As Integer)
-        drawbuttonwithimageright(bmbackspace, lang.keyrefs(15), 24, buttonstate, True)
+        drawbuttonwithimageright(bmbackspace, lang.keyrefs(15), MENUICONS_BACKSPACE, buttonstate, True)
         picBackspace.Image = bmbackspace
     End Sub
 

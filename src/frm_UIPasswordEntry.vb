@@ -100,9 +100,9 @@ Public Class frm_UIPasswordEntry
                     g.DrawString(index.ToString, ftmenubutton, If(state = BUTTON_DISABLED, sbdisabledtext, sbenabledtext), New RectangleF(0, 0, bm.Width, bm.Height), sf)
                 End Using
             Case KEYBACK
-                drawbuttonwithimageright(bm, lang.keyrefs(15), 24, state, True)
+                drawbuttonwithimageright(bm, lang.keyrefs(15), MENUICONS_BACKSPACE, state, True)
             Case KEYENTER
-                drawbuttonwithimageright(bm, lang.keyrefs(54), 25, state, True)
+                drawbuttonwithimageright(bm, lang.keyrefs(54), MENUICONS_GREENTICK, state, True)
             Case KEYCHANGE
                 drawiconbutton(bm, state, lang.keyrefs(53), globalicons.settings, True, buttoncolouropt)
         End Select

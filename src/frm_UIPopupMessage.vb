@@ -282,7 +282,7 @@ Public Class frm_UIPopupMessage
     Private Sub updateQuit(ByVal buttonstate As Integer, ByVal picQuit As PictureBox)
         Dim tmpimage As New Bitmap(picQuit.Width, picQuit.Height)
         Dim g As Graphics = Graphics.FromImage(tmpimage)
-        drawiconbutton(tmpimage, buttonstate, lang.keyrefs(1), 23, True, buttoncolouropt)
+        drawiconbutton(tmpimage, buttonstate, lang.keyrefs(1), globalicons.back, True, buttoncolouropt)
 
         picQuit.Image = tmpimage
 
@@ -290,7 +290,7 @@ Public Class frm_UIPopupMessage
     Private Sub updateHome(ByVal buttonstate As Integer, ByVal picHome As PictureBox)
         Dim tmpimage As New Bitmap(picHome.Width, picHome.Height)
         Dim g As Graphics = Graphics.FromImage(tmpimage)
-        drawiconbutton(tmpimage, buttonstate, lang.keyrefs(35), 14, True, buttoncolouropt)
+        drawiconbutton(tmpimage, buttonstate, lang.keyrefs(35), globalicons.home, True, buttoncolouropt)
 
         picHome.Image = tmpimage
 
