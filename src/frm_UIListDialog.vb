@@ -28,9 +28,9 @@ Public Class frm_UIDialogBase
         picHeader.SetBounds(0, 0, 480, 78)
         picSeparator.SetBounds(0, 696, 480, 4)
         picQuit.SetBounds(16, 708, 216, 76)
-        picQuit.Tag = -1
+        picQuit.Tag = MENU_BUTTONID_QUIT
         picHome.SetBounds(248, 708, 216, 76)
-        picHome.Tag = -2
+        picHome.Tag = MENU_BUTTONID_HOME
         Controls.AddRange(New Control() {picHeader, picSeparator, picQuit, picHome})
         timerUpdateHeader.Interval = 1000
         timerQuitHeld.Interval = 1000

@@ -35,9 +35,9 @@ Public Class frm_UIMenuTemplate
         Me.KeyPreview = True
         picSeparator.SetBounds(0, 696, 480, 4)
         picQuit.SetBounds(16, 708, 216, 76)
-        picQuit.Tag = -1
+        picQuit.Tag = MENU_BUTTONID_QUIT
         picHome.SetBounds(248, 708, 216, 76)
-        picHome.Tag = -2
+        picHome.Tag = MENU_BUTTONID_HOME
         picHeader.SetBounds(0, 0, 480, 78)
         picMenuItems.AddRange(New PictureBox() {picMenu0, picMenu1, picMenu2, picMenu3, picMenu4, picMenu5, picMenu6})
         ' Rows are 76 pixels high with an 8 pixel gap, as in frmMenuSetup.
@@ -122,25 +122,25 @@ Public Class frm_UIMenuTemplate
     Protected Sub picMenuItems_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Dim buttonid As Integer = menus.buttonid(sender)
         noclickevent = False
-        If buttonid >= 0 And buttonid <> 99 Then
+        If buttonid >= 0 And buttonid <> MENU_BUTTONID_DISABLED Then
             If menus.valuetouched(e.X, e.Y, sender, buttonid) Then
                 MenuActions()
                 noclickevent = True
             End If
             menus.picMenuUpDown(sender, BUTTON_DOWN)
-        ElseIf buttonid = -1 Then
+        ElseIf buttonid = MENU_BUTTONID_QUIT Then
             updateQuitButton(BUTTON_DOWN)
-        ElseIf buttonid = -2 Then
+        ElseIf buttonid = MENU_BUTTONID_HOME Then
             updateHomeButton(BUTTON_DOWN)
         End If
     End Sub
     Protected Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim buttonid As Integer = menus.buttonid(sender)
-        If buttonid >= 0 And buttonid <> 99 Then
+        If buttonid >= 0 And buttonid <> MENU_BUTTONID_DISABLED Then
             menus.picMenuUpDown(sender, BUTTON_UP)
-        ElseIf buttonid = -1 Then
+        ElseIf buttonid = MENU_BUTTONID_QUIT Then
             updateQuitButton(BUTTON_UP)
-        ElseIf buttonid = -2 Then
+        ElseIf buttonid = MENU_BUTTONID_HOME Then
             updateHomeButton(BUTTON_UP)
         End If
     End Sub
@@ -149,19 +149,19 @@ Public Class frm_UIMenuTemplate
             Exit Sub
         End If
         Dim buttonid As Integer = menus.buttonid(sender)
-        If buttonid = -1 Then
+        If buttonid = MENU_BUTTONID_QUIT Then
             menus.action = classmenu.menuaction.quit
-        ElseIf buttonid = -2 Then
+        ElseIf buttonid = MENU_BUTTONID_HOME Then
             menus.action = classmenu.menuaction.quit
             menus.quittomeasurementdisplay = True
-        ElseIf buttonid <> 99 Then
+        ElseIf buttonid <> MENU_BUTTONID_DISABLED Then
             menus.curpos = buttonid
             menus.action = classmenu.menuaction.selected
         Else
             menus.curpos = 0
             menus.action = classmenu.menuaction.none
         End If
-        If buttonid <> 99 Then
+        If buttonid <> MENU_BUTTONID_DISABLED Then
             MenuActions()
         End If
     End Sub
