@@ -81,22 +81,22 @@ Public Class frm_UIAlphaEntryFull
     Private Sub frm_UIAlphaEntryFull_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim myargs As New MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
         Select Case e.KeyCode
-            Case 27 'esc
+            Case Keys.Escape 'esc
                 If e.Shift Then
                     picHome_MouseDown(sender, myargs)
                 Else
                     picQuit_MouseDown(sender, myargs)
                 End If
-            Case 13  'enter
+            Case Keys.Enter  'enter
                 picSelect_MouseDown(sender, myargs)
-            Case 8  'backspace
+            Case Keys.Back  'backspace
                 picBackspace_MouseDown(sender, myargs)
-            Case 37, 39 ' left/right arrow
+            Case Keys.Left, Keys.Right ' left/right arrow
                 ' Arrow keys keep the default text but leave default mode, putting the caret at
                 ' the start (left) or end (right) for editing.
                 If defaulttext Then
                     ifdefault(False)
-                    If e.KeyCode = 37 Then
+                    If e.KeyCode = Keys.Left Then
                         txtValue.SelectionStart = 0
                     Else
                         txtValue.SelectionStart = txtValue.Text.Length
@@ -114,15 +114,15 @@ Public Class frm_UIAlphaEntryFull
     Private Sub frm_UIAlphaEntryFull_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         Dim myargs As New MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 0, 0, 0, 0)
         Select Case e.KeyCode
-            Case 27 'esc
+            Case Keys.Escape 'esc
                 If e.Shift Then
                     picHome_MouseUp(sender, myargs)
                 Else
                     picQuit_MouseUp(sender, myargs)
                 End If
-            Case 13  'enter
+            Case Keys.Enter  'enter
                 picSelect_MouseUp(sender, myargs)
-            Case 8  'backspace
+            Case Keys.Back  'backspace
                 picBackspace_MouseUp(sender, myargs)
         End Select
     End Sub

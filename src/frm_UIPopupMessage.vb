@@ -299,14 +299,14 @@ Public Class frm_UIPopupMessage
 #End Region
 
     Private Sub picQuit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseDown
-        ' The 27 marks that the press started on this button, so MouseUp acts only after a
+        ' Keys.Escape marks that the press started on this button, so MouseUp acts only after a
         ' matching MouseDown or Escape.
-        keydownvalue = 27
+        keydownvalue = Keys.Escape
         updateQuit(BUTTON_DOWN, picQuit)
     End Sub
     Private Sub picQuit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picQuit.MouseUp
 
-        If keydownvalue = 27 Then
+        If keydownvalue = Keys.Escape Then
             msgpopup.result = 32
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
         End If
@@ -355,11 +355,11 @@ Public Class frm_UIPopupMessage
 
     End Sub
     Private Sub picHome_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseDown
-        keydownvalue = 27
+        keydownvalue = Keys.Escape
         updateHome(BUTTON_DOWN, picHome)
     End Sub
     Private Sub picHome_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picHome.MouseUp
-        If keydownvalue = 27 Then
+        If keydownvalue = Keys.Escape Then
             ' Home returns the same 32 as Quit. Only this flag tells the two apart.
             menus.quittomeasurementdisplay = True
             msgpopup.result = 32
