@@ -416,8 +416,8 @@ Public Class frm_UIAlphaEntryFull
         timerKeyHeld.Enabled = False
         ' Shift without caps lock is one-shot: it drops back to lowercase when the key is
         ' released.
-        If shiftopt = 0 And caselock = CASELOCK_OFF Then
-            shiftopt = 1
+        If shiftopt = SHIFTOPT_UPPER And caselock = CASELOCK_OFF Then
+            shiftopt = SHIFTOPT_LOWER
             initialisekeyboard()
             updateCase(BUTTON_UP)
         Else
@@ -547,8 +547,8 @@ Public Class frm_UIAlphaEntryFull
             End If
         End If
         ' Backspace also cancels a pending one-shot shift.
-        If caselock = CASELOCK_OFF AndAlso shiftopt = 0 Then
-            shiftopt = 1
+        If caselock = CASELOCK_OFF AndAlso shiftopt = SHIFTOPT_UPPER Then
+            shiftopt = SHIFTOPT_LOWER
             updateCase(BUTTON_UP)
             initialisekeyboard()
         End If
@@ -569,7 +569,7 @@ Public Class frm_UIAlphaEntryFull
             updateCase(BUTTON_DOWN)
             ' A hold can only start caps lock from lowercase. Holding while shifted just toggles
             ' on release.
-            If shiftopt = 1 Then
+            If shiftopt = SHIFTOPT_LOWER Then
                 timerCaseHeld.Interval = 1000 'how long initial delay is before autorepeat starts for held key (ms)
                 timerCaseHeld.Enabled = True
             End If
@@ -675,8 +675,8 @@ Public Class frm_UIAlphaEntryFull
         If charset = CHARSET_NUMBERS Then
             ' Entering the numeric pad drops a pending one-shot shift, but not caps lock.
             If caselock <> CASELOCK_LOCKED Then
-                If shiftopt = 0 Then
-                    shiftopt = 1
+                If shiftopt = SHIFTOPT_UPPER Then
+                    shiftopt = SHIFTOPT_LOWER
                     updateCase(BUTTON_UP)
                 End If
             End If
