@@ -376,7 +376,7 @@ Public Class classsyslog
 
                     ' Ascending order starts below every index and takes min(i). Descending order
                     ' starts above every index and takes max(i).
-                    If sortorder = 0 Then
+                    If sortorder = classconfig.classrecord.sortorder.oldestfirst Then
                         eventindex = -1
                     Else
                         eventindex = Int64.MaxValue
@@ -401,7 +401,7 @@ Public Class classsyslog
                 While recindex < noofrecs And Not error_opening_file
                     drawprogress(picprogress, picboxIcon, lang.names(303) & (recindex + 1).ToString & lang.names(88) & noofrecs.ToString)
 
-                    If sortorder = 0 Then
+                    If sortorder = classconfig.classrecord.sortorder.oldestfirst Then
                         wherecondition = "(" & syslog.wheretext(filtering) & ") and i >= " & eventindex.ToString
                         SQL.Get_Text_Generic("min(i)", "syslog", wherecondition, queryresult) 'next index
                     Else
@@ -436,7 +436,7 @@ Public Class classsyslog
                     End Try
 
                     recindex += 1
-                    If sortorder = 0 Then
+                    If sortorder = classconfig.classrecord.sortorder.oldestfirst Then
                         eventindex += 1
                     Else
                         eventindex -= 1
@@ -469,7 +469,7 @@ Public Class classsyslog
         ' Any failure to open or write the file overrides success and shows the file error
         ' message.
         If error_opening_file Then
-            msgpopup.showdialog(lang.dialogs(9), lang.dialogs(282), "", 9, False, False, False)
+            msgpopup.showdialog(lang.dialogs(9), lang.dialogs(282), "", globalicons.stop, False, False, False)
             success = False
         End If
 
