@@ -260,7 +260,7 @@ Public Class classusers
         SQL.SQL_Execute("DELETE FROM users WHERE i=@p0", member(i).id)
         SQL.DB_Open(False, "", "")
         member.RemoveAt(i)
-        If loggedin = i Then loggedin = 0 Else If loggedin > i Then loggedin -= 1
+        If loggedin = i Then loggedin = USER_NOTLOGGEDIN Else If loggedin > i Then loggedin -= 1
         If lastloggedin >= i Then lastloggedin = 0
     End Sub
 
@@ -400,7 +400,7 @@ Public Class classusers
         Dim pin As String = ""
         Dim entry As frm_UIPasswordEntry.passwordentryresult
         Dim mustchange As Boolean = False
-        If loggedin <> 0 And member(2).pin <> disablingpin Then Return True
+        If loggedin <> USER_NOTLOGGEDIN And member(2).pin <> disablingpin Then Return True
         If selectiontype = selectiontypes.userpin Then
             alphain.title = title
             alphain.caption = lang.names(160) & ":"
