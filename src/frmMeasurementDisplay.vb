@@ -141,15 +141,15 @@ Public Class frmMeasurementDisplay
                 If collecttraceabilitydetails(15) Then
 
                     If config.calib.warningfreq > 0 Then
-                        Dim estdate As TimeSpan = Now.Subtract(optics.newcalib.returncalibwavelen(methods.items(methods.selected).wavelength).lastspanday)
+                        Dim sincelastspan As TimeSpan = Now.Subtract(optics.newcalib.returncalibwavelen(methods.items(methods.selected).wavelength).lastspanday)
                         Dim mytext As String
                         Dim mystringbuilder As Text.StringBuilder
-                        If estdate.Days >= config.calib.warningfreq Then
+                        If sincelastspan.Days >= config.calib.warningfreq Then
                             mytext = lang.dialogsnext(211, 2)
                             mystringbuilder = New Text.StringBuilder()
-                            mystringbuilder.AppendFormat(mytext, estdate.Days.ToString("0"))
+                            mystringbuilder.AppendFormat(mytext, sincelastspan.Days.ToString("0"))
                             If msgpopup.showdialog(lang.dialogs(9), mystringbuilder.ToString, lang.keyrefsmuli(21)) = 1 Then
-                                syslog.add(classsyslog.types.calibration, "Calibration warning ignored. (" & estdate.Days.ToString & " days since last span)")
+                                syslog.add(classsyslog.types.calibration, "Calibration warning ignored. (" & sincelastspan.Days.ToString & " days since last span)")
                             Else
                                 proceed = False
                             End If
@@ -312,7 +312,7 @@ Public Class frmMeasurementDisplay
 
         Static buttonheldTriggered As Boolean = False
 
-        Dim stuffok As Boolean = True
+        Dim loginok As Boolean = True
         Dim userrights As Boolean = False
         Dim loggedintemp As Boolean = False
 
@@ -342,8 +342,8 @@ Public Class frmMeasurementDisplay
                         logininsuffientrights("Zero")
                     End If
                 ElseIf users.member(2).pin <> users.disablingpin And users.member(3).pin <> users.disablingpin Then
-                    stuffok = users.login(lang.names(6))
-                    If stuffok And users.loggedin <> 0 Then
+                    loginok = users.login(lang.names(6))
+                    If loginok And users.loggedin <> 0 Then
                         updateHeader()
                         If users.member(users.loggedin).rights And classusers.enumrights.zero Then
                             userrights = True
@@ -473,7 +473,7 @@ Public Class frmMeasurementDisplay
     Private Sub picButRCP_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picButRCP.MouseUp
 
         Dim mmitem As Integer = Math.Floor((e.Y - 2) / 31) + 1
-        Dim stuffok As Boolean
+        Dim allowed As Boolean
 
         Dim edittxts(4) As String
         edittxts(0) = lang.names(50)
@@ -482,7 +482,7 @@ Public Class frmMeasurementDisplay
         edittxts(3) = lang.names(234)
         edittxts(4) = lang.names(288)
 
-        stuffok = False
+        allowed = False
 
         Dim temp As New classmethods.classmethod()
         methods.items(methods.selected).copycontents(temp)
@@ -509,21 +509,21 @@ Public Class frmMeasurementDisplay
                 If users.loggedin > 0 Then
                     If users.member(2).pin <> users.disablingpin Then
                         If users.member(users.loggedin).rights And classusers.enumrights.setup Then
-                            stuffok = True
+                            allowed = True
                         Else
                             logininsuffientrights("Reading Configuration Panel")
                             users.loggedin = 0
                         End If
                     Else
                         users.loggedin = 2
-                        stuffok = True
+                        allowed = True
                     End If
                     'Try to log in and set something
                 ElseIf users.member(2).pin <> users.disablingpin Then
                     If users.login(edittxts(mmitem - 1)) Then
                         updateHeader()
                         If users.member(users.loggedin).rights And classusers.enumrights.setup Then
-                            stuffok = True
+                            allowed = True
                         Else
                             logininsuffientrights("Reading Configuration Panel")
                             users.loggedin = 0
@@ -532,14 +532,14 @@ Public Class frmMeasurementDisplay
                 Else
                     'No user needs to log in
                     users.loggedin = 2
-                    stuffok = True
+                    allowed = True
                 End If
             Else
                 setupheadercolours(COLOUR_HEADER_WARNING)
                 If users.loggedin > 0 Then
                     If users.member(2).pin <> users.disablingpin And users.member(4).pin <> users.disablingpin Then
                         If users.member(users.loggedin).rights And classusers.enumrights.changeprod Then
-                            stuffok = True
+                            allowed = True
                         Else
                             logininsuffientrights("Reading Configuration Panel")
                             users.loggedin = 0
@@ -550,14 +550,14 @@ Public Class frmMeasurementDisplay
                         Else
                             users.loggedin = 4
                         End If
-                        stuffok = True
+                        allowed = True
                     End If
                 Else
                     If users.member(2).pin <> users.disablingpin And users.member(4).pin <> users.disablingpin Then
                         If users.login(edittxts(mmitem - 1)) Then
                             updateHeader()
                             If users.member(users.loggedin).rights And classusers.enumrights.changeprod Then
-                                stuffok = True
+                                allowed = True
                             Else
                                 logininsuffientrights("Reading Configuration Panel")
                                 users.loggedin = 0
@@ -569,13 +569,13 @@ Public Class frmMeasurementDisplay
                         Else
                             users.loggedin = 4
                         End If
-                        stuffok = True
+                        allowed = True
                     End If
 
                 End If
             End If
 
-            If stuffok Then
+            If allowed Then
 
                 globalheadericon = 31
                 globalheadercolour = COLOUR_HEADER_WARNING
@@ -677,7 +677,7 @@ Public Class frmMeasurementDisplay
 
 
     Private Sub drawpleasewaitanim()
-        Static bmspinnerframe As Integer = 0
+        Static spinnerframe As Integer = 0
         Static lastspinnerprogressframe As Integer = -1
 
         Dim gp As Graphics = Graphics.FromImage(bmMeasurement)
@@ -699,10 +699,10 @@ Public Class frmMeasurementDisplay
 
         If galravelfullread.stage > classThreadFullRead.stages.opening Then
             If galravelfullread.stage <= classThreadFullRead.stages.measure Then
-                gp.DrawImage(bmspinnerblank(bmspinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
+                gp.DrawImage(bmspinnerblank(spinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
             ElseIf galravelfullread.stage <= classThreadFullRead.stages.collectandprocess Then
                 If galravelmeasure.status < classThreadPolMeasure.STATUSES.response Then
-                    gp.DrawImage(bmspinnerblank(bmspinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
+                    gp.DrawImage(bmspinnerblank(spinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
                 Else
 
                     p = ((datapointcount / galravelmeasure.steps) * 100)
@@ -716,17 +716,17 @@ Public Class frmMeasurementDisplay
 
             End If
         End If
-        bmspinnerframe += 1
-        If bmspinnerframe > 17 Then bmspinnerframe = 0
+        spinnerframe += 1
+        If spinnerframe > 17 Then spinnerframe = 0
         txtheight = gp.MeasureString("ty", ftmenubutton).Height
         txtarea = New Rectangle(140, ty + 20, 308, txtheight * 2)
         txtnext = New Rectangle(140, ty + 20 + txtheight, 324, txtheight * 2)
 
-        Dim temp As Integer
+        Dim scannumber As Integer
         If galravelfullread.stage = classThreadFullRead.stages.lightsourcewarming Then
             gp.Clear(Color.White)
             gp.FillRectangle(New SolidBrush(Color.White), 110, 101, 370, 26)
-            gp.DrawImage(bmspinnerblank(bmspinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
+            gp.DrawImage(bmspinnerblank(spinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
             gp.DrawString(lang.names(120), ftmenubutton, New SolidBrush(Color.Black), txtarea, New StringFormat(0))
 
             statustxt = lang.dialogs(592)
@@ -743,7 +743,7 @@ Public Class frmMeasurementDisplay
             If Not ondisplay = ondisplayopts.filter Then
                 gp.Clear(Color.White)
                 gp.FillRectangle(New SolidBrush(Color.White), 110, 101, 370, 26)
-                gp.DrawImage(bmspinnerblank(bmspinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
+                gp.DrawImage(bmspinnerblank(spinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
                 gp.DrawString(lang.names(120), ftmenubutton, New SolidBrush(Color.Black), txtarea, New StringFormat(0))
                 gp.DrawString(lang.dialogs(261), ftmenuvalue, New SolidBrush(Color.Black), txtnext, New StringFormat(0))
                 ondisplay = ondisplayopts.filter
@@ -753,7 +753,7 @@ Public Class frmMeasurementDisplay
             updateButtons(1)
             gp.Clear(Color.White)
             gp.FillRectangle(New SolidBrush(Color.White), 110, 101, 370, 26)
-            gp.DrawImage(bmspinnerblank(bmspinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
+            gp.DrawImage(bmspinnerblank(spinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
             gp.DrawString(lang.dialogs(262), ftmenubutton, New SolidBrush(Color.Black), txtarea, New StringFormat(0))
             gp.DrawString(galravelfullread.status, ftmenuvalue, New SolidBrush(Color.Black), txtnext, New StringFormat(0))
 
@@ -762,7 +762,7 @@ Public Class frmMeasurementDisplay
             If galravelmeasure.status < classThreadPolMeasure.STATUSES.response And Not ondisplay = ondisplayopts.searching Then
                 gp.Clear(Color.White)
                 gp.FillRectangle(New SolidBrush(Color.White), 110, 101, 370, 26)
-                gp.DrawImage(bmspinnerblank(bmspinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
+                gp.DrawImage(bmspinnerblank(spinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
                 gp.DrawString(lang.names(120), ftmenubutton, New SolidBrush(Color.Black), txtarea, New StringFormat(0))
                 If galravelfullread.readtype = classThreadFullRead.readtypes.measurement Then
                     gp.DrawString(lang.names(130), ftmenuvalue, New SolidBrush(Color.Black), txtnext, New StringFormat(0))
@@ -781,11 +781,11 @@ Public Class frmMeasurementDisplay
                 If galravelfullread.readtype = classThreadFullRead.readtypes.measurement Then
                     statustxt = lang.dialogs(434)
                     If galravelmeasure.scann > 1 Then
-                        temp = galravelmeasure.scani + 1
-                        If temp > galravelmeasure.scann Then
-                            temp = galravelmeasure.scann
+                        scannumber = galravelmeasure.scani + 1
+                        If scannumber > galravelmeasure.scann Then
+                            scannumber = galravelmeasure.scann
                         End If
-                        statustxt = statustxt & " (" & temp.ToString & lang.names(88) & galravelmeasure.scann.ToString & ")"
+                        statustxt = statustxt & " (" & scannumber.ToString & lang.names(88) & galravelmeasure.scann.ToString & ")"
 
                     End If
                     gp.DrawString(statustxt, ftmenuvalue, New SolidBrush(Color.Black), txtnext, New StringFormat(0))
@@ -801,7 +801,7 @@ Public Class frmMeasurementDisplay
         ElseIf galravelfullread.stage = classThreadFullRead.stages.homing Then
             gp.Clear(Color.White)
             gp.FillRectangle(New SolidBrush(Color.White), 110, 101, 370, 26)
-            gp.DrawImage(bmspinnerblank(bmspinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
+            gp.DrawImage(bmspinnerblank(spinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
             gp.DrawString(lang.names(120), ftmenubutton, New SolidBrush(Color.Black), txtarea, New StringFormat(0))
             gp.DrawString(galravelfullread.errors, ftmenuvalue, New SolidBrush(Color.Black), txtnext, New StringFormat(0))
             ondisplay = ondisplayopts.homing
@@ -859,15 +859,15 @@ Public Class frmMeasurementDisplay
     End Sub
 
     Private Sub drawMeasurement()
-        Dim digitstr As String = ""
+        Dim errortext As String = ""
         Dim gp As Graphics = Graphics.FromImage(bmMeasurement)
-        Dim sbsevenseg As SolidBrush = New SolidBrush(Color.White)
+        Dim sbsevensegback As SolidBrush = New SolidBrush(Color.White)
         Dim sbsevensegtext As SolidBrush = New SolidBrush(Color.Black)
-        Dim bmsev As Integer
+        Dim sevensegbackindex As Integer
 
         If Not galravel.errors = "" Then
 
-            gp.Clear(sbsevenseg.Color)
+            gp.Clear(sbsevensegback.Color)
             Dim txtheight As Integer = gp.MeasureString("ty", ftmenubutton).Height
             Dim txtarea As Rectangle = New Rectangle(140, 57, 308, txtheight * 2)
             Dim txtnext As Rectangle = New Rectangle(140, 57 + txtheight, 324, txtheight * 2)
@@ -875,12 +875,12 @@ Public Class frmMeasurementDisplay
             gp.DrawString("Device Error", ftmenubutton, stdbrushblack, txtarea)
 
             If galravel.errors.Contains("The lamp is off") Then
-                digitstr = "Check lamp!"
+                errortext = "Check lamp!"
                 If syslog.text <> "Device Error - The lamp is off." Then syslog.add(classsyslog.types.warning, "Device Error - The lamp is off.")
             Else
-                digitstr = galravel.errors & vbNewLine & "Check sample chamber and light path."
+                errortext = galravel.errors & vbNewLine & "Check sample chamber and light path."
             End If
-            gp.DrawString(digitstr, ftmenuvalue, stdbrushblack, txtnext)
+            gp.DrawString(errortext, ftmenuvalue, stdbrushblack, txtnext)
 
             drawMeasDispCommonItems(gp)
             picMeasurePanel.Image = bmMeasurement
@@ -894,7 +894,7 @@ Public Class frmMeasurementDisplay
 
         If result.saved = classresult.actions.error_detected Then
 
-            gp.Clear(sbsevenseg.Color)
+            gp.Clear(sbsevensegback.Color)
             Dim txtheight As Integer = gp.MeasureString("ty", ftmenubutton).Height
             Dim txtarea As Rectangle = New Rectangle(140, 57, 308, txtheight * 2)
             Dim txtnext As Rectangle = New Rectangle(140, 57 + txtheight, 324, txtheight * 2)
@@ -914,36 +914,36 @@ Public Class frmMeasurementDisplay
                 If result.average.limitcount > 0 Then
 
                     If (result.average.limlo + result.average.limhi) > 0 Then
-                        bmsev = 3
-                        sbsevenseg = New SolidBrush(COLOUR_HEADER_DANGER)
+                        sevensegbackindex = 3
+                        sbsevensegback = New SolidBrush(COLOUR_HEADER_DANGER)
                     Else
-                        bmsev = 1
-                        sbsevenseg = New SolidBrush(COLOUR_HEADER_SUCCESS)
+                        sevensegbackindex = 1
+                        sbsevensegback = New SolidBrush(COLOUR_HEADER_SUCCESS)
                     End If
 
                     sbsevensegtext = New SolidBrush(Color.White)
 
                 Else
 
-                    bmsev = 0
+                    sevensegbackindex = 0
                     sbsevensegtext = New SolidBrush(Color.Black)
 
                 End If
 
-                gp.Clear(sbsevenseg.Color)
+                gp.Clear(sbsevensegback.Color)
 
                 If result.readtype = classresult.readtypes.zero Then
-                    drawMeasDispStd(gp, bmsev, sbsevensegtext, sbsevenseg)
+                    drawMeasDispStd(gp, sevensegbackindex, sbsevensegtext, sbsevensegback)
                 Else
                     Select Case scales.items(scales.findindex(methods.items(methods.selected).scale, True)).equation
                         Case 106 'calcdisp_2_para
-                            drawMeasDisp2Para(gp, bmsev, sbsevensegtext, sbsevenseg)
+                            drawMeasDisp2Para(gp, sevensegbackindex, sbsevensegtext, sbsevensegback)
                         Case 102, 103, 105 'calcdisp_3_para
-                            drawMeasDisp3Para(gp, bmsev, sbsevensegtext, sbsevenseg)
+                            drawMeasDisp3Para(gp, sevensegbackindex, sbsevensegtext, sbsevensegback)
                         Case 107, 104 'calcdisp_4_para
-                            drawMeasDisp4Para(gp, bmsev, sbsevensegtext, sbsevenseg)
+                            drawMeasDisp4Para(gp, sevensegbackindex, sbsevensegtext, sbsevensegback)
                         Case Else 'calcdisp_std
-                            drawMeasDispStd(gp, bmsev, sbsevensegtext, sbsevenseg)
+                            drawMeasDispStd(gp, sevensegbackindex, sbsevensegtext, sbsevensegback)
                     End Select
 
 
@@ -979,20 +979,20 @@ Public Class frmMeasurementDisplay
 
     Sub drawMeasDispStd(ByRef g As Graphics, ByVal sevensegbackindex As Integer, ByVal sbsevensegtext As SolidBrush, ByVal sbsevensegback As SolidBrush)
 
-        Dim temp7o As String = ""
+        Dim valuetext As String = ""
 
-        variabledisplay(result.average.reading, result.average.numformat, temp7o)
-        compressstringvalues(temp7o)
-        draw7seg(g, temp7o, Width / 2, 19, bm7seglarge, sevensegbackindex)
+        variabledisplay(result.average.reading, result.average.numformat, valuetext)
+        compressstringvalues(valuetext)
+        draw7seg(g, valuetext, Width / 2, 19, bm7seglarge, sevensegbackindex)
 
         If result.average.limlo + result.average.limhi > 0 Then
             Dim pen As New Pen(Color.White, 5)
             g.DrawLine(pen, 30, 7, 449, 106)
         End If
 
-        variabledisplay(result.stats(0).stddev, result.average.numformatextradp, temp7o)
-        compressstringvalues(temp7o)
-        g.DrawString("±" & temp7o, ftmenuwesternbutton, sbsevensegtext, 132, 120)
+        variabledisplay(result.stats(0).stddev, result.average.numformatextradp, valuetext)
+        compressstringvalues(valuetext)
+        g.DrawString("±" & valuetext, ftmenuwesternbutton, sbsevensegtext, 132, 120)
         g.DrawString(result.average.temp(0).ToString(result.method.resoltempstring) & " °C ±" & result.stats(1).stddev.ToString(result.method.resoltempstring & "0"), ftmenuwesternbutton, sbsevensegtext, 320, 120)
 
         g.DrawString(lang.names(118), ftmenubutton, sbsevensegtext, 16, 120)
@@ -1001,17 +1001,17 @@ Public Class frmMeasurementDisplay
     End Sub
     Private Sub drawMeasDispParaResult(ByRef g As Graphics, ByVal sevensegbackindex As Integer, ByVal sbsevensegtext As SolidBrush, ByVal sbsevensegback As SolidBrush)
 
-        Dim temp7o As String = ""
+        Dim valuetext As String = ""
 
-        variabledisplay(result.average.reading, result.average.numformat, temp7o)
-        compressstringvalues(temp7o)
-        draw7seg(g, temp7o, Width / 3, 37, bm7segsmall, sevensegbackindex)
+        variabledisplay(result.average.reading, result.average.numformat, valuetext)
+        compressstringvalues(valuetext)
+        draw7seg(g, valuetext, Width / 3, 37, bm7segsmall, sevensegbackindex)
         g.DrawString(lang.names(118), ftmenubutton, sbsevensegtext, 16, 103)
 
-        variabledisplay(result.stats(0).stddev, result.average.numformatextradp, temp7o)
-        compressstringvalues(temp7o)
+        variabledisplay(result.stats(0).stddev, result.average.numformatextradp, valuetext)
+        compressstringvalues(valuetext)
 
-        g.DrawString("±" & temp7o, ftmenuwesternbutton, sbsevensegtext, 125, 103)
+        g.DrawString("±" & valuetext, ftmenuwesternbutton, sbsevensegtext, 125, 103)
 
         g.DrawString(result.method.scale, ftsmallnarrowfont, sbsevensegtext, 16, 5)
 
@@ -1080,7 +1080,7 @@ Public Class frmMeasurementDisplay
     Sub drawMeasDisp4Para(ByRef g As Graphics, ByVal sevensegbackindex As Integer, ByVal sbsevensegtext As SolidBrush, ByVal sbsevensegback As SolidBrush)
 
         Dim rectdis1, rectdis2, rectdis3, rectdis4 As RectangleF
-        Dim temp7o As String = ""
+        Dim valuetext As String = ""
 
         rectdis1 = New RectangleF(370, 33, 91, 30)
         rectdis2 = New RectangleF(370, 64, 91, 30)
@@ -1093,22 +1093,22 @@ Public Class frmMeasurementDisplay
         Select Case methods.items(methods.selected).scaleequation()
             Case 107 'calcdisp_4_para
                 g.DrawString("°a:", ftmenuvalue, sbsevensegtext, rectdis1.X - 55, rectdis1.Y)
-                variabledisplay(result.average.misc(0), result.average.numformat, temp7o)
-                DrawStringRightAlign(g, temp7o, ftmenuwesternvalue, sbsevensegtext, rectdis1)
+                variabledisplay(result.average.misc(0), result.average.numformat, valuetext)
+                DrawStringRightAlign(g, valuetext, ftmenuwesternvalue, sbsevensegtext, rectdis1)
 
                 g.DrawString(lang.names(191), ftmenuvalue, sbsevensegtext, rectdis2.X - 55, rectdis2.Y)
                 DrawStringRightAlign(g, result.eqconsts(3).ToString("0.0000"), ftmenuwesternvalue, sbsevensegtext, rectdis2)
                 g.DrawString(lang.names(309), ftmenuvalue, sbsevensegtext, rectdis3.X - 55, rectdis3.Y)
                 DrawStringRightAlign(g, result.eqconsts(4).ToString("0.0000"), ftmenuwesternvalue, sbsevensegtext, rectdis3)
             Case 104 'calcdisp_4_para
-                variabledisplay(result.average.misc(0), result.average.numformat, temp7o)
+                variabledisplay(result.average.misc(0), result.average.numformat, valuetext)
                 g.DrawString("°z:", ftmenuvalue, sbsevensegtext, rectdis1.X - 55, rectdis1.Y)
 
-                DrawStringRightAlign(g, temp7o, ftmenuwesternvalue, sbsevensegtext, rectdis1)
-                variabledisplay(result.average.misc(1), result.average.numformat, temp7o)
+                DrawStringRightAlign(g, valuetext, ftmenuwesternvalue, sbsevensegtext, rectdis1)
+                variabledisplay(result.average.misc(1), result.average.numformat, valuetext)
 
                 g.DrawString("POL:", ftmenuvalue, sbsevensegtext, rectdis2.X - 55, rectdis2.Y)
-                DrawStringRightAlign(g, temp7o, ftmenuwesternvalue, sbsevensegtext, rectdis2)
+                DrawStringRightAlign(g, valuetext, ftmenuwesternvalue, sbsevensegtext, rectdis2)
                 g.DrawString(lang.names(188), ftmenuvalue, sbsevensegtext, rectdis3.X - 55, rectdis3.Y)
                 DrawStringRightAlign(g, result.eqconsts(3).ToString("0.00"), ftmenuwesternvalue, sbsevensegtext, rectdis3)
 
@@ -1124,16 +1124,16 @@ Public Class frmMeasurementDisplay
         Dim bmtodraw As Image
         Dim digitstr As String = ""
         Dim n As Integer = 0
-        Dim i, bmwidth, centrepointcount, startx, bmdotheight, bmdotwidth As Integer
+        Dim i, bmwidth, digitcount, startx, bmdotheight, bmdotwidth As Integer
 
         bmwidth = bm(0, bmoption).Width * 1.13
         bmdotheight = bm(0, bmoption).Height * 0.88
         bmdotwidth = bm(0, bmoption).Width * 0.849
-        centrepointcount = 0
+        digitcount = 0
         For i = 1 To s.Length
-            If Not s.Substring(i - 1, 1) = "." Then centrepointcount += 1
+            If Not s.Substring(i - 1, 1) = "." Then digitcount += 1
         Next
-        startx = x - ((centrepointcount * bmwidth) / 2)
+        startx = x - ((digitcount * bmwidth) / 2)
 
         'Draw the number
 
@@ -1188,13 +1188,13 @@ Public Class frmMeasurementDisplay
     Function measure7seg(ByVal s As String, ByRef bm() As Bitmap) As Integer
         Dim digitstr As String = ""
         Dim i, bmwidth As Integer
-        Dim centrepointcount As Integer = 0
+        Dim digitcount As Integer = 0
         bmwidth = bm(0).Width * 1.13
         For i = 0 To s.Length - 1
-            If (Not s.Substring(i, 1) = ".") And (Not s.Substring(i, 1) = " ") Then centrepointcount += 1
+            If (Not s.Substring(i, 1) = ".") And (Not s.Substring(i, 1) = " ") Then digitcount += 1
         Next
 
-        Return centrepointcount * bmwidth
+        Return digitcount * bmwidth
 
     End Function
 
@@ -1278,9 +1278,9 @@ Public Class frmMeasurementDisplay
             myicon = methods.items(methods.selected).idbitmap
         Else
             methodname = result.method.name
-            Dim temp As Integer = methods.findindex(result.method.name)
-            If temp > -1 Then
-                myicon = methods.items(temp).idbitmap
+            Dim methodindex As Integer = methods.findindex(result.method.name)
+            If methodindex > -1 Then
+                myicon = methods.items(methodindex).idbitmap
             End If
         End If
 
@@ -1473,9 +1473,9 @@ Public Class frmMeasurementDisplay
     Private Sub TimerHalfSecond_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerHalfSecond.Tick
 
         Dim gp As Graphics = Me.CreateGraphics()
-        Dim temp As String
-        Dim ppp As TimeSpan
-        Dim reading As Integer
+        Dim rfidtag As String
+        Dim lampidletime As TimeSpan
+        Dim tagusernumber As Integer
         Dim difference As TimeSpan
 
         If ComPort1.IsOpen AndAlso ComPort1.BytesToRead > 0 Then
@@ -1488,28 +1488,28 @@ Public Class frmMeasurementDisplay
 
         If galravel.lampstatus = 1 Then
             If (galravelfullread.stage = classThreadFullRead.stages.idle Or galravelfullread.stage >= classThreadFullRead.stages.finished) And galravel.status = classGalraVel.statuses.idle Then
-                ppp = Now.Subtract(galravel.lamponwatchdog)
-                If ppp.TotalSeconds > config.service.lampidleoffsecs Then
+                lampidletime = Now.Subtract(galravel.lamponwatchdog)
+                If lampidletime.TotalSeconds > config.service.lampidleoffsecs Then
                     galravel.LampOffOn(0)
                 End If
             End If
         End If
 
-        temp = ""
+        rfidtag = ""
 
-        If ftdi.ReadRFID(ftdi_rfid_handle, temp) Then
+        If ftdi.ReadRFID(ftdi_rfid_handle, rfidtag) Then
             If users.keeploggedin > 0 Then
-                reading = 0
-                users.findtagid(temp, reading)
-                If reading > 0 Then
-                    reading = reading - 1
-                    If reading = users.loggedin Then
+                tagusernumber = 0
+                users.findtagid(rfidtag, tagusernumber)
+                If tagusernumber > 0 Then
+                    tagusernumber = tagusernumber - 1
+                    If tagusernumber = users.loggedin Then
                         showuserlogoutmessage = True
                         timerLogoutMessage.Interval = 2000
                         timerLogoutMessage.Enabled = True
                         users.loggedin = 0
                     Else
-                        users.loggedin = reading
+                        users.loggedin = tagusernumber
                         users.timeloggedin = Now
                         users.member(users.loggedin).failedlogin = 0
                         users.lastloggedin = users.loggedin
@@ -1546,7 +1546,7 @@ Public Class frmMeasurementDisplay
 
         If checkalive > 4 Then
 
-            Dim lastosd As classGalraVel.statuses = galravel.status
+            Dim statusbefore As classGalraVel.statuses = galravel.status
 
             If Not galravelfullread.busy And Not ftdi_pol_handle = 0 Then
 
@@ -1564,7 +1564,7 @@ Public Class frmMeasurementDisplay
 
             End If
 
-            If Not galravel.status = lastosd Then drawMeasurement()
+            If Not galravel.status = statusbefore Then drawMeasurement()
 
 
             checkalive = 0
@@ -1587,14 +1587,14 @@ Public Class frmMeasurementDisplay
     Private Sub methodSelection()
 
         Dim allowlogin As Boolean = True
-        Dim stuffok As Boolean
+        Dim loginok As Boolean
         Dim setttemp As Single = methods.items(methods.selected).settemp
         Dim previousselected As Byte
         Dim loggedin As Boolean = False
 
         previousselected = methods.selected
 
-        Dim adp600zero As Boolean = False
+        Dim editmethod As Boolean = False
         If methods.usemethods Then
             Do
                 alist.title = lang.dialogs(79)
@@ -1631,7 +1631,7 @@ Public Class frmMeasurementDisplay
                     ElseIf alist.action = classalist.actionresult.held Then
 
                         If users.loggedin <> 0 And users.member(users.loggedin).rights And classusers.enumrights.method Then
-                            adp600zero = True
+                            editmethod = True
                         Else
 
                             If users.member(2).pin <> users.disablingpin Then
@@ -1641,11 +1641,11 @@ Public Class frmMeasurementDisplay
                                 mytext = lang.names(138) & alist.items(alist.curpos).ToString
                                 trimstring(gps, ftmenuvalue, mytext, "...", 250)
                                 gps.Dispose()
-                                stuffok = users.login(mytext)
+                                loginok = users.login(mytext)
 
-                                If stuffok Then
+                                If loginok Then
                                     If users.member(users.loggedin).rights And classusers.enumrights.setup Then
-                                        adp600zero = True
+                                        editmethod = True
                                         loggedin = True
                                     Else
                                         msgpopup.showdialog(lang.dialogs(9), lang.dialogs(128) & lang.dialogs(129))
@@ -1653,12 +1653,12 @@ Public Class frmMeasurementDisplay
                                 End If
 
                             Else
-                                adp600zero = True
+                                editmethod = True
                             End If
 
                         End If
 
-                        If adp600zero Then
+                        If editmethod Then
                             methods.copycontents(methods.items(methods.findindex(alist.items(alist.curpos).ToString)), methodtoedit)
 
                             frmMenuSetupMethodItem.titletype = 2
@@ -1706,11 +1706,11 @@ Public Class frmMeasurementDisplay
 
     Private Sub modemethodselected()
 
-        Dim stuffok As Boolean = True
+        Dim allowed As Boolean = True
         Dim previousselectedmode As Integer
         Dim tempmeth As New classmethods.classmethod()
         Dim titletxt As String
-        Dim grg As Graphics
+        Dim g As Graphics
 
 
         Dim RCPtitle() As String = {"Mode", "Method"}
@@ -1718,10 +1718,10 @@ Public Class frmMeasurementDisplay
         titletxt = RCPtitle(methods.usemethods)
 
         If methods.usemethods <> 0 And methods.hidenom <> 0 And methods.items.Count <= 2 Then
-            stuffok = False
+            allowed = False
         End If
 
-        If stuffok Then
+        If allowed Then
             If galravelfullread.stage = classThreadFullRead.stages.idle Or galravelfullread.stage >= classThreadFullRead.stages.finished Then
                 methods.items(methods.selected).copycontents(tempmeth)
                 formLeaving()
@@ -1751,12 +1751,12 @@ Public Class frmMeasurementDisplay
                 Else
                     If Not users.member(2).pin = users.disablingpin And Not users.member(4).pin = users.disablingpin Then
                         If methods.usemethods Then
-                            stuffok = users.login(lang.names(169))
+                            allowed = users.login(lang.names(169))
                         Else
-                            stuffok = users.login(lang.dialogs(156))
+                            allowed = users.login(lang.dialogs(156))
                         End If
 
-                        If stuffok And users.loggedin <> 0 Then
+                        If allowed And users.loggedin <> 0 Then
                             updateHeader()
                             If users.member(users.loggedin).rights And _
                                 classusers.enumrights.changeprod Then
@@ -1821,9 +1821,9 @@ Public Class frmMeasurementDisplay
                     setupModeMethodObjects()
                     setupheadercolours(COLOUR_HEADER_SUCCESS)
 
-                    grg = Graphics.FromImage(bmMeasurement)
-                    drawMeasDispCommonItems(grg)
-                    grg.Dispose()
+                    g = Graphics.FromImage(bmMeasurement)
+                    drawMeasDispCommonItems(g)
+                    g.Dispose()
 
                 End If
 
@@ -1837,8 +1837,8 @@ Public Class frmMeasurementDisplay
 
     Private Sub methodselectedtoedit(ByVal nameofmethodselected As String, ByVal allowlogin As Boolean)
 
-        Dim adp600zero As Boolean = False
-        Dim stuffok As Boolean = False
+        Dim editmethod As Boolean = False
+        Dim loginok As Boolean = False
         Dim loggedin As Boolean
 
         loggedin = False
@@ -1846,7 +1846,7 @@ Public Class frmMeasurementDisplay
         If users.loggedin = 0 Then allowlogin = True
 
         If users.loggedin <> 0 And users.member(users.loggedin).rights And classusers.enumrights.method Then
-            adp600zero = True
+            editmethod = True
         Else
 
             If allowlogin Then
@@ -1859,19 +1859,19 @@ Public Class frmMeasurementDisplay
                     mytext = lang.names(138) & nameofmethodselected
                     trimstring(gps, ftmenuvalue, mytext, "...", 250)
                     gps.Dispose()
-                    stuffok = users.login(mytext)
+                    loginok = users.login(mytext)
 
                     updateHeader()
-                    If stuffok Then
+                    If loginok Then
                         If users.member(users.loggedin).rights And classusers.enumrights.setup Then
-                            adp600zero = True
+                            editmethod = True
                             loggedin = True
                         Else
                             msgpopup.showdialog(lang.dialogs(9), lang.dialogs(128) & lang.dialogs(129))
                         End If
                     End If
                 Else
-                    adp600zero = True
+                    editmethod = True
                 End If
             Else
                 msgpopup.showdialog(lang.dialogs(9), lang.dialogs(128) & lang.dialogs(129))
@@ -1879,7 +1879,7 @@ Public Class frmMeasurementDisplay
         End If
 
 
-        If adp600zero Then
+        If editmethod Then
             methods.copycontents(methods.items(methods.findindex(nameofmethodselected)), methodtoedit)
             frmMenuSetupMethodItem.titletype = 2
             frmMenuSetupMethodItem.allowdelete = False
@@ -1937,23 +1937,23 @@ Public Class frmMeasurementDisplay
 
             Dim b As New Bitmap(picSource.Width, picSource.Height)
             Dim g As Graphics = Graphics.FromImage(b)
-            Dim i As classresult
+            Dim shownresult As classresult
 
             If result.saved = classresult.actions.valid Or result.saved = classresult.actions.saved_to_db Then
-                i = result
+                shownresult = result
             Else
                 If galravelmeasure.status <> classThreadPolMeasure.STATUSES.idle And galravelmeasure.status < classThreadPolMeasure.STATUSES.finished Then
-                    i = newrip
+                    shownresult = newrip
                 Else
                     Dim emptyreadings(6) As Double
-                    i = New classresult(methods.items(methods.selected), emptyreadings, "-", "-")
+                    shownresult = New classresult(methods.items(methods.selected), emptyreadings, "-", "-")
                 End If
 
             End If
 
 
             g.Clear(settingsareabackcolour)
-            drawsourcedata(g, i, 0)
+            drawsourcedata(g, shownresult, 0)
             picSource.Image = b
 
         End If
@@ -2201,11 +2201,11 @@ Public Class frmMeasurementDisplay
             destination(2) = 255
             destination(3) = 255
             Dim IPaddy As Net.IPAddress = csvaddress(destination)
-            Dim sndedtext As Byte()
+            Dim sendbytes As Byte()
             Dim udpClient As Net.Sockets.UdpClient = New Net.Sockets.UdpClient()
             udpClient.Connect(IPaddy, 11000)
-            sndedtext = System.Text.ASCIIEncoding.ASCII.GetBytes(resultstr)
-            udpClient.Send(sndedtext, sndedtext.Length)
+            sendbytes = System.Text.ASCIIEncoding.ASCII.GetBytes(resultstr)
+            udpClient.Send(sendbytes, sendbytes.Length)
             udpClient.Close()
         ElseIf config.record.csv = 3 Then
             Dim usbdiskname As String = ""
@@ -2341,16 +2341,16 @@ Public Class frmMeasurementDisplay
     Public Sub serialinterface_inputstring(ByRef port As Object, ByRef instring As String)
 
         Dim stopw As Stopwatch
-        Dim chareasci As Byte
+        Dim inbyte As Byte
         instring = ""
 
         If TypeOf port Is System.IO.Ports.SerialPort Then
             Dim ports As System.IO.Ports.SerialPort = CType(port, System.IO.Ports.SerialPort)
             Do
                 If ports.BytesToRead Then
-                    chareasci = CByte(ports.ReadByte)
-                    If Not chareasci = 13 Then instring = instring & Chr(chareasci)
-                    If chareasci = 13 Then Exit Do
+                    inbyte = CByte(ports.ReadByte)
+                    If Not inbyte = 13 Then instring = instring & Chr(inbyte)
+                    If inbyte = 13 Then Exit Do
                 End If
             Loop
             stopw = New Stopwatch
@@ -2359,16 +2359,16 @@ Public Class frmMeasurementDisplay
             Do
             Loop While stopw.ElapsedMilliseconds <= 100
 
-            If ports.BytesToRead > 0 Then chareasci = CByte(ports.ReadByte)
+            If ports.BytesToRead > 0 Then inbyte = CByte(ports.ReadByte)
 
         Else
             Dim drop As String = CType(port, String)
             If drop = "TCP" Then
                 Do
                     If TCPDataAvailable() Then
-                        chareasci = TCPReadByte()
-                        If Not chareasci = 13 Then instring = instring & Chr(chareasci)
-                        If chareasci = 13 Then Exit Do
+                        inbyte = TCPReadByte()
+                        If Not inbyte = 13 Then instring = instring & Chr(inbyte)
+                        If inbyte = 13 Then Exit Do
                     End If
                 Loop
                 stopw = New Stopwatch
@@ -2376,13 +2376,13 @@ Public Class frmMeasurementDisplay
                 stopw.Start()
                 Do
                 Loop While stopw.ElapsedMilliseconds <= 100
-                If TCPDataAvailable() Then chareasci = TCPReadByte()
+                If TCPDataAvailable() Then inbyte = TCPReadByte()
             Else
                 Do
                     If USBCommsDataAvailable() Then
-                        chareasci = USBCommsReadByte()
-                        If Not chareasci = 13 Then instring = instring & Chr(chareasci)
-                        If chareasci = 13 Then Exit Do
+                        inbyte = USBCommsReadByte()
+                        If Not inbyte = 13 Then instring = instring & Chr(inbyte)
+                        If inbyte = 13 Then Exit Do
                     End If
                 Loop
                 stopw = New Stopwatch
@@ -2390,7 +2390,7 @@ Public Class frmMeasurementDisplay
                 stopw.Start()
                 Do
                 Loop While stopw.ElapsedMilliseconds <= 100
-                If USBCommsDataAvailable() Then chareasci = USBCommsReadByte()
+                If USBCommsDataAvailable() Then inbyte = USBCommsReadByte()
             End If
         End If
 
@@ -2434,22 +2434,22 @@ Public Class frmMeasurementDisplay
 
     Public Sub serialinterface(ByRef port As Object)
 
-        Dim readng As Integer
+        Dim inbyte As Integer
         Dim out As String
         Dim clearbuffer As Boolean = False
-        Dim inputcounterresult As Long
+        Dim itemcount As Long
 
         Dim stopw As Stopwatch = New Stopwatch()
 
         Dim stringstr As String = ""
-        Dim instring As Boolean
+        Dim popuppending As Boolean
 
-        instring = True
+        popuppending = True
 
         Do
-            readng = serialinterface_readbyte(port)
-            If Not readng = 17 Then
-                If instring Then
+            inbyte = serialinterface_readbyte(port)
+            If Not inbyte = 17 Then
+                If popuppending Then
                     picPopup.Visible = True
                     If TypeOf port Is System.IO.Ports.SerialPort Then
                         drawPopupPicBox(picPopup, lang.names(113), ftmenubutton)
@@ -2461,10 +2461,10 @@ Public Class frmMeasurementDisplay
                             drawPopupPicBox(picPopup, lang.names(215) & " " & lang.names(113), ftmenubutton)
                         End If
                     End If
-                    instring = False
+                    popuppending = False
                 End If
             End If
-            Select Case readng
+            Select Case inbyte
                 Case 2
                     serialinterface_writeline(port, ">Terminal On>")
                     polbypass(port)
@@ -2487,44 +2487,44 @@ Public Class frmMeasurementDisplay
                     serialinterface_write(port, result.outputresulttoserial)
 
                 Case 18
-                    readng = serialinterface_readbyte(port)
-                    If Chr(readng) = "2" Then readng = 0 Else readng = 2
-                    serialinterface_writeline(port, " " & software.appcode & " " & (instrument.model) & " No." & (instrument.serialno.Substring(readng)))
+                    inbyte = serialinterface_readbyte(port)
+                    If Chr(inbyte) = "2" Then inbyte = 0 Else inbyte = 2
+                    serialinterface_writeline(port, " " & software.appcode & " " & (instrument.model) & " No." & (instrument.serialno.Substring(inbyte)))
 
                 Case 27
-                    readng = serialinterface_readbyte(port)
-                    If Chr(readng) = "N" Or Chr(readng) = "n" Then
-                    ElseIf Chr(readng) = "T" Or Chr(readng) = "t" Then
+                    inbyte = serialinterface_readbyte(port)
+                    If Chr(inbyte) = "N" Or Chr(inbyte) = "n" Then
+                    ElseIf Chr(inbyte) = "T" Or Chr(inbyte) = "t" Then
 
-                    ElseIf Chr(readng) = "W" Or Chr(readng) = "w" Then
-                    ElseIf readng = 19 Then
-                        inputcounterresult = result.noofsavedresults
-                        serialinterface_writeline(port, inputcounterresult.ToString)
-                        readng = 49
+                    ElseIf Chr(inbyte) = "W" Or Chr(inbyte) = "w" Then
+                    ElseIf inbyte = 19 Then
+                        itemcount = result.noofsavedresults
+                        serialinterface_writeline(port, itemcount.ToString)
+                        inbyte = 49
 
                         Dim inputcounter As Integer = 1
-                        Do While inputcounter <= inputcounterresult And readng = 49
+                        Do While inputcounter <= itemcount And inbyte = 49
                             result.loadfromdatabase(inputcounter - 1, True, False)
                             out = result.outputresulttoserial
                             out = out.Replace("°", "'")
                             serialinterface_write(port, out)
-                            readng = serialinterface_readbyte(port)
+                            inbyte = serialinterface_readbyte(port)
 
                             inputcounter += 1
                         Loop
 
                         syslog.add(classsyslog.types.data, "Saved results downloaded.")
-                    ElseIf readng = 20 Then
+                    ElseIf inbyte = 20 Then
                         serialinterface_write(port, "1")
                         result.clearall()
                         serialinterface_writeline(port, "1")
                         syslog.add(classsyslog.types.data, "Saved result cleared.")
-                    ElseIf readng = 21 Then
-                        inputcounterresult = syslog.count(255, False)
-                        serialinterface_writeline(port, inputcounterresult.ToString)
+                    ElseIf inbyte = 21 Then
+                        itemcount = syslog.count(255, False)
+                        serialinterface_writeline(port, itemcount.ToString)
                         Dim inputcounter As Integer = 0
-                        readng = 49
-                        Do While inputcounter < inputcounterresult And readng = 49
+                        inbyte = 49
+                        Do While inputcounter < itemcount And inbyte = 49
                             syslog.load(inputcounter, True)
                             out = CByte(syslog.type).ToString & vbCrLf
                             out = out & syslog.datestr & vbCrLf
@@ -2533,13 +2533,13 @@ Public Class frmMeasurementDisplay
                             out = out & syslog.text & vbCrLf
                             out = out.Replace("°", "'")
                             serialinterface_write(port, out)
-                            readng = serialinterface_readbyte(port)
+                            inbyte = serialinterface_readbyte(port)
                             inputcounter = inputcounter + 1
                         Loop
 
                         syslog.add(classsyslog.types.data, "System log downloaded.")
 
-                    ElseIf readng = 22 Then
+                    ElseIf inbyte = 22 Then
                         serialinterface_write(port, "1")
                         syslog.clear()
                         serialinterface_writeline(port, "1")
@@ -2551,11 +2551,11 @@ Public Class frmMeasurementDisplay
                     serialinterface_writeline(port, remotecsv())
 
                 Case 67, 99
-                    readng = serialinterface_readbyte(port)
-                    If Chr(readng) = "Z" Or Chr(readng) = "z" Then
+                    inbyte = serialinterface_readbyte(port)
+                    If Chr(inbyte) = "Z" Or Chr(inbyte) = "z" Then
                         remoteread(classThreadFullRead.readtypes.zero, out)
                         serialinterface_writeline(port, out)
-                    ElseIf Chr(readng) = "S" Or Chr(readng) = "s" Then
+                    ElseIf Chr(inbyte) = "S" Or Chr(inbyte) = "s" Then
                         Dim aim As Double
                         serialinterface_writeline(port, "Enter aim value.")
                         serialinterface_inputdouble(port, aim)
@@ -2572,14 +2572,14 @@ Public Class frmMeasurementDisplay
 
                 Case 68, 100
                     serialinterface_writeline(port, "Enter interval in seconds.")
-                    serialinterface_inputinteger(port, readng)
-                    If readng <= 0 Then Exit Select
+                    serialinterface_inputinteger(port, inbyte)
+                    If inbyte <= 0 Then Exit Select
                     Do
                         stopw.Reset()
                         stopw.Start()
                         If remoteread(classThreadFullRead.readtypes.measurement, out) Then out = remotecsv()
                         serialinterface_writeline(port, out)
-                        Do Until serialinterface_dataavailable(port) Or stopw.ElapsedMilliseconds >= readng * 1000
+                        Do Until serialinterface_dataavailable(port) Or stopw.ElapsedMilliseconds >= inbyte * 1000
                         Loop
                     Loop Until serialinterface_dataavailable(port)
                     serialinterface_readbyte(port)
@@ -2610,12 +2610,12 @@ Public Class frmMeasurementDisplay
                 Case 75, 107
 
                 Case 83, 115
-                    readng = serialinterface_readbyte(port) - 49
-                    If readng >= 0 And readng <= 1 Then remotescaletc(scales.items(readng).name, methods.items(methods.selected).tc)
+                    inbyte = serialinterface_readbyte(port) - 49
+                    If inbyte >= 0 And inbyte <= 1 Then remotescaletc(scales.items(inbyte).name, methods.items(methods.selected).tc)
 
                 Case 84, 116
-                    readng = serialinterface_readbyte(port) - 49
-                    If readng >= 0 And readng <= 2 Then remotescaletc(methods.items(methods.selected).scale, tcs.items(readng).name)
+                    inbyte = serialinterface_readbyte(port) - 49
+                    If inbyte >= 0 And inbyte <= 2 Then remotescaletc(methods.items(methods.selected).scale, tcs.items(inbyte).name)
 
                 Case 21
                     config.savetodatabase()
@@ -2738,8 +2738,8 @@ Public Class frmMeasurementDisplay
                 g.DrawImage(My.Resources.smallmodeicon, 215, 473)
             End If
 
-            Dim Res As Integer
-            Dim col As Integer
+            Dim valuex As Integer
+            Dim valuewidth As Integer
 
             If methods.usemethods Then
                 Dim methodtodisplay As classmethods.classmethod
@@ -2769,15 +2769,15 @@ Public Class frmMeasurementDisplay
                     dispscans = "-"
                 End If
 
-                Res = 338
-                col = 480 - Res - 8
-                trimstring(g, ftmenuwesternvalue, dispscale, ".", col)
-                g.DrawString(dispscale, ftmenuwesternvalue, sbtextonform, Res, 352)
-                trimstring(g, ftmenuwesternvalue, disptc, ".", col)
-                g.DrawString(disptc, ftmenuwesternvalue, sbtextonform, Res, 383)
-                g.DrawString(disptemp, ftmenuwesternvalue, sbtextonform, Res, 414)
-                g.DrawString(displambda, ftmenuwesternvalue, sbtextonform, Res, 445)
-                g.DrawString(dispscans, ftmenuwesternvalue, sbtextonform, Res, 476)
+                valuex = 338
+                valuewidth = 480 - valuex - 8
+                trimstring(g, ftmenuwesternvalue, dispscale, ".", valuewidth)
+                g.DrawString(dispscale, ftmenuwesternvalue, sbtextonform, valuex, 352)
+                trimstring(g, ftmenuwesternvalue, disptc, ".", valuewidth)
+                g.DrawString(disptc, ftmenuwesternvalue, sbtextonform, valuex, 383)
+                g.DrawString(disptemp, ftmenuwesternvalue, sbtextonform, valuex, 414)
+                g.DrawString(displambda, ftmenuwesternvalue, sbtextonform, valuex, 445)
+                g.DrawString(dispscans, ftmenuwesternvalue, sbtextonform, valuex, 476)
             End If
         Else
             g.FillRectangle(New SolidBrush(areabackcolour), 0, 238, 480, 272)
@@ -2789,18 +2789,18 @@ Public Class frmMeasurementDisplay
     Public Sub polbypass(ByRef port As Object)
         Dim bytesavailable As Integer = 0
         Dim outbyte(1) As Byte
-        Dim readng As Byte
+        Dim inbyte As Byte
         Do
             If serialinterface_dataavailable(port) Then
-                readng = serialinterface_readbyte(port)
-                galravel.commwrite(Chr(readng))
+                inbyte = serialinterface_readbyte(port)
+                galravel.commwrite(Chr(inbyte))
             End If
             galravel.commdatatoread(bytesavailable)
             If Not bytesavailable = 0 Then
                 galravel.commreadbyte(outbyte)
                 serialinterface_write(port, Chr(outbyte(0)))
             End If
-        Loop While Not readng = 2
+        Loop While Not inbyte = 2
 
     End Sub
 
@@ -2808,8 +2808,8 @@ Public Class frmMeasurementDisplay
     Private Sub timerButtonHeld_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerButtonHeld.Tick
 
         timerButtonHeld.Enabled = False
-        Dim stuffok As Boolean
-        Dim userisloggedin As Boolean
+        Dim allowed As Boolean
+        Dim loggedintemp As Boolean
 
         If keyHeldDown = "MENU" Then
             formLeaving()
@@ -2833,44 +2833,44 @@ Public Class frmMeasurementDisplay
                 formReturning()
             End If
         ElseIf keyHeldDown = "ZERO" Then
-            stuffok = False
-            userisloggedin = False
+            allowed = False
+            loggedintemp = False
             globalheadercolour = COLOUR_HEADER_PURPLE
             globalheadericon = 5
             updateHeader()
             formLeaving()
             If users.loggedin > 0 Then
                 If users.member(users.loggedin).rights And (classusers.enumrights.zero Or classusers.enumrights.cal) Then
-                    stuffok = True
+                    allowed = True
                 Else
                     logininsuffientrights(lang.titles(2))
-                    stuffok = False
+                    allowed = False
                 End If
 
             ElseIf users.member(2).pin <> users.disablingpin Then
-                stuffok = users.login(lang.titles(2))
-                If stuffok And users.loggedin <> 0 Then
+                allowed = users.login(lang.titles(2))
+                If allowed And users.loggedin <> 0 Then
                     updateHeader()
                     If users.member(users.loggedin).rights And (classusers.enumrights.zero Or classusers.enumrights.cal) Then
-                        stuffok = True
+                        allowed = True
                     Else
                         logininsuffientrights(lang.titles(2))
-                        stuffok = False
+                        allowed = False
                     End If
                 End If
 
             Else
                 users.loggedin = 2
-                stuffok = True
-                userisloggedin = True
+                allowed = True
+                loggedintemp = True
 
             End If
 
-            If stuffok Then
+            If allowed Then
                 frmMenuCalibration.ShowDialog()
 
-                If userisloggedin Then users.loggedin = 0
-                If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or userisloggedin Then users.loggedin = 0
+                If loggedintemp Then users.loggedin = 0
+                If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedintemp Then users.loggedin = 0
             End If
 
             updateButtons(1)
@@ -2898,7 +2898,7 @@ Public Class frmMeasurementDisplay
 
             Dim loggedin As Boolean
 
-            stuffok = False
+            allowed = False
             loggedin = False
             globalheadercolour = COLOUR_HEADER_DANGER
             globalheadericon = 7
@@ -2906,33 +2906,33 @@ Public Class frmMeasurementDisplay
             formLeaving()
             If users.loggedin > 0 Then
                 If users.member(users.loggedin).rights And classusers.enumrights.setup Then
-                    stuffok = True
+                    allowed = True
                 Else
                     logininsuffientrights("Recording Menu")
-                    stuffok = False
+                    allowed = False
                 End If
             Else
                 If users.member(2).pin <> users.disablingpin Then
-                    stuffok = users.login(lang.titles(51))
-                    If stuffok And users.loggedin <> 0 Then
+                    allowed = users.login(lang.titles(51))
+                    If allowed And users.loggedin <> 0 Then
                         updateHeader()
                         If users.member(users.loggedin).rights And classusers.enumrights.setup Then
-                            stuffok = True
+                            allowed = True
                         Else
                             logininsuffientrights("Recording Menu")
-                            stuffok = False
+                            allowed = False
                         End If
                     End If
                 Else
 
                     users.loggedin = 2
-                    stuffok = True
+                    allowed = True
                     loggedin = True
 
                 End If
             End If
 
-            If stuffok Then
+            If allowed Then
                 frmMenuSetupRecording.ShowDialog()
 
                 If loggedin Then users.loggedin = 0
@@ -2951,7 +2951,7 @@ Public Class frmMeasurementDisplay
 
             Dim loggedin As Boolean
 
-            stuffok = False
+            allowed = False
             loggedin = False
             globalheadercolour = COLOUR_HEADER_DANGER
             globalheadericon = 7
@@ -2959,30 +2959,30 @@ Public Class frmMeasurementDisplay
             formLeaving()
             If users.loggedin > 0 Then
                 If users.member(users.loggedin).rights And classusers.enumrights.setup Then
-                    stuffok = True
+                    allowed = True
                 Else
                     logininsuffientrights("Reading Menu")
-                    stuffok = False
+                    allowed = False
                 End If
             ElseIf users.member(2).pin <> users.disablingpin Then
-                stuffok = users.login(lang.titles(18))
-                If stuffok And users.loggedin <> 0 Then
+                allowed = users.login(lang.titles(18))
+                If allowed And users.loggedin <> 0 Then
                     updateHeader()
                     If users.member(users.loggedin).rights And classusers.enumrights.setup Then
-                        stuffok = True
+                        allowed = True
                     Else
                         logininsuffientrights("Reading Menu")
-                        stuffok = False
+                        allowed = False
                     End If
                 End If
             Else
                 users.loggedin = 2
-                stuffok = True
+                allowed = True
                 loggedin = True
 
             End If
 
-            If stuffok Then
+            If allowed Then
                 frmMenuSetupReading.ShowDialog()
                 If loggedin Then users.loggedin = 0
                 If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedin Then users.loggedin = 0
@@ -3002,7 +3002,7 @@ Public Class frmMeasurementDisplay
 
             Dim loggedin As Boolean
 
-            stuffok = False
+            allowed = False
             loggedin = False
             globalheadercolour = COLOUR_HEADER_BROWN
             globalheadericon = 34
@@ -3010,30 +3010,30 @@ Public Class frmMeasurementDisplay
             formLeaving()
             If users.loggedin > 0 Then
                 If users.member(users.loggedin).rights And classusers.enumrights.data Then
-                    stuffok = True
+                    allowed = True
                 Else
                     logininsuffientrights("Saved Results")
-                    stuffok = False
+                    allowed = False
                 End If
             ElseIf users.member(2).pin <> users.disablingpin Then
-                stuffok = users.login(lang.names(13))
-                If stuffok And users.loggedin <> 0 Then
+                allowed = users.login(lang.names(13))
+                If allowed And users.loggedin <> 0 Then
                     updateHeader()
                     If users.member(users.loggedin).rights And classusers.enumrights.data Then
-                        stuffok = True
+                        allowed = True
                     Else
                         logininsuffientrights("Saved Results")
-                        stuffok = False
+                        allowed = False
                     End If
                 End If
             Else
                 users.loggedin = 2
-                stuffok = True
+                allowed = True
                 loggedin = True
 
             End If
 
-            If stuffok Then
+            If allowed Then
                 frmMenuDataSaved.ShowDialog()
                 If loggedin Then users.loggedin = 0
                 If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedin Then users.loggedin = 0
@@ -3058,7 +3058,7 @@ Public Class frmMeasurementDisplay
 
     Private Sub drawMeasDispCommonItems(ByRef gb As Graphics, Optional ByVal forcebatchopupdate As Boolean = False)
 
-        Dim lemarg As Integer
+        Dim leftmargin As Integer
         Dim itemmarg As Integer
 
         Dim xpos1, xpos2 As Integer
@@ -3069,7 +3069,7 @@ Public Class frmMeasurementDisplay
         Dim areabackcolour As Color = settingsareabackcolour()
 
 
-        lemarg = 16
+        leftmargin = 16
 
         itemmarg = 78
 
@@ -3083,8 +3083,8 @@ Public Class frmMeasurementDisplay
 
         gb.FillRectangle(New SolidBrush(areabackcolour), 0, 160, 480, 99)
 
-        gb.DrawString(lang.names(136), ftmenuvalue, sbtext, lemarg, ypos1)
-        gb.DrawString(lang.names(89), ftmenuvalue, sbtext, lemarg, ypos2)
+        gb.DrawString(lang.names(136), ftmenuvalue, sbtext, leftmargin, ypos1)
+        gb.DrawString(lang.names(89), ftmenuvalue, sbtext, leftmargin, ypos2)
 
         gb.DrawString(lang.names(70), ftmenuvalue, sbtext, xpos1, ypos1)
         gb.DrawString(lang.names(242), ftmenuvalue, sbtext, xpos1, ypos2)
@@ -3150,8 +3150,8 @@ Public Class frmMeasurementDisplay
 
     Private Sub picButData_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picButData.MouseUp
 
-        Dim stuffok As Boolean = False
-        Dim userisloggedin As Boolean = False
+        Dim allowed As Boolean = False
+        Dim loggedintemp As Boolean = False
 
         timerButtonHeld.Enabled = False
         globalheadercolour = COLOUR_HEADER_BROWN
@@ -3161,35 +3161,35 @@ Public Class frmMeasurementDisplay
         If users.loggedin > 0 Then
             If users.member(users.loggedin).rights And classusers.enumrights.data Then
                 updateHeader()
-                stuffok = True
+                allowed = True
             Else
                 logininsuffientrights("Data Menu")
-                stuffok = False
+                allowed = False
             End If
         ElseIf users.member(2).pin <> users.disablingpin Then
-            stuffok = users.login(lang.titles(55))
+            allowed = users.login(lang.titles(55))
             updateHeader()
-            If stuffok And users.loggedin <> 0 Then
+            If allowed And users.loggedin <> 0 Then
                 If users.member(users.loggedin).rights And classusers.enumrights.data Then
-                    stuffok = True
+                    allowed = True
                 Else
                     logininsuffientrights("Data Menu")
-                    stuffok = False
+                    allowed = False
                 End If
             Else
-                stuffok = False
+                allowed = False
             End If
         Else
             users.loggedin = 2
-            stuffok = True
-            userisloggedin = True
+            allowed = True
+            loggedintemp = True
         End If
 
         updateHeader()
 
-        If stuffok Then frmMenuData.ShowDialog()
+        If allowed Then frmMenuData.ShowDialog()
 
-        If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or userisloggedin Then users.loggedin = 0
+        If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedintemp Then users.loggedin = 0
         globalheadercolour = COLOUR_HEADER_SUCCESS
         globalheadericon = 30
 
