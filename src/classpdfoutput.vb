@@ -17,12 +17,12 @@ Public Class classpdfoutput
     ''' Points per millimetre (72 / 25.4). All layout values below are in millimetres converted to
     ''' PDF points.
     ''' </summary>
-    Private toMM As Single = 2.834646
-    Private pageWidth As Single = 210 * toMM
-    Private pageHeight As Single = 297 * toMM
-    Private pageLeftMargin As Single = 20 * toMM
-    Private pageLineSpacing As Single = 6 * toMM
-    Private pageTopMargin As Single = 20 * toMM
+    Private pointsPerMM As Single = 2.834646
+    Private pageWidth As Single = 210 * pointsPerMM
+    Private pageHeight As Single = 297 * pointsPerMM
+    Private pageLeftMargin As Single = 20 * pointsPerMM
+    Private pageLineSpacing As Single = 6 * pointsPerMM
+    Private pageTopMargin As Single = 20 * pointsPerMM
     ''' <summary>
     ''' Tab stops across the 210 mm page: tab A at 20 + (105 - 20) / 2 = 62.5 mm, tab B at the
     ''' centre, 105 mm, and tab C at 105 + 42.5 = 147.5 mm.
@@ -136,9 +136,9 @@ Public Class classpdfoutput
             End If
         End If
 
-        Dim alldir() As String = IO.Directory.GetFiles(path)
+        Dim files() As String = IO.Directory.GetFiles(path)
         ' The limit counts files directly in the target folder only.
-        If alldir.Length >= MAXFILES Then
+        If files.Length >= MAXFILES Then
             msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(347, 3), "", 7, False, False, False)
             createnewpdf = False
         End If
@@ -189,13 +189,13 @@ Public Class classpdfoutput
         ' The header always starts at the top margin, so it must be the first section drawn on a
         ' page. It leaves currY 25 mm lower, plus one heading line and two spacings.
         currY = pageTopMargin
-        pdfPage.Canvas.DrawText(instrument.model, fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY + (10 * toMM), 0, Graphics.PDFTextAlign.BaseLineLeft)
+        pdfPage.Canvas.DrawText(instrument.model, fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY + (10 * pointsPerMM), 0, Graphics.PDFTextAlign.BaseLineLeft)
         Dim img As New PDFImage(headerbitmap)
         ' The logo is 47 mm wide and right-aligned to the margin. The height argument of 1 is
         ' overridden because the aspect ratio is kept from the width.
-        pdfPage.Canvas.DrawImage(img, pageWidth - (47 * toMM) - pageLeftMargin, currY, 47 * toMM, 1, 0, Graphics.Shapes.PDFKeepAspectRatio.Width, Graphics.PDFContentMirroring.None)
+        pdfPage.Canvas.DrawImage(img, pageWidth - (47 * pointsPerMM) - pageLeftMargin, currY, 47 * pointsPerMM, 1, 0, Graphics.Shapes.PDFKeepAspectRatio.Width, Graphics.PDFContentMirroring.None)
 
-        currY += 25 * toMM
+        currY += 25 * pointsPerMM
 
         text1 = lang.dialogs(351)
         If result.servicestatus.ToLower.Contains("overdue") Then
@@ -206,7 +206,7 @@ Public Class classpdfoutput
         End If
 
         pdfPage.Canvas.DrawText(text1, fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
         currY += pageLineSpacing
 
         pdfPage.Canvas.DrawText(lang.dialogs(352), fntNormal, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
@@ -275,7 +275,7 @@ Public Class classpdfoutput
         Dim line() As String
 
         pdfPage.Canvas.DrawText("Diagnostic Data", fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
         currY += pageLineSpacing
 
         ' Lines are split on LF, and anything from a CR onward is dropped. CRLF and bare LF
@@ -308,26 +308,26 @@ Public Class classpdfoutput
         Dim revsuffix As String
         Dim builddate As Date
         Dim year, month, model As Integer
-        Dim str() As String
-        Dim operintial As String
+        Dim checklist() As String
+        Dim checkedtext As String
         Dim appname As String
         Dim appversion As Version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
 
         appname = System.Reflection.Assembly.GetExecutingAssembly().GetName().Name
         builddate = Now
-        operintial = ""
+        checkedtext = ""
         revsuffix = ""
 
         Dim line() As String
         Dim i As Integer
-        str = New String() {"Inside clean", "Cables checked", "Connections checked", "Display checked", "Outside clean", "Model labelling", "Base secured", "Service reset", "Backed up"}
+        checklist = New String() {"Inside clean", "Cables checked", "Connections checked", "Display checked", "Outside clean", "Model labelling", "Base secured", "Service reset", "Backed up"}
 
         ' KeyBuild fills year, month and model by reference. Only year is printed, as two digits
         ' after the fixed prefix.
         Declare_TX53_RFM340_DLL.KeyBuild(year, month, model)
 
         pdfPage.Canvas.DrawText("Inspection Check Report", fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
         currY += pageLineSpacing
         currY += pageLineSpacing
 
@@ -386,15 +386,15 @@ Public Class classpdfoutput
 
         pdfPage.Canvas.DrawText("Checked:", fntNormal, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
         For i = 0 To 8
-            ' Bit i of status belongs to checklist item str(i), with bit 0 as the first item. For
+            ' Bit i of status belongs to checklist item checklist(i), with bit 0 as the first item. For
             ' example, status &H1FE prints "No" only for the first item.
             If ((status And (1 << (i))) = 0) Then
-                operintial = " No"
+                checkedtext = " No"
             Else
-                operintial = " Yes"
+                checkedtext = " Yes"
             End If
-            pdfPage.Canvas.DrawText(str(i), fntNormal, Nothing, brushBlack, pageTabAPos, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-            pdfPage.Canvas.DrawText(operintial, fntNormal, Nothing, brushBlack, pageTabCPos, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
+            pdfPage.Canvas.DrawText(checklist(i), fntNormal, Nothing, brushBlack, pageTabAPos, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
+            pdfPage.Canvas.DrawText(checkedtext, fntNormal, Nothing, brushBlack, pageTabCPos, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
             currY += pageLineSpacing
         Next
 
@@ -419,22 +419,22 @@ Public Class classpdfoutput
     ''' </summary>
     Public Function outputreadinfo(ByRef result As classresult) As Boolean
         Dim bm As Drawing.Bitmap
-        Dim gth As Drawing.Graphics
+        Dim g As Drawing.Graphics
         Dim extrashown As Boolean
         Dim forbidden() As String = {"low", "medium", "high", "auto"}
         Dim str As String
         Dim tcstr As String
-        Dim ll As String
+        Dim settempsuffix As String
         Dim test As Integer
         Dim xpos As Single
 
-        ll = ""
+        settempsuffix = ""
 
         test = result.method.wavelength
 
 
         pdfPage.Canvas.DrawText(lang.dialogs(354), fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
         currY += pageLineSpacing
 
         pdfPage.Canvas.DrawText(lang.dialogs(355), fntNormal, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
@@ -446,7 +446,7 @@ Public Class classpdfoutput
         currY += pageLineSpacing
 
         pdfPage.Canvas.DrawText(lang.names(25), fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
         currY += pageLineSpacing
 
         If methods.usemethods = 0 Then
@@ -459,18 +459,18 @@ Public Class classpdfoutput
         pdfPage.Canvas.DrawText(lang.names(102), fntNormal, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
         str = result.method.scale
         bm = New Drawing.Bitmap(1, 1)
-        gth = Drawing.Graphics.FromImage(bm)
+        g = Drawing.Graphics.FromImage(bm)
         ' Width is measured with the on-screen font ftmenubutton against 190 pixels, not with the
         ' PDF font. If the full name is too wide, only the id is printed. Otherwise the id is
         ' appended in brackets, unless the name already has brackets. If that combined text is too
         ' wide, the plain name is used.
-        If gth.MeasureString(str, ftmenubutton).Width > 190 Then
+        If g.MeasureString(str, ftmenubutton).Width > 190 Then
             str = result.method.scaleid
         Else
             If Not (str.Contains("(") Or str.Contains(")")) Then
                 str &= " (" & result.method.scaleid & ")"
             End If
-            If gth.MeasureString(str, ftmenubutton).Width > 190 Then
+            If g.MeasureString(str, ftmenubutton).Width > 190 Then
                 str = result.method.scale
             End If
         End If
@@ -479,13 +479,13 @@ Public Class classpdfoutput
         pdfPage.Canvas.DrawText("TC:", fntNormal, Nothing, brushBlack, pageTabBPos, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
         tcstr = result.method.tc
         ' Same width rule as for the scale above, applied to the TC name and its id.
-        If gth.MeasureString(tcstr, ftmenubutton).Width > 190 Then
+        If g.MeasureString(tcstr, ftmenubutton).Width > 190 Then
             tcstr = result.method.tcid
         Else
             If Not (tcstr.Contains("(") Or tcstr.Contains(")")) Then
                 tcstr &= " (" & result.method.tcid & ")"
             End If
-            If gth.MeasureString(tcstr, ftmenubutton).Width > 190 Then
+            If g.MeasureString(tcstr, ftmenubutton).Width > 190 Then
                 tcstr = result.method.tc
             End If
         End If
@@ -496,11 +496,11 @@ Public Class classpdfoutput
         ' Temperature mode 0 adds a bracketed qualifier from lang.names(131) after the set
         ' temperature.
         If config.temp.mode = 0 Then
-            ll = " (" & lang.names(131) & ")"
+            settempsuffix = " (" & lang.names(131) & ")"
         End If
 
         pdfPage.Canvas.DrawText(lang.names(52) & ":", fntNormal, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-        pdfPage.Canvas.DrawText(result.method.settemp.ToString("0.0") & "°C" & ll, fntNormal, Nothing, brushBlack, pageTabAPos, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
+        pdfPage.Canvas.DrawText(result.method.settemp.ToString("0.0") & "°C" & settempsuffix, fntNormal, Nothing, brushBlack, pageTabAPos, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
 
 
         pdfPage.Canvas.DrawText(lang.names(244), fntNormal, Nothing, brushBlack, pageTabBPos, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
@@ -614,7 +614,7 @@ Public Class classpdfoutput
         ' for values above zero.
         If config.glp.batch <> 0 Or config.glp.loguser <> 0 Then
             pdfPage.Canvas.DrawText(lang.dialogs(357), fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-            pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+            pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
             currY += pageLineSpacing
 
             xpos = pageLeftMargin
@@ -650,7 +650,7 @@ Public Class classpdfoutput
             t = ""
         End If
         pdfPage.Canvas.DrawText(lang.dialogs(359) & t, fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
         currY += pageLineSpacing
 
         pdfPage.Canvas.DrawText(lang.names(136), fntNormal, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
@@ -730,7 +730,7 @@ Public Class classpdfoutput
         ' result.source must hold at least method.scans entries.
         If result.method.scans > 1 Then
             pdfPage.Canvas.DrawText("Source Data (" & result.method.scans.ToString & " scans)", fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-            pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+            pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
             currY += pageLineSpacing
 
             pdfPage.Canvas.DrawText("Time", fntNormal, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
@@ -774,7 +774,7 @@ Public Class classpdfoutput
     ''' </summary>
     Public Function outputcompactresultheader() As Boolean
         pdfPage.Canvas.DrawText(lang.dialogs(359), fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+        pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
         currY += pageLineSpacing
 
 
@@ -875,7 +875,7 @@ Public Class classpdfoutput
         ' never starts a second page.
         currY = pageHeight - pageTopMargin - pageLineSpacing
         pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY, pageWidth - pageLeftMargin, currY)
-        currY += 5 * toMM
+        currY += 5 * pointsPerMM
 
         ' This timestamp is the time the report is written, not the time of the measurement.
         pdfPage.Canvas.DrawText(Now.ToString(config.datetime.currentdateformat & " HH:mm:ss"), fntNormal, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
@@ -908,8 +908,8 @@ Public Class classpdfoutput
         Dim i As Integer
         Dim datenow As Date
         Dim result As Boolean
-        Dim pagency As Single
-        Dim pagexcolumn, pagelycolumn As Single
+        Dim namex As Single
+        Dim numberx, columntopy As Single
 
         ' When hidenom is nonzero, the first two stored methods are left out and the numbering
         ' restarts at 001. The number printed below, i + 1, matches column 0 in both cases.
@@ -946,39 +946,39 @@ Public Class classpdfoutput
                 ' the generic section titles.
                 outputheader(New classresult)
                 pdfPage.Canvas.DrawText(lang.names(140), fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-                pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+                pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
                 currY += pageLineSpacing
 
                 pdfPage.Canvas.DrawText(lang.names(266), fntNormal, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
                 ' The label is printed without its last character, 20 mm left of the tab (42.5 mm,
                 ' or 127.5 mm for the second column).
-                pdfPage.Canvas.DrawText(lang.names(76).Substring(0, lang.names(76).Length - 1), fntNormal, Nothing, brushBlack, pageTabAPos - (20 * toMM), currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
+                pdfPage.Canvas.DrawText(lang.names(76).Substring(0, lang.names(76).Length - 1), fntNormal, Nothing, brushBlack, pageTabAPos - (20 * pointsPerMM), currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
 
                 If mcount > 32 Then
                     pdfPage.Canvas.DrawText(lang.names(266), fntNormal, Nothing, brushBlack, pageTabBPos, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-                    pdfPage.Canvas.DrawText(lang.names(76).Substring(0, lang.names(76).Length - 1), fntNormal, Nothing, brushBlack, pageTabCPos - (20 * toMM), currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
+                    pdfPage.Canvas.DrawText(lang.names(76).Substring(0, lang.names(76).Length - 1), fntNormal, Nothing, brushBlack, pageTabCPos - (20 * pointsPerMM), currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
                 End If
                 currY += pageLineSpacing
 
-                pagelycolumn = currY
+                columntopy = currY
                 For i = 0 To mcount - 1
                     If i < 32 Then
-                        pagexcolumn = pageLeftMargin
-                        pagency = pageTabAPos - (20 * toMM)
+                        numberx = pageLeftMargin
+                        namex = pageTabAPos - (20 * pointsPerMM)
                     Else
-                        pagexcolumn = pageTabBPos
-                        pagency = pageTabCPos - (20 * toMM)
+                        numberx = pageTabBPos
+                        namex = pageTabCPos - (20 * pointsPerMM)
                     End If
 
                     ' The second column starts on the same line as the first row of the first
                     ' column.
                     If i = 32 Then
 
-                        currY = pagelycolumn
+                        currY = columntopy
                     End If
 
-                    pdfPage.Canvas.DrawText((i + 1).ToString, fntNormal, Nothing, brushBlack, pagexcolumn, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-                    pdfPage.Canvas.DrawText(methodlist(1, i), fntNormal, Nothing, brushBlack, pagency, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
+                    pdfPage.Canvas.DrawText((i + 1).ToString, fntNormal, Nothing, brushBlack, numberx, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
+                    pdfPage.Canvas.DrawText(methodlist(1, i), fntNormal, Nothing, brushBlack, namex, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
                     currY += pageLineSpacing
                 Next
 
@@ -1017,7 +1017,7 @@ Public Class classpdfoutput
 
             outputheader(New classresult)
             pdfPage.Canvas.DrawText(lang.dialogs(96), fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-            pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+            pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
             currY += pageLineSpacing
 
             currY += pageLineSpacing
@@ -1107,7 +1107,7 @@ Public Class classpdfoutput
 
             outputheader(New classresult)
             pdfPage.Canvas.DrawText("Instrument Information", fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-            pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+            pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
             currY += pageLineSpacing
             currY += pageLineSpacing
 
@@ -1214,7 +1214,7 @@ Public Class classpdfoutput
 
             outputheader(New classresult)
             pdfPage.Canvas.DrawText(lang.names(289), fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
-            pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * toMM), pageWidth - pageLeftMargin, currY + (1.5 * toMM))
+            pdfPage.Canvas.DrawLine(penBlack, pageLeftMargin, currY + (1.5 * pointsPerMM), pageWidth - pageLeftMargin, currY + (1.5 * pointsPerMM))
             currY += pageLineSpacing
             currY += pageLineSpacing
 
