@@ -100,48 +100,48 @@ Public Class classmethods
         ''' any other size are ignored.
         ''' </summary>
         Public Function loadpicture(Optional ByVal forceload As Boolean = False) As Boolean
-            Dim b As Bitmap
-            Dim a As String
+            Dim picture As Bitmap
+            Dim picturepath As String
             loadpicture = False
             If idbitmap Is Nothing Or forceload Then
-                a = "\SDMemory\ADP600\User\Pictures\method_" & name & ".png"
-                If System.IO.File.Exists(a) Then
-                    b = New Bitmap(a)
-                    If b.Width = 50 And b.Height = 50 Then
-                        Me.idbitmap = b
+                picturepath = "\SDMemory\ADP600\User\Pictures\method_" & name & ".png"
+                If System.IO.File.Exists(picturepath) Then
+                    picture = New Bitmap(picturepath)
+                    If picture.Width = 50 And picture.Height = 50 Then
+                        Me.idbitmap = picture
                     Else
-                        b.Dispose()
+                        picture.Dispose()
                     End If
                     ' The result is True when a .png file exists, even if its size was rejected;
                     ' the .jpg branches leave the result unchanged.
                     loadpicture = True
                 End If
-                a = "\SDMemory\ADP600\User\Pictures\method_" & name & ".jpg"
-                If System.IO.File.Exists(a) Then
-                    b = New Bitmap(a)
-                    If b.Width = 50 And b.Height = 50 Then
-                        Me.idbitmap = b
+                picturepath = "\SDMemory\ADP600\User\Pictures\method_" & name & ".jpg"
+                If System.IO.File.Exists(picturepath) Then
+                    picture = New Bitmap(picturepath)
+                    If picture.Width = 50 And picture.Height = 50 Then
+                        Me.idbitmap = picture
                     Else
-                        b.Dispose()
+                        picture.Dispose()
                     End If
                 End If
-                a = "\SDMemory\ADP600\User\Pictures\method-" & name & ".png"
-                If System.IO.File.Exists(a) Then
-                    b = New Bitmap(a)
-                    If b.Width = 50 And b.Height = 50 Then
-                        Me.idbitmap = b
+                picturepath = "\SDMemory\ADP600\User\Pictures\method-" & name & ".png"
+                If System.IO.File.Exists(picturepath) Then
+                    picture = New Bitmap(picturepath)
+                    If picture.Width = 50 And picture.Height = 50 Then
+                        Me.idbitmap = picture
                     Else
-                        b.Dispose()
+                        picture.Dispose()
                     End If
                     loadpicture = True
                 End If
-                a = "\SDMemory\ADP600\User\Pictures\method-" & name & ".jpg"
-                If System.IO.File.Exists(a) Then
-                    b = New Bitmap(a)
-                    If b.Width = 50 And b.Height = 50 Then
-                        Me.idbitmap = b
+                picturepath = "\SDMemory\ADP600\User\Pictures\method-" & name & ".jpg"
+                If System.IO.File.Exists(picturepath) Then
+                    picture = New Bitmap(picturepath)
+                    If picture.Width = 50 And picture.Height = 50 Then
+                        Me.idbitmap = picture
                     Else
-                        b.Dispose()
+                        picture.Dispose()
                     End If
                 End If
 
@@ -155,8 +155,8 @@ Public Class classmethods
         Public Function output(ByVal includefieldnames As Boolean, Optional ByVal includename As Boolean = True) As String
             Dim str As String = ""
             Dim x As Byte
-            Dim e As New classlimits.classlimititem
-            Dim blankexp As New classlimits.classlimititem
+            Dim limit As New classlimits.classlimititem
+            Dim blanklimit As New classlimits.classlimititem
             If includefieldnames Then
                 If includename Then
                     str = "name='" & SQL.FormatString(name) & "',"
@@ -174,19 +174,19 @@ Public Class classmethods
                 ' the row has the same shape whatever the limit count.
                 For x = 0 To 2
                     If x < limits.items.Count Then
-                        e = limits.items(x)
+                        limit = limits.items(x)
                     Else
-                        ' blankexp is reused for every padded slot; its fields are reset each time
+                        ' blanklimit is reused for every padded slot; its fields are reset each time
                         ' before they are written.
-                        e = blankexp
-                        e.parameter = classlimits.parameters.notset
-                        e.upper = 0
-                        e.lower = 0
+                        limit = blanklimit
+                        limit.parameter = classlimits.parameters.notset
+                        limit.upper = 0
+                        limit.lower = 0
                     End If
                     ' Chr(x + 48) gives the digit character, so x = 1 yields "limits_1_parameter".
-                    str = str & "limits_" & Chr(x + 48) & "_parameter=" & Convert.ToByte(e.parameter).ToString & ","
-                    str = str & "limits_" & Chr(x + 48) & "_upper=" & e.upper.ToString & ","
-                    str = str & "limits_" & Chr(x + 48) & "_lower=" & e.lower.ToString & ","
+                    str = str & "limits_" & Chr(x + 48) & "_parameter=" & Convert.ToByte(limit.parameter).ToString & ","
+                    str = str & "limits_" & Chr(x + 48) & "_upper=" & limit.upper.ToString & ","
+                    str = str & "limits_" & Chr(x + 48) & "_lower=" & limit.lower.ToString & ","
                 Next
 
                 For x = 0 To 5
@@ -223,17 +223,17 @@ Public Class classmethods
                 For x = 0 To 2
 
                     If x < limits.items.Count Then
-                        e = limits.items(x)
+                        limit = limits.items(x)
                     Else
-                        e = blankexp
-                        e.parameter = classlimits.parameters.notset
-                        e.upper = 0
-                        e.lower = 0
+                        limit = blanklimit
+                        limit.parameter = classlimits.parameters.notset
+                        limit.upper = 0
+                        limit.lower = 0
                     End If
 
-                    str = str & Convert.ToByte(e.parameter).ToString & ","
-                    str = str & e.upper.ToString & ","
-                    str = str & e.lower.ToString & ","
+                    str = str & Convert.ToByte(limit.parameter).ToString & ","
+                    str = str & limit.upper.ToString & ","
+                    str = str & limit.lower.ToString & ","
                 Next
 
                 For x = 0 To 5
@@ -263,38 +263,38 @@ Public Class classmethods
         End Function
 
         Public Function outputcsvbasic(ByVal includename As Boolean, Optional ByVal includelastcomma As Boolean = True, Optional ByVal spaceaftercomma As String = "", Optional ByVal doublequotesaroundstrings As Boolean = False) As String
-            Dim e As String = ""
+            Dim csv As String = ""
             Dim quotes As String = ""
             If doublequotesaroundstrings Then
                 quotes = Chr(34)
             End If
             If includename Then
-                e = quotes & name & quotes & "," & spaceaftercomma
+                csv = quotes & name & quotes & "," & spaceaftercomma
             End If
             ' The degree sign is replaced by an apostrophe in the exported scale text, so "angular
             ' (°a)" is exported as "angular ('a)".
-            e = e & quotes & scale.Replace("°", "'") & quotes & "," & spaceaftercomma
-            e = e & quotes & tc & quotes & "," & spaceaftercomma
-            e = e & settemp.ToString & "," & spaceaftercomma
-            e = e & wavelength.ToString & "," & spaceaftercomma
+            csv = csv & quotes & scale.Replace("°", "'") & quotes & "," & spaceaftercomma
+            csv = csv & quotes & tc & quotes & "," & spaceaftercomma
+            csv = csv & settemp.ToString & "," & spaceaftercomma
+            csv = csv & wavelength.ToString & "," & spaceaftercomma
 
-            e = e & scans.ToString & "," & spaceaftercomma
+            csv = csv & scans.ToString & "," & spaceaftercomma
 
             ' The first cut removes the space when spaceaftercomma is one character, and the
             ' second cut then removes the comma. For example "589, " becomes "589". With no space
             ' only the comma is cut.
             If Not includelastcomma Then
-                e = e.Substring(0, e.Length - 1)
+                csv = csv.Substring(0, csv.Length - 1)
                 If spaceaftercomma.Length = 1 Then
-                    e = e.Substring(0, e.Length - 1)
+                    csv = csv.Substring(0, csv.Length - 1)
                 End If
             End If
-            outputcsvbasic = e
+            outputcsvbasic = csv
         End Function
 
         Public Sub copycontents(ByRef dest As classmethod)
             Dim i As Integer
-            Dim j As classlimits.classlimititem
+            Dim copy As classlimits.classlimititem
             dest.name = Me.name
             dest.resol = Me.resol
             dest.resoltemp = Me.resoltemp
@@ -311,11 +311,11 @@ Public Class classmethods
             Next
             dest.limits.items.Clear()
             For i = 0 To Me.limits.items.Count - 1
-                j = New classlimits.classlimititem
-                j.lower = Me.limits.items(i).lower
-                j.upper = Me.limits.items(i).upper
-                j.parameter = Me.limits.items(i).parameter
-                dest.limits.items.Add(j)
+                copy = New classlimits.classlimititem
+                copy.lower = Me.limits.items(i).lower
+                copy.upper = Me.limits.items(i).upper
+                copy.parameter = Me.limits.items(i).parameter
+                dest.limits.items.Add(copy)
             Next
             dest.stability.mode = Me.stability.mode
             dest.stability.noof = Me.stability.noof
@@ -433,23 +433,23 @@ Public Class classmethods
             End If
         End Function
         Public Function limitssummary() As String
-            Dim e As String = ""
+            Dim text As String = ""
 
             Dim param() As String = {"reading", "temp", "od", "free"}
             Dim i As Integer
             If Me.limits.items.Count = 0 Then
-                e = "none"
+                text = "none"
             Else
                 For i = 0 To Me.limits.items.Count - 1
                     ' param is indexed by the limit's parameter value, so only values 0-3 are
                     ' valid. The notset (99) slots are dropped on load and never reach this list.
-                    e = e & param(Me.limits.items(i).parameter) & " " & Me.limits.items(i).lower.ToString & " to " & Me.limits.items(i).upper.ToString
+                    text = text & param(Me.limits.items(i).parameter) & " " & Me.limits.items(i).lower.ToString & " to " & Me.limits.items(i).upper.ToString
                     If i < Me.limits.items.Count - 1 Then
-                        e = e & ", "
+                        text = text & ", "
                     End If
                 Next
             End If
-            limitssummary = e
+            limitssummary = text
         End Function
 
         ''' <summary>
@@ -528,14 +528,14 @@ Public Class classmethods
         Dim tablecontent(40, 200) As String
         Dim i As Integer
         Dim str As String = ""
-        Dim e As Integer
-        Dim r As Boolean
-        Dim p, cont As Integer
+        Dim rowcount As Integer
+        Dim found As Boolean
+        Dim tableread, colcount As Integer
 
-        Dim w As Boolean = digiTECCollect.running
+        Dim collectorwasrunning As Boolean = digiTECCollect.running
         ' The collector is told to finish and polled every 500 ms until it stops, so it is not
         ' running during the database work; it is restarted only if it was running on entry.
-        If w Then
+        If collectorwasrunning Then
             digiTECCollect.finish = True
             Do While digiTECCollect.running
                 Threading.Thread.Sleep(500)
@@ -544,9 +544,9 @@ Public Class classmethods
 
         SQL.DB_Open(True, "\SDMemory\ADP600\Databases\CONFIG.SDF", "CONFIG_DB_PASSWORD")
         methods.items.Clear()
-        p = SQL.Get_Table("methods", tablecontent, cont, e, "i", "*", "")
-        If p Then
-            For i = 0 To e - 1
+        tableread = SQL.Get_Table("methods", tablecontent, colcount, rowcount, "i", "*", "")
+        If tableread Then
+            For i = 0 To rowcount - 1
                 Dim m As New classmethods.classmethod
                 m.name = tablecontent(0, i)
                 m.scale = tablecontent(1, i)
@@ -637,21 +637,21 @@ Public Class classmethods
 
         ' Each setting is changed only when its lookup succeeds, so missing config rows leave the
         ' current in-memory values.
-        r = SQL.Get_Text_Generic("value", "config", "lookup='methods_usemethods'", str)
-        If r Then
+        found = SQL.Get_Text_Generic("value", "config", "lookup='methods_usemethods'", str)
+        If found Then
             methods.usemethods = Convert.ToByte(str)
         End If
-        r = SQL.Get_Text_Generic("value", "config", "lookup='methods_selected'", str)
-        If r Then
+        found = SQL.Get_Text_Generic("value", "config", "lookup='methods_selected'", str)
+        If found Then
             methods.selected = Convert.ToByte(str)
         End If
 
-        r = SQL.Get_Text_Generic("value", "config", "lookup='methods_hidenom'", str)
-        If r Then
+        found = SQL.Get_Text_Generic("value", "config", "lookup='methods_hidenom'", str)
+        If found Then
             methods.hidenom = Convert.ToByte(str)
         End If
-        r = SQL.Get_Text_Generic("value", "config", "lookup='methods_selectmeth'", str)
-        If r Then
+        found = SQL.Get_Text_Generic("value", "config", "lookup='methods_selectmeth'", str)
+        If found Then
             methods.selectmeth = Convert.ToByte(str)
         End If
 
@@ -671,7 +671,7 @@ Public Class classmethods
                 methods.selected = 0
             End If
         End If
-        If w Then
+        If collectorwasrunning Then
             digiTECCollect.start()
         End If
         SQL.DB_Open(False, "", "")
@@ -728,19 +728,19 @@ Public Class classmethods
     ''' without a -1 check. The row is deleted by its stored i, not by name.
     ''' </summary>
     Public Function remove(ByVal methodname As String) As Boolean
-        Dim g As Integer = methods.findindex(methodname)
-        Dim h As Integer
-        h = CInt(methods.items(g).i)
-        methods.items.Remove(methods.items(g))
+        Dim index As Integer = methods.findindex(methodname)
+        Dim rowid As Integer
+        rowid = CInt(methods.items(index).i)
+        methods.items.Remove(methods.items(index))
         SQL.DB_Open(True, "\SDMemory\ADP600\Databases\CONFIG.SDF", "CONFIG_DB_PASSWORD")
-        SQL.Remove_From_Table("methods", "i", h.ToString)
+        SQL.Remove_From_Table("methods", "i", rowid.ToString)
         SQL.DB_Open(False, "", "")
         ' Keeps selected pointing at the same method. Removing an earlier entry shifts the
         ' selection down by one, and removing the selected one resets it through
         ' initselectedmethod.
-        If g = methods.selected Then
+        If index = methods.selected Then
             initselectedmethod()
-        ElseIf g < methods.selected Then
+        ElseIf index < methods.selected Then
             methods.selected -= 1
         End If
         remove = True
@@ -783,8 +783,8 @@ Public Class classmethods
     ''' </summary>
     Public Sub copycontents(ByRef source As classmethod, ByRef destination As classmethod)
         Dim i As Integer
-        Dim j As New classmethod.classlimits.classlimititem
-        Dim k As classmethod.classlimits.classlimititem
+        Dim copy As New classmethod.classlimits.classlimititem
+        Dim limit As classmethod.classlimits.classlimititem
         destination.i = source.i
         destination.name = source.name
         destination.scale = source.scale
@@ -799,12 +799,12 @@ Public Class classmethods
         destination.stability.noof = source.stability.noof
 
         destination.limits.items.Clear()
-        For Each k In source.limits.items
-            j = New classmethod.classlimits.classlimititem
-            j.parameter = k.parameter
-            j.lower = k.lower
-            j.upper = k.upper
-            destination.limits.items.Add(j)
+        For Each limit In source.limits.items
+            copy = New classmethod.classlimits.classlimititem
+            copy.parameter = limit.parameter
+            copy.lower = limit.lower
+            copy.upper = limit.upper
+            destination.limits.items.Add(copy)
         Next
 
         For i = 0 To 5
@@ -851,66 +851,66 @@ Public Class classmethods
     ''' in the list. All selection settings are then reset to 0 and saved.
     ''' </summary>
     Public Sub initialise()
-        Dim k As classmethod
+        Dim m As classmethod
         SQL.DB_Open(True, "\SDMemory\ADP600\Databases\CONFIG.SDF", "CONFIG_DB_PASSWORD")
         SQL.Delete_All("methods")
         methods.items.Clear()
 
-        k = New classmethod
-        k.i = 0
-        k.name = "normal"
+        m = New classmethod
+        m.i = 0
+        m.name = "normal"
         ' Models whose name starts with "adp" default to the angular scale; all others default to
         ' the ISS scale. The model string needs at least three characters.
         If instrument.model.Substring(0, 3).ToLower = "adp" Then
-            k.scale = "angular (°a)"
+            m.scale = "angular (°a)"
         Else
-            k.scale = "iss (°z)"
+            m.scale = "iss (°z)"
         End If
-        k.tc = "none"
-        k.range = 3
-        k.tubelength = 2
-        k.multi = 1
-        k.resoltemp = 0
-        k.scans = 1
-        k.wavelength = 589
-        k.settemp = 20
-        k.resol = 1
-        k.resoltemp = 1
-        k.stability.mode = classmethod.classstability.STABNONE
-        k.secmode = classmethod.secomodes.none
-        k.secscale = k.scale
-        k.sectc = k.tc
-        k.secresol = instrument.maxresol
-        ' add replaces k.i with one more than the current maximum.
-        methods.add(k)
+        m.tc = "none"
+        m.range = 3
+        m.tubelength = 2
+        m.multi = 1
+        m.resoltemp = 0
+        m.scans = 1
+        m.wavelength = 589
+        m.settemp = 20
+        m.resol = 1
+        m.resoltemp = 1
+        m.stability.mode = classmethod.classstability.STABNONE
+        m.secmode = classmethod.secomodes.none
+        m.secscale = m.scale
+        m.sectc = m.tc
+        m.secresol = instrument.maxresol
+        ' add replaces m.i with one more than the current maximum.
+        methods.add(m)
 
-        k = New classmethod
-        k.i = 1
-        k.name = "span"
+        m = New classmethod
+        m.i = 1
+        m.name = "span"
         If instrument.model.Substring(0, 3).ToLower = "adp" Then
-            k.scale = "angular (°a)"
+            m.scale = "angular (°a)"
         Else
-            k.scale = "iss (°z)"
+            m.scale = "iss (°z)"
         End If
-        k.tc = "none"
-        k.range = 3
-        k.tubelength = 2
-        k.multi = 1
-        k.resoltemp = 0
-        k.scans = 1
-        k.wavelength = 589
-        k.settemp = 20
-        k.resol = 1
-        k.resoltemp = 1
-        k.stability.mode = classmethod.classstability.STABNONE
-        k.stability.parameter = 0
-        k.stability.value = 0.00001
-        k.stability.noof = 5
-        k.secmode = classmethod.secomodes.none
-        k.secscale = k.scale
-        k.sectc = k.tc
-        k.secresol = instrument.maxresol
-        methods.add(k)
+        m.tc = "none"
+        m.range = 3
+        m.tubelength = 2
+        m.multi = 1
+        m.resoltemp = 0
+        m.scans = 1
+        m.wavelength = 589
+        m.settemp = 20
+        m.resol = 1
+        m.resoltemp = 1
+        m.stability.mode = classmethod.classstability.STABNONE
+        m.stability.parameter = 0
+        m.stability.value = 0.00001
+        m.stability.noof = 5
+        m.secmode = classmethod.secomodes.none
+        m.secscale = m.scale
+        m.sectc = m.tc
+        m.secresol = instrument.maxresol
+        methods.add(m)
 
         methods.hidenom = 0
         methods.selected = 0
