@@ -1608,7 +1608,7 @@ Public Class frmMeasurementDisplay
 
                 For k As Integer = 0 + (methods.hidenom * 2) To methods.items.Count - 1
                     alist.items.Add(New classalist.classitem(methods.items(k).name, buttoncolouropt, 17))
-                    CType(alist.items(alist.items.Count - 1), classalist.classitem).idbitmap = methods.items(k).idbitmap
+                    alist.items(alist.items.Count - 1).idbitmap = methods.items(k).idbitmap
                 Next
 
                 If methods.selectmeth = 0 Then
