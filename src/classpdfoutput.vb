@@ -245,9 +245,7 @@ Public Class classpdfoutput
     ''' filename field must already be set.
     ''' </summary>
     Public Function multiheader(ByRef result As classresult) As Boolean
-        Dim path As String = "\SDMemory\ADP600\User\PDFs\" & result.average.datenum.Year.ToString("0000") & "\" & result.average.datenum.Month.ToString("00") & "\"
-        Dim newpdf As Boolean = createnewpdf(path)
-        If newpdf Then
+        If createnewpdf("\SDMemory\ADP600\User\PDFs\" & result.average.datenum.Year.ToString("0000") & "\" & result.average.datenum.Month.ToString("00") & "\") Then
             outputheader(result)
             outputreadinfo(result)
         End If

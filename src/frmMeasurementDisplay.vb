@@ -142,12 +142,10 @@ Public Class frmMeasurementDisplay
 
                     If config.calib.warningfreq > 0 Then
                         Dim sincelastspan As TimeSpan = Now.Subtract(optics.newcalib.returncalibwavelen(methods.items(methods.selected).wavelength).lastspanday)
-                        Dim mytext As String
                         Dim mystringbuilder As Text.StringBuilder
                         If sincelastspan.Days >= config.calib.warningfreq Then
-                            mytext = lang.dialogsnext(211, 2)
                             mystringbuilder = New Text.StringBuilder()
-                            mystringbuilder.AppendFormat(mytext, sincelastspan.Days.ToString("0"))
+                            mystringbuilder.AppendFormat(lang.dialogsnext(211, 2), sincelastspan.Days.ToString("0"))
                             If msgpopup.showdialog(lang.dialogs(9), mystringbuilder.ToString, lang.keyrefsmuli(21)) = 1 Then
                                 syslog.add(classsyslog.types.calibration, "Calibration warning ignored. (" & sincelastspan.Days.ToString & " days since last span)")
                             Else
@@ -2256,16 +2254,13 @@ Public Class frmMeasurementDisplay
 
     Public Function serialinterface_readbyte(ByRef port As Object) As Byte
 
-        Dim instring As String
-
         If TypeOf port Is System.IO.Ports.SerialPort Then
             Dim ports As System.IO.Ports.SerialPort = CType(port, System.IO.Ports.SerialPort)
             Do
             Loop While ports.BytesToRead = 0
             Return ports.ReadByte
         Else
-            instring = CType(port, String)
-            If instring = "TCP" Then
+            If CType(port, String) = "TCP" Then
                 Return TCPReadByte()
             Else
                 Return USBCommsReadByte()
@@ -2277,15 +2272,12 @@ Public Class frmMeasurementDisplay
 
     Public Sub serialinterface_write(ByRef port As Object, ByVal outstring As String)
 
-        Dim instring As String
-
         If TypeOf port Is System.IO.Ports.SerialPort Then
             Dim ports As System.IO.Ports.SerialPort = CType(port, System.IO.Ports.SerialPort)
 
             ports.Write(outstring)
         Else
-            instring = CType(port, String)
-            If instring = "TCP" Then
+            If CType(port, String) = "TCP" Then
                 TCPWrite(outstring)
             Else
                 USBCommsWrite(outstring)
@@ -2362,8 +2354,7 @@ Public Class frmMeasurementDisplay
             If ports.BytesToRead > 0 Then inbyte = CByte(ports.ReadByte)
 
         Else
-            Dim drop As String = CType(port, String)
-            If drop = "TCP" Then
+            If CType(port, String) = "TCP" Then
                 Do
                     If TCPDataAvailable() Then
                         inbyte = TCPReadByte()
@@ -2416,14 +2407,11 @@ Public Class frmMeasurementDisplay
     End Function
 
     Public Function serialinterface_dataavailable(ByRef port As Object) As Boolean
-        Dim instring As String
-
         If TypeOf port Is System.IO.Ports.SerialPort Then
             Dim ports As System.IO.Ports.SerialPort = CType(port, System.IO.Ports.SerialPort)
             Return Not (ports.BytesToRead = 0)
         ElseIf TypeOf port Is String Then
-            instring = CType(port, String)
-            If instring = "TCP" Then
+            If CType(port, String) = "TCP" Then
                 Return TCPDataAvailable()
             Else
                 Return USBCommsDataAvailable()
@@ -2441,7 +2429,6 @@ Public Class frmMeasurementDisplay
 
         Dim stopw As Stopwatch = New Stopwatch()
 
-        Dim stringstr As String = ""
         Dim popuppending As Boolean
 
         popuppending = True
@@ -2454,8 +2441,7 @@ Public Class frmMeasurementDisplay
                     If TypeOf port Is System.IO.Ports.SerialPort Then
                         drawPopupPicBox(picPopup, lang.names(113), ftmenubutton)
                     Else
-                        stringstr = CType(port, String)
-                        If stringstr = "TCP" Then
+                        If CType(port, String) = "TCP" Then
                             drawPopupPicBox(picPopup, lang.names(223) & " " & lang.names(113), ftmenubutton)
                         Else
                             drawPopupPicBox(picPopup, lang.names(215) & " " & lang.names(113), ftmenubutton)
