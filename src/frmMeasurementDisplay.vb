@@ -177,7 +177,7 @@ Public Class frmMeasurementDisplay
 
                         If proceed Then
                             timerUpdateMeasureDisplay.Enabled = True
-                            result.saved = 0
+                            result.saved = classresult.actions.none
                             If methods.zeromode Then
                                 methods.zeromode = False
                             End If
@@ -396,7 +396,7 @@ Public Class frmMeasurementDisplay
     ''' <summary>Starts a zero read in zero mode (the Zero button, and the remote command C+Z).</summary>
     Private Sub startzero(ByVal updatesource As Boolean)
         timerUpdateMeasureDisplay.Enabled = True
-        result.saved = 0
+        result.saved = classresult.actions.none
         drawMeasurement()
 
         methods.zeromode = True
@@ -436,7 +436,7 @@ Public Class frmMeasurementDisplay
         Static lastitemselected As Integer = -1
         Dim mmitem As Integer
 
-        If result.saved = 1 Then
+        If result.saved = classresult.actions.valid Then
             If result.method.name = "span" Then
                 Exit Sub
             End If
@@ -486,7 +486,7 @@ Public Class frmMeasurementDisplay
         methods.items(methods.selected).copycontents(temp)
 
 
-        If result.saved = 1 Then
+        If result.saved = classresult.actions.valid Then
             If result.method.name = "span" Then
                 Exit Sub
             End If
@@ -620,7 +620,7 @@ Public Class frmMeasurementDisplay
     ''' </summary>
     Private Sub modeconfigchanged(ByVal temp As classmethods.classmethod)
         If temp.different(methods.items(methods.selected), False) Then
-            result.saved = 0
+            result.saved = classresult.actions.none
             syslog.add(classsyslog.types.settings, "Mode configuration changed. (" & methods.selectedmethod.summary & ")")
 
             If methods.zeromode Then
@@ -1217,7 +1217,7 @@ Public Class frmMeasurementDisplay
             drawiconbutton(bmPrint, 0, lang.keyrefs(33), 29, True, 1)
         ElseIf config.record.recordafterread Then
             drawiconbutton(bmPrint, buttonstate, lang.keyrefs(37), 28, True, 1)
-        ElseIf result.saved = 2 Then
+        ElseIf result.saved = classresult.actions.saved_to_db Then
             drawiconbutton(bmPrint, buttonstate, lang.keyrefs(36), 28, True, 1)
         Else
             drawiconbutton(bmPrint, buttonstate, lang.keyrefs(33), 29, True, 1)
@@ -1271,7 +1271,7 @@ Public Class frmMeasurementDisplay
         Dim myicon As Bitmap = Nothing
         Dim methodname, methodtype As String
 
-        If result.saved = 0 Or result.saved = 3 Then
+        If result.saved = classresult.actions.none Or result.saved = classresult.actions.error_detected Then
             methodname = methods.items(methods.selected).name
             myicon = methods.items(methods.selected).idbitmap
         Else
@@ -1440,7 +1440,7 @@ Public Class frmMeasurementDisplay
 
         Dim myreadingbackcolour As Color = Color.FromArgb(218, 216, 214)
 
-        If result.saved = 1 Or result.saved = 2 Then
+        If result.saved = classresult.actions.valid Or result.saved = classresult.actions.saved_to_db Then
             If result.average.limitcount > 0 Then
                 If (result.average.limlo + result.average.limhi) > 0 Then
                     myreadingbackcolour = COLOUR_HEADER_DANGER
@@ -3076,7 +3076,7 @@ Public Class frmMeasurementDisplay
         gb.DrawString(lang.names(242), ftmenuvalue, sbtext, xpos1, ypos2)
 
         Dim tempdisplay As String
-        If result.saved = 1 Or result.saved = 2 Or forcebatchopupdate Then
+        If result.saved = classresult.actions.valid Or result.saved = classresult.actions.saved_to_db Or forcebatchopupdate Then
 
             tempdisplay = result.batch
             trimstring(gb, ftmenuwesternvalue, tempdisplay, "...", picButExpand.Left - xpos2 - 8)
@@ -3086,7 +3086,7 @@ Public Class frmMeasurementDisplay
             trimstring(gb, ftmenuwesternvalue, tempdisplay, "...", picButExpand.Left - xpos2 - 8)
             gb.DrawString(tempdisplay, ftmenuwesternvalue, sbtext, xpos2, ypos2)
 
-            If result.saved = 1 Or result.saved = 2 Then
+            If result.saved = classresult.actions.valid Or result.saved = classresult.actions.saved_to_db Then
                 gb.DrawString(config.datetime.datestrformat(result.average.vdate), ftmenuwesternvalue, sbtext, itemmarg, ypos1)
                 gb.DrawString(result.average.time, ftmenuwesternvalue, sbtext, itemmarg, ypos2)
             Else
