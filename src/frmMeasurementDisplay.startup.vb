@@ -24,7 +24,7 @@ Partial Class frmMeasurementDisplay
         timerHalfSecond.Interval = 500
         ' A press held this long counts as held (power off, setup shortcuts).
         timerButtonHeld.Interval = 1500
-        updateButtons(1)
+        updateButtons(BUTTON_UP)
         formReturning()
         timerUpdateHeader.Enabled = True
     End Sub

@@ -121,7 +121,7 @@ Public Class frmMeasurementDisplay
             keyHeldDown = "READ"
             timerButtonHeld.Enabled = True
         End If
-        updateReadButton(2)
+        updateReadButton(BUTTON_DOWN)
         lastkeypressdate = Now
     End Sub
 
@@ -129,7 +129,7 @@ Public Class frmMeasurementDisplay
         Dim proceed As Boolean = True
 
         timerButtonHeld.Enabled = False
-        updateReadButton(1)
+        updateReadButton(BUTTON_UP)
 
         If optics.autozero = 0 Then
 
@@ -183,7 +183,7 @@ Public Class frmMeasurementDisplay
                             End If
                             If methods.spanmode Then
                                 methods.spanmode = False
-                                drawRCPButton(1, 0)
+                                drawRCPButton(BUTTON_UP, 0)
                             End If
 
                             galravelfullread.Start(classThreadFullRead.readtypes.measurement, True)
@@ -198,7 +198,7 @@ Public Class frmMeasurementDisplay
                     result.clear()
                 End If
 
-                updateButtons(1)
+                updateButtons(BUTTON_UP)
                 formReturning()
 
 
@@ -217,7 +217,7 @@ Public Class frmMeasurementDisplay
     Private Sub picButMenu_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picButMenu.MouseDown
 
         keyHeldDown = "MENU"
-        updateMenuButton(2)
+        updateMenuButton(BUTTON_DOWN)
         timerButtonHeld.Enabled = True
 
         lastkeypressdate = Now
@@ -234,7 +234,7 @@ Public Class frmMeasurementDisplay
         Dim loginaction As Boolean
 
         timerButtonHeld.Enabled = False
-        updateMenuButton(1)
+        updateMenuButton(BUTTON_UP)
         formLeaving()
 
         setupheadercolours(COLOUR_HEADER_DANGER)
@@ -281,11 +281,11 @@ Public Class frmMeasurementDisplay
         If galravelfullread.stage <> classThreadFullRead.stages.idle And galravelfullread.stage < classThreadFullRead.stages.finished Then
             timerUpdateMeasureDisplay_Tick(sender, e)
             timerUpdateMeasureDisplay.Enabled = True
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
         End If
 
         setupheadercolours(COLOUR_HEADER_SUCCESS)
-        updateButtons(1)
+        updateButtons(BUTTON_UP)
         formReturning()
 
         timerUpdateMeasureDisplay_Tick(sender, e)
@@ -299,9 +299,9 @@ Public Class frmMeasurementDisplay
         If galravelfullread.stage = classThreadFullRead.stages.idle Or galravelfullread.stage >= classThreadFullRead.stages.finished Then
             keyHeldDown = "ZERO"
             timerButtonHeld.Enabled = True
-            updateZeroButton(2)
+            updateZeroButton(BUTTON_DOWN)
         ElseIf galravelfullread.busy And galravelfullread.readtype = classThreadFullRead.readtypes.zero Then
-            updateZeroButton(2)
+            updateZeroButton(BUTTON_DOWN)
         End If
         lastkeypressdate = Now
     End Sub
@@ -314,10 +314,10 @@ Public Class frmMeasurementDisplay
         Dim userrights As Boolean = False
         Dim loggedintemp As Boolean = False
 
-        updateButtons(1)
+        updateButtons(BUTTON_UP)
 
         If ftdi_pol_handle = 0 Then
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
             Exit Sub
         End If
 
@@ -383,7 +383,7 @@ Public Class frmMeasurementDisplay
             End If
 
 
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
 
 
             lastkeypressdate = Now
@@ -400,7 +400,7 @@ Public Class frmMeasurementDisplay
         drawMeasurement()
 
         methods.zeromode = True
-        updateModeMethodButton(1, 0)
+        updateModeMethodButton(BUTTON_UP, 0)
         setupModeMethodObjects()
         galravelfullread.Start(classThreadFullRead.readtypes.zero, updatesource)
     End Sub
@@ -423,7 +423,7 @@ Public Class frmMeasurementDisplay
             Dim selectionitem As Integer = Math.Floor((e.Y - 2) / 31) + 1
             If selectionitem < 1 Then selectionitem = 1
             If selectionitem > 5 Then selectionitem = 5
-            updateModeMethodButton(2, selectionitem)
+            updateModeMethodButton(BUTTON_DOWN, selectionitem)
         End If
 
         lastkeypressdate = Now
@@ -456,7 +456,7 @@ Public Class frmMeasurementDisplay
                 If mmitem > 5 Then mmitem = 5
 
                 If mmitem <> lastitemselected Then
-                    updateModeMethodButton(2, mmitem)
+                    updateModeMethodButton(BUTTON_DOWN, mmitem)
                     lastitemselected = mmitem
                 End If
             End If
@@ -608,7 +608,7 @@ Public Class frmMeasurementDisplay
         End If
 
 
-        updateModeMethodButton(1, 0)
+        updateModeMethodButton(BUTTON_UP, 0)
         lastkeypressdate = Now
 
     End Sub
@@ -748,7 +748,7 @@ Public Class frmMeasurementDisplay
             End If
 
         ElseIf galravelfullread.stage = classThreadFullRead.stages.stabilising Then
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
             gp.Clear(Color.White)
             gp.FillRectangle(New SolidBrush(Color.White), 110, 101, 370, 26)
             gp.DrawImage(bmspinnerblank(spinnerframe), destcircle, sourcecircle, GraphicsUnit.Pixel)
@@ -756,7 +756,7 @@ Public Class frmMeasurementDisplay
             gp.DrawString(galravelfullread.status, ftmenuvalue, New SolidBrush(Color.Black), txtnext, New StringFormat(0))
 
         ElseIf galravelfullread.stage = classThreadFullRead.stages.measure Then
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
             If galravelmeasure.status < classThreadPolMeasure.STATUSES.response And Not ondisplay = ondisplayopts.searching Then
                 gp.Clear(Color.White)
                 gp.FillRectangle(New SolidBrush(Color.White), 110, 101, 370, 26)
@@ -824,7 +824,7 @@ Public Class frmMeasurementDisplay
                     drawpleasewaitanim()
                 Else
                     drawpleasewaitautozero()
-                    If galravelfullread.cancel Then updateZeroButton(1)
+                    If galravelfullread.cancel Then updateZeroButton(BUTTON_UP)
                 End If
 
             Else
@@ -833,7 +833,7 @@ Public Class frmMeasurementDisplay
                     drawpleasewaitanim()
                 ElseIf galravelfullread.stage >= classThreadFullRead.stages.finished Then
                     drawMeasurement()
-                    updateButtons(1)
+                    updateButtons(BUTTON_UP)
                     timerUpdateMeasureDisplay.Enabled = False
                     ondisplay = ondisplayopts.result
 
@@ -1212,9 +1212,9 @@ Public Class frmMeasurementDisplay
 
     Private Sub updateRecordButton(ByVal buttonstate As Integer)
         If config.record.mode = classrecord.resultstoragetype.turnedoff Then
-            drawiconbutton(bmPrint, 0, lang.keyrefs(33), 29, True, 1)
+            drawiconbutton(bmPrint, BUTTON_DISABLED, lang.keyrefs(33), 29, True, 1)
         ElseIf config.record.mode <> classrecord.resultstoragetype.saved_results And config.record.printer = 0 And config.record.csv = 0 Then
-            drawiconbutton(bmPrint, 0, lang.keyrefs(33), 29, True, 1)
+            drawiconbutton(bmPrint, BUTTON_DISABLED, lang.keyrefs(33), 29, True, 1)
         ElseIf config.record.recordafterread Then
             drawiconbutton(bmPrint, buttonstate, lang.keyrefs(37), 28, True, 1)
         ElseIf result.saved = classresult.actions.saved_to_db Then
@@ -1233,10 +1233,10 @@ Public Class frmMeasurementDisplay
                 If Not galravelfullread.cancel Then
                     drawiconbutton(bmRead, buttonstate, lang.keyrefs(17) & " " & lang.keyrefs(4), 15, True, 2)
                 Else
-                    drawiconbutton(bmRead, 0, lang.keyrefs(17) & " " & lang.keyrefs(4), 15, True, 2)
+                    drawiconbutton(bmRead, BUTTON_DISABLED, lang.keyrefs(17) & " " & lang.keyrefs(4), 15, True, 2)
                 End If
             Else
-                drawiconbutton(bmRead, 1, lang.keyrefs(4), 15, True, 2)
+                drawiconbutton(bmRead, BUTTON_UP, lang.keyrefs(4), 15, True, 2)
             End If
         Else
             drawiconbutton(bmRead, buttonstate, lang.keyrefs(4), 15, True, 2)
@@ -1255,7 +1255,7 @@ Public Class frmMeasurementDisplay
         Dim destcircle As Rectangle
         Dim pressedvalue As Integer = 0
 
-        If buttonstate = 2 Then
+        If buttonstate = BUTTON_DOWN Then
             pressedvalue = 1
         End If
         sourcecircle = New Rectangle(pressedvalue * 12, 0, 12, 13)
@@ -1302,9 +1302,9 @@ Public Class frmMeasurementDisplay
 
     Private Sub updateRCPButton(ByVal buttonstate As Integer, ByVal selecteditem As Integer)
         If Not (config.read.recurrence = 1) And galravelfullread.busy Then
-            buttonstate = 0
+            buttonstate = BUTTON_DISABLED
         ElseIf galravelfullread.busy Then
-            buttonstate = 0
+            buttonstate = BUTTON_DISABLED
         End If
 
         drawRCPButton(buttonstate, selecteditem)
@@ -1326,7 +1326,7 @@ Public Class frmMeasurementDisplay
             If Not galravelfullread.cancel Then
                 drawiconbutton(bmZero, buttonstate, lang.keyrefs(17) & " " & calname, 5, True, 6)
             Else
-                drawiconbutton(bmZero, 0, lang.keyrefs(17) & " " & calname, 5, True, 6)
+                drawiconbutton(bmZero, BUTTON_DISABLED, lang.keyrefs(17) & " " & calname, 5, True, 6)
             End If
 
         Else
@@ -1346,7 +1346,7 @@ Public Class frmMeasurementDisplay
 
     Private Sub picButPrint_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picButPrint.MouseDown
         If galravelfullread.stage = classThreadFullRead.stages.finished Then
-            updateRecordButton(2)
+            updateRecordButton(BUTTON_DOWN)
         End If
 
         keyHeldDown = "RECORD"
@@ -1360,7 +1360,7 @@ Public Class frmMeasurementDisplay
         timerButtonHeld.Enabled = False
 
         If Not (galravelfullread.readtype = classThreadFullRead.readtypes.measurement) And config.record.mode = classrecord.resultstoragetype.measurement_results Then
-            updateRecordButton(1)
+            updateRecordButton(BUTTON_UP)
             Exit Sub
         End If
 
@@ -1387,7 +1387,7 @@ Public Class frmMeasurementDisplay
             users.loggedin = 0
         End If
 
-        updateRecordButton(1)
+        updateRecordButton(BUTTON_UP)
 
         lastkeypressdate = Now
 
@@ -1402,11 +1402,11 @@ Public Class frmMeasurementDisplay
     Private Sub setupModeMethodObjects()
         If Not readingexpanded Then
             If methods.usemethods Then
-                updateMethodButton(1)
+                updateMethodButton(BUTTON_UP)
                 picButMethod.Visible = True
                 picButRCP.Visible = False
             Else
-                updateRCPButton(1, 0)
+                updateRCPButton(BUTTON_UP, 0)
                 picButMethod.Visible = False
                 picButRCP.Visible = True
             End If
@@ -1456,7 +1456,7 @@ Public Class frmMeasurementDisplay
 
 
     Private Sub picButExpand_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picButExpand.MouseDown
-        updateExpandButton(2)
+        updateExpandButton(BUTTON_DOWN)
         lastkeypressdate = Now
     End Sub
 
@@ -1464,7 +1464,7 @@ Public Class frmMeasurementDisplay
         expandreading()
         setupModeMethodObjects()
         Me.Refresh()
-        updateExpandButton(1)
+        updateExpandButton(BUTTON_UP)
         lastkeypressdate = Now
     End Sub
 
@@ -1535,7 +1535,7 @@ Public Class frmMeasurementDisplay
 
         If Not lastaz = optics.autozero Then
             drawMeasurement()
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
         End If
 
         lastaz = optics.autozero
@@ -1815,7 +1815,7 @@ Public Class frmMeasurementDisplay
                     If methods.selected = 1 Then
                         methods.items(1).settemp = tempmeth.settemp
                     End If
-                    updateRCPButton(1, 0)
+                    updateRCPButton(BUTTON_UP, 0)
                     setupModeMethodObjects()
                     setupheadercolours(COLOUR_HEADER_SUCCESS)
 
@@ -2685,7 +2685,7 @@ Public Class frmMeasurementDisplay
         methods.items(methods.selected).tc = tc
         methods.items(methods.selected).save(False)
         modeconfigchanged(temp)
-        updateModeMethodButton(1, 0)
+        updateModeMethodButton(BUTTON_UP, 0)
         drawMeasurement()
     End Sub
 
@@ -2859,7 +2859,7 @@ Public Class frmMeasurementDisplay
                 If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedintemp Then users.loggedin = 0
             End If
 
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
             lastkeypressdate = Now
 
             globalheadercolour = COLOUR_HEADER_SUCCESS
@@ -2878,7 +2878,7 @@ Public Class frmMeasurementDisplay
             globalheadercolour = COLOUR_HEADER_SUCCESS
             globalheadericon = 30
 
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
             formReturning()
         ElseIf keyHeldDown = "RECORD" Then
 
@@ -2926,7 +2926,7 @@ Public Class frmMeasurementDisplay
 
             End If
 
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
             lastkeypressdate = Now
 
             globalheadercolour = COLOUR_HEADER_SUCCESS
@@ -2976,7 +2976,7 @@ Public Class frmMeasurementDisplay
 
             End If
 
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
             lastkeypressdate = Now
 
             globalheadercolour = COLOUR_HEADER_SUCCESS
@@ -3025,7 +3025,7 @@ Public Class frmMeasurementDisplay
                 If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedin Then users.loggedin = 0
             End If
 
-            updateButtons(1)
+            updateButtons(BUTTON_UP)
             lastkeypressdate = Now
 
             globalheadercolour = COLOUR_HEADER_SUCCESS
@@ -3038,7 +3038,7 @@ Public Class frmMeasurementDisplay
         If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Then users.loggedin = 0
 
         updateHeader()
-        updateButtons(1)
+        updateButtons(BUTTON_UP)
 
     End Sub
 
@@ -3107,7 +3107,7 @@ Public Class frmMeasurementDisplay
     Private Sub picButMethod_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picButMethod.MouseDown
 
         keyHeldDown = "METHOD"
-        updateMethodButton(2)
+        updateMethodButton(BUTTON_DOWN)
 
         If Not galravelfullread.busy Then timerButtonHeld.Enabled = True
 
@@ -3118,7 +3118,7 @@ Public Class frmMeasurementDisplay
     Private Sub picButMethod_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picButMethod.MouseUp
 
         timerButtonHeld.Enabled = False
-        updateMethodButton(1)
+        updateMethodButton(BUTTON_UP)
         modemethodselected()
 
         lastkeypressdate = Now
@@ -3128,7 +3128,7 @@ Public Class frmMeasurementDisplay
     Private Sub picButData_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles picButData.MouseDown
 
         keyHeldDown = "DATA"
-        updateDataButton(2)
+        updateDataButton(BUTTON_DOWN)
         timerButtonHeld.Enabled = True
         lastkeypressdate = Now
 
@@ -3181,7 +3181,7 @@ Public Class frmMeasurementDisplay
 
         updateHeader()
         formReturning()
-        updateDataButton(1)
+        updateDataButton(BUTTON_UP)
 
         lastkeypressdate = Now
 
