@@ -1212,15 +1212,15 @@ Public Class frmMeasurementDisplay
 
     Private Sub updateRecordButton(ByVal buttonstate As Integer)
         If config.record.mode = classrecord.resultstoragetype.turnedoff Then
-            drawiconbutton(bmPrint, BUTTON_DISABLED, lang.keyrefs(33), 29, True, 1)
+            drawiconbutton(bmPrint, BUTTON_DISABLED, lang.keyrefs(33), MENUICONS_RECORDDISABLED, True, BUTTONCOLOUR_BLUE)
         ElseIf config.record.mode <> classrecord.resultstoragetype.saved_results And config.record.printer = 0 And config.record.csv = 0 Then
-            drawiconbutton(bmPrint, BUTTON_DISABLED, lang.keyrefs(33), 29, True, 1)
+            drawiconbutton(bmPrint, BUTTON_DISABLED, lang.keyrefs(33), MENUICONS_RECORDDISABLED, True, BUTTONCOLOUR_BLUE)
         ElseIf config.record.recordafterread Then
-            drawiconbutton(bmPrint, buttonstate, lang.keyrefs(37), 28, True, 1)
+            drawiconbutton(bmPrint, buttonstate, lang.keyrefs(37), MENUICONS_RECORDENABLED, True, BUTTONCOLOUR_BLUE)
         ElseIf result.saved = classresult.actions.saved_to_db Then
-            drawiconbutton(bmPrint, buttonstate, lang.keyrefs(36), 28, True, 1)
+            drawiconbutton(bmPrint, buttonstate, lang.keyrefs(36), MENUICONS_RECORDENABLED, True, BUTTONCOLOUR_BLUE)
         Else
-            drawiconbutton(bmPrint, buttonstate, lang.keyrefs(33), 29, True, 1)
+            drawiconbutton(bmPrint, buttonstate, lang.keyrefs(33), MENUICONS_RECORDDISABLED, True, BUTTONCOLOUR_BLUE)
         End If
 
         picButPrint.Image = bmPrint
@@ -1231,15 +1231,15 @@ Public Class frmMeasurementDisplay
         If galravelfullread.busy Then
             If galravelfullread.readtype = classThreadFullRead.readtypes.measurement Then
                 If Not galravelfullread.cancel Then
-                    drawiconbutton(bmRead, buttonstate, lang.keyrefs(17) & " " & lang.keyrefs(4), 15, True, 2)
+                    drawiconbutton(bmRead, buttonstate, lang.keyrefs(17) & " " & lang.keyrefs(4), MENUICONS_GREENREAD, True, BUTTONCOLOUR_GREEN)
                 Else
-                    drawiconbutton(bmRead, BUTTON_DISABLED, lang.keyrefs(17) & " " & lang.keyrefs(4), 15, True, 2)
+                    drawiconbutton(bmRead, BUTTON_DISABLED, lang.keyrefs(17) & " " & lang.keyrefs(4), MENUICONS_GREENREAD, True, BUTTONCOLOUR_GREEN)
                 End If
             Else
-                drawiconbutton(bmRead, BUTTON_UP, lang.keyrefs(4), 15, True, 2)
+                drawiconbutton(bmRead, BUTTON_UP, lang.keyrefs(4), MENUICONS_GREENREAD, True, BUTTONCOLOUR_GREEN)
             End If
         Else
-            drawiconbutton(bmRead, buttonstate, lang.keyrefs(4), 15, True, 2)
+            drawiconbutton(bmRead, buttonstate, lang.keyrefs(4), MENUICONS_GREENREAD, True, BUTTONCOLOUR_GREEN)
         End If
 
         picButRead.Image = bmRead
@@ -1249,7 +1249,7 @@ Public Class frmMeasurementDisplay
 
         Dim g As Graphics = Graphics.FromImage(bmMenu)
 
-        drawiconbutton(bmMenu, buttonstate, lang.keyrefs(2), 1, True, 4)
+        drawiconbutton(bmMenu, buttonstate, lang.keyrefs(2), MENUICONS_MAIN, True, BUTTONCOLOUR_RED)
 
         Dim sourcecircle As Rectangle
         Dim destcircle As Rectangle
@@ -1286,7 +1286,7 @@ Public Class frmMeasurementDisplay
         methodtype = methodtype.Trim
         methodtype = methodtype.Substring(0, methodtype.Length - 1)
 
-        drawMethodButton(bmMethod, 3, buttonstate, methodtype, methodname, myicon)
+        drawMethodButton(bmMethod, BUTTONCOLOUR_ORANGE, buttonstate, methodtype, methodname, myicon)
 
         picButMethod.Image = bmMethod
     End Sub
@@ -1295,7 +1295,7 @@ Public Class frmMeasurementDisplay
 
         Dim g As Graphics = Graphics.FromImage(bmData)
 
-        drawiconbutton(bmData, buttonstate, lang.names(278), 34, True, 7)
+        drawiconbutton(bmData, buttonstate, lang.names(278), MENUICONS_DATA, True, BUTTONCOLOUR_BROWN)
 
         picButData.Image = bmData
     End Sub
@@ -1324,14 +1324,14 @@ Public Class frmMeasurementDisplay
 
 
             If Not galravelfullread.cancel Then
-                drawiconbutton(bmZero, buttonstate, lang.keyrefs(17) & " " & calname, 5, True, 6)
+                drawiconbutton(bmZero, buttonstate, lang.keyrefs(17) & " " & calname, MENUICONS_CALIB, True, BUTTONCOLOUR_PURPLE)
             Else
-                drawiconbutton(bmZero, BUTTON_DISABLED, lang.keyrefs(17) & " " & calname, 5, True, 6)
+                drawiconbutton(bmZero, BUTTON_DISABLED, lang.keyrefs(17) & " " & calname, MENUICONS_CALIB, True, BUTTONCOLOUR_PURPLE)
             End If
 
         Else
 
-            drawiconbutton(bmZero, buttonstate, lang.names(6), 5, True, 6)
+            drawiconbutton(bmZero, buttonstate, lang.names(6), MENUICONS_CALIB, True, BUTTONCOLOUR_PURPLE)
 
         End If
 
@@ -1605,7 +1605,7 @@ Public Class frmMeasurementDisplay
                 alist.action = classalist.actionresult.none
 
                 For k As Integer = 0 + (methods.hidenom * 2) To methods.items.Count - 1
-                    alist.items.Add(New classalist.classitem(methods.items(k).name, buttoncolouropt, 17))
+                    alist.items.Add(New classalist.classitem(methods.items(k).name, buttoncolouropt, MENUICONS_OPTOFF))
                     alist.items(alist.items.Count - 1).idbitmap = methods.items(k).idbitmap
                 Next
 
