@@ -328,7 +328,7 @@ Public Class frmMeasurementDisplay
                 timerButtonHeld.Enabled = False
 
                 globalheadercolour = COLOUR_HEADER_PURPLE
-                globalheadericon = 5
+                globalheadericon = MENUICONS_CALIB
                 updateHeader()
 
                 formLeaving()
@@ -575,7 +575,7 @@ Public Class frmMeasurementDisplay
 
             If allowed Then
 
-                globalheadericon = 31
+                globalheadericon = MENUICONS_OPTIONONORANGE
                 globalheadercolour = COLOUR_HEADER_WARNING
 
                 methods.copycontents(methods.items(methods.selected), methodtoedit)
@@ -1903,17 +1903,17 @@ Public Class frmMeasurementDisplay
         setupuiheadercolours(headercolour)
 
         If headercolour.ToArgb = COLOUR_HEADER_DANGER.ToArgb Then
-            globalheadericon = 1
+            globalheadericon = MENUICONS_MAIN
         ElseIf headercolour.ToArgb = COLOUR_HEADER_WARNING.ToArgb Then
-            globalheadericon = 31
+            globalheadericon = MENUICONS_OPTIONONORANGE
         ElseIf headercolour.ToArgb = COLOUR_HEADER_PURPLE.ToArgb Then
-            globalheadericon = 5
+            globalheadericon = MENUICONS_CALIB
         ElseIf headercolour.ToArgb = COLOUR_HEADER_SUCCESS.ToArgb Then
-            globalheadericon = 30
+            globalheadericon = MENUICONS_HOMEONGREEN
         ElseIf headercolour.ToArgb = COLOUR_HEADER_BROWN.ToArgb Then
-            globalheadericon = 34
+            globalheadericon = MENUICONS_DATA
         Else
-            globalheadericon = 0
+            globalheadericon = MENUICONS_NONE
         End If
 
     End Sub
@@ -2822,7 +2822,7 @@ Public Class frmMeasurementDisplay
             allowed = False
             loggedintemp = False
             globalheadercolour = COLOUR_HEADER_PURPLE
-            globalheadericon = 5
+            globalheadericon = MENUICONS_CALIB
             updateHeader()
             formLeaving()
             If users.loggedin > 0 Then
@@ -2863,20 +2863,20 @@ Public Class frmMeasurementDisplay
             lastkeypressdate = Now
 
             globalheadercolour = COLOUR_HEADER_SUCCESS
-            globalheadericon = 30
+            globalheadericon = MENUICONS_HOMEONGREEN
 
             formReturning()
 
         ElseIf keyHeldDown = "METHOD" Then
 
             globalheadercolour = COLOUR_HEADER_DANGER
-            globalheadericon = 31
+            globalheadericon = MENUICONS_OPTIONONORANGE
             updateHeader()
             formLeaving()
             methodselectedtoedit(methods.items(methods.selected).name, False)
 
             globalheadercolour = COLOUR_HEADER_SUCCESS
-            globalheadericon = 30
+            globalheadericon = MENUICONS_HOMEONGREEN
 
             updateButtons(BUTTON_UP)
             formReturning()
@@ -2887,7 +2887,7 @@ Public Class frmMeasurementDisplay
             allowed = False
             loggedin = False
             globalheadercolour = COLOUR_HEADER_DANGER
-            globalheadericon = 7
+            globalheadericon = globalicons.settings
             updateHeader()
             formLeaving()
             If users.loggedin > 0 Then
@@ -2930,7 +2930,7 @@ Public Class frmMeasurementDisplay
             lastkeypressdate = Now
 
             globalheadercolour = COLOUR_HEADER_SUCCESS
-            globalheadericon = 30
+            globalheadericon = MENUICONS_HOMEONGREEN
 
             formReturning()
         ElseIf keyHeldDown = "READ" Then
@@ -2940,7 +2940,7 @@ Public Class frmMeasurementDisplay
             allowed = False
             loggedin = False
             globalheadercolour = COLOUR_HEADER_DANGER
-            globalheadericon = 7
+            globalheadericon = globalicons.settings
             updateHeader()
             formLeaving()
             If users.loggedin > 0 Then
@@ -2980,7 +2980,7 @@ Public Class frmMeasurementDisplay
             lastkeypressdate = Now
 
             globalheadercolour = COLOUR_HEADER_SUCCESS
-            globalheadericon = 30
+            globalheadericon = MENUICONS_HOMEONGREEN
 
             formReturning()
 
@@ -2991,7 +2991,7 @@ Public Class frmMeasurementDisplay
             allowed = False
             loggedin = False
             globalheadercolour = COLOUR_HEADER_BROWN
-            globalheadericon = 34
+            globalheadericon = MENUICONS_DATA
             updateHeader()
             formLeaving()
             If users.loggedin > 0 Then
@@ -3029,7 +3029,7 @@ Public Class frmMeasurementDisplay
             lastkeypressdate = Now
 
             globalheadercolour = COLOUR_HEADER_SUCCESS
-            globalheadericon = 30
+            globalheadericon = MENUICONS_HOMEONGREEN
 
             formReturning()
 
@@ -3141,7 +3141,7 @@ Public Class frmMeasurementDisplay
 
         timerButtonHeld.Enabled = False
         globalheadercolour = COLOUR_HEADER_BROWN
-        globalheadericon = 34
+        globalheadericon = MENUICONS_DATA
         formLeaving()
 
         If users.loggedin > 0 Then
@@ -3177,7 +3177,7 @@ Public Class frmMeasurementDisplay
 
         If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedintemp Then users.loggedin = 0
         globalheadercolour = COLOUR_HEADER_SUCCESS
-        globalheadericon = 30
+        globalheadericon = MENUICONS_HOMEONGREEN
 
         updateHeader()
         formReturning()
