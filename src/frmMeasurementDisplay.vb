@@ -413,7 +413,7 @@ Public Class frmMeasurementDisplay
             End If
         End If
 
-        If methods.selected = 1 Then
+        If methods.selected = METHOD_SPAN Then
             Exit Sub 'If measuring method selected then disable this
         End If
 
@@ -443,7 +443,7 @@ Public Class frmMeasurementDisplay
         End If
 
 
-        If methods.selected = 1 Then
+        If methods.selected = METHOD_SPAN Then
             Exit Sub 'If measuring method selected then disable this
         End If
 
@@ -492,7 +492,7 @@ Public Class frmMeasurementDisplay
             End If
         End If
 
-        If methods.selected = 1 Then
+        If methods.selected = METHOD_SPAN Then
             Exit Sub
         End If
 
@@ -1684,7 +1684,7 @@ Public Class frmMeasurementDisplay
 
         Else
 
-            methodtoedit = methods.items(0)
+            methodtoedit = methods.items(METHOD_NORMAL)
             frmMenuSetupMethodItem.titletype = 0
             frmMenuSetupMethodItem.allowdelete = False
             frmMenuSetupMethodItem.allowadvanced = True
@@ -1695,7 +1695,7 @@ Public Class frmMeasurementDisplay
     End Sub
 
     Private Sub autodeselectspanmethod()
-        If methods.selected = 1 And methods.hidenom Then
+        If methods.selected = METHOD_SPAN And methods.hidenom Then
             methods.selected = methods.previousselected
             If Not validateselectedmethod() Then methods.initselectedmethod()
             result.clear()
@@ -1733,7 +1733,7 @@ Public Class frmMeasurementDisplay
                         If methods.usemethods Then
                             methodSelection()
                         Else
-                            methods.copycontents(methods.items(0), methodtoedit)
+                            methods.copycontents(methods.items(METHOD_NORMAL), methodtoedit)
                             frmMenuSetupMethodItem.allowdelete = False
                             frmMenuSetupMethodItem.allowadvanced = True
                             frmMenuSetupMethodItem.titletype = 0
@@ -1762,7 +1762,7 @@ Public Class frmMeasurementDisplay
                                 If methods.usemethods Then
                                     methodSelection()
                                 Else
-                                    methods.copycontents(methods.items(0), methodtoedit)
+                                    methods.copycontents(methods.items(METHOD_NORMAL), methodtoedit)
                                     frmMenuSetupMethodItem.allowdelete = False
                                     frmMenuSetupMethodItem.allowadvanced = True
                                     frmMenuSetupMethodItem.titletype = 0
@@ -1790,7 +1790,7 @@ Public Class frmMeasurementDisplay
                         If methods.usemethods Then
                             methodSelection()
                         Else
-                            methods.copycontents(methods.items(0), methodtoedit)
+                            methods.copycontents(methods.items(METHOD_NORMAL), methodtoedit)
                             frmMenuSetupMethodItem.allowdelete = False
                             frmMenuSetupMethodItem.allowadvanced = True
                             frmMenuSetupMethodItem.titletype = 0
@@ -1812,8 +1812,8 @@ Public Class frmMeasurementDisplay
                     result.clear()
                     methods.zeromode = False
                     optics.statresults.count = 0
-                    If methods.selected = 1 Then
-                        methods.items(1).settemp = tempmeth.settemp
+                    If methods.selected = METHOD_SPAN Then
+                        methods.items(METHOD_SPAN).settemp = tempmeth.settemp
                     End If
                     updateRCPButton(BUTTON_UP, 0)
                     setupModeMethodObjects()
