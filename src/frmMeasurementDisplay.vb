@@ -2071,11 +2071,11 @@ Public Class frmMeasurementDisplay
             If Not (methods.items(methods.selected).name = "span") Then
 
                 If Math.Round(CDbl(methods.items(methods.selected).settemp), 2) <> Math.Round(CDbl(digitec.setpoint), 2) Then
-                    optics.autozero = (optics.autozero And 251) Or 2
+                    optics.autozero = (optics.autozero And 251) Or classoptics.autozerobits.at3
                 End If
                 If config.service.homeonwavelenchange Then
                     If methods.items(methods.selected).wavelength <> galravel.lastwavelen Then
-                        optics.autozero = (optics.autozero And 251) Or 4
+                        optics.autozero = (optics.autozero And 251) Or classoptics.autozerobits.machineoff
                     Else
                         optics.autozero = (optics.autozero And 251)
                     End If
