@@ -1213,7 +1213,7 @@ Public Class frmMeasurementDisplay
     Private Sub updateRecordButton(ByVal buttonstate As Integer)
         If config.record.mode = classrecord.resultstoragetype.turnedoff Then
             drawiconbutton(bmPrint, BUTTON_DISABLED, lang.keyrefs(33), MENUICONS_RECORDDISABLED, True, BUTTONCOLOUR_BLUE)
-        ElseIf config.record.mode <> classrecord.resultstoragetype.saved_results And config.record.printer = 0 And config.record.csv = 0 Then
+        ElseIf config.record.mode <> classrecord.resultstoragetype.saved_results And config.record.printer = classrecord.printertype.none And config.record.csv = 0 Then
             drawiconbutton(bmPrint, BUTTON_DISABLED, lang.keyrefs(33), MENUICONS_RECORDDISABLED, True, BUTTONCOLOUR_BLUE)
         ElseIf config.record.recordafterread Then
             drawiconbutton(bmPrint, buttonstate, lang.keyrefs(37), MENUICONS_RECORDENABLED, True, BUTTONCOLOUR_BLUE)
