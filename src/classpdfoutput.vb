@@ -131,7 +131,7 @@ Public Class classpdfoutput
         If Not IO.Directory.Exists(path) Then
             IO.Directory.CreateDirectory(path)
             If Not IO.Directory.Exists(path) Then
-                msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(345, 1), "", 7, False, False, False)
+                msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(345, 1), "", globalicons.warning, False, False, False)
                 createnewpdf = False
             End If
         End If
@@ -139,7 +139,7 @@ Public Class classpdfoutput
         Dim files() As String = IO.Directory.GetFiles(path)
         ' The limit counts files directly in the target folder only.
         If files.Length >= MAXFILES Then
-            msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(347, 3), "", 7, False, False, False)
+            msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(347, 3), "", globalicons.warning, False, False, False)
             createnewpdf = False
         End If
 

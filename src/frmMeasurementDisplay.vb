@@ -1985,7 +1985,7 @@ Public Class frmMeasurementDisplay
             If savecount < MAXSAVEDRESULTS Then
                 savebuttontext = savebuttontext & " (" & CStr(savecount + 1) & ")"
             Else
-                msgpopup.showdialog(lang.dialogs(9), lang.dialogs(493), "", 9)
+                msgpopup.showdialog(lang.dialogs(9), lang.dialogs(493), "", globalicons.stop)
                 recordingdisabled = True
             End If
         End If
@@ -2208,7 +2208,7 @@ Public Class frmMeasurementDisplay
         ElseIf config.record.csv = 3 Then
             Dim usbdiskname As String = ""
             While Not usbdisk.singleusbdiskname(usbdiskname) And contdialog
-                If Not msgpopup.showdialog(lang.names(214), lang.dialogsnext(514), lang.keyrefsmuli(24), 7) = 1 Then
+                If Not msgpopup.showdialog(lang.names(214), lang.dialogsnext(514), lang.keyrefsmuli(24), globalicons.warning) = 1 Then
 
                     contdialog = False
                 End If
