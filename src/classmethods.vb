@@ -422,11 +422,11 @@ Public Class classmethods
 
         Public Function stabilitysummary() As String
             stabilitysummary = ""
-            If Me.stability.mode = 0 Then
+            If Me.stability.mode = classstability.STABNONE Then
                 stabilitysummary = "none"
-            ElseIf Me.stability.mode = 1 Then
+            ElseIf Me.stability.mode = classstability.STABDELAY Then
                 stabilitysummary = "delay (" & Me.stability.value.ToString & " seconds)"
-            ElseIf Me.stability.mode = 2 Then
+            ElseIf Me.stability.mode = classstability.STABTEMP Then
                 ' Set temperature is formatted by resoltempstring, so 20 shows as "20.0" when
                 ' resoltemp is 0 and "20.00" otherwise.
                 stabilitysummary = "temp (within " & Me.stability.value.ToString("0.00") & " of " & Me.settemp.ToString(Me.resoltempstring) & "°C over " & Me.stability.noof.ToString & " seconds)"

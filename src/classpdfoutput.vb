@@ -593,7 +593,7 @@ Public Class classpdfoutput
 
         End Select
 
-        If result.method.stability.mode <> 0 Then
+        If result.method.stability.mode <> classmethods.classmethod.classstability.STABNONE Then
             pdfPage.Canvas.DrawText(lang.names(53) & ":", fntNormal, Nothing, brushBlack, pageLeftMargin, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
             pdfPage.Canvas.DrawText(result.method.stabilitysummary, fntNormal, Nothing, brushBlack, pageTabAPos, currY, 0, Graphics.PDFTextAlign.BaseLineLeft)
             currY += pageLineSpacing
