@@ -568,7 +568,7 @@ Public Class classmethods
                     lim.upper = CSng(tablecontent(8 + (j * 3), i))
                     ' A parameter of 99 (notset) marks an unused slot, written by output as
                     ' padding, so only real limits reach the list and Count ranges from 0 to 3.
-                    If lim.parameter < 99 Then
+                    If lim.parameter < classmethod.classlimits.parameters.notset Then
                         m.limits.items.Add(lim)
                     End If
                 Next
