@@ -251,10 +251,10 @@ Public Class frmMeasurementDisplay
             Else
                 logininsuffientrights("Main Menu")
             End If
-        ElseIf users.member(2).pin <> users.disablingpin Then
+        ElseIf users.member(USER_ADMIN).pin <> users.disablingpin Then
             loginaction = users.login(lang.titles(1))
             updateHeader()
-            If loginaction And users.loggedin <> 0 Then
+            If loginaction And users.loggedin <> USER_NOTLOGGEDIN Then
                 If users.member(users.loggedin).rights And _
                     (classusers.enumrights.data Or _
                     classusers.enumrights.power Or _
@@ -267,14 +267,14 @@ Public Class frmMeasurementDisplay
                 End If
             End If
         Else
-            users.loggedin = 2
+            users.loggedin = USER_ADMIN
             updateHeader()
             frmMenu.ShowDialog()
-            users.loggedin = 0
+            users.loggedin = USER_NOTLOGGEDIN
         End If
 
         'Ensure the user is logged out when cfr is off or the user is not kept logged in
-        If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Then users.loggedin = 0
+        If instrument.cfrenabled = 0 Or (users.loggedin <> USER_NOTLOGGEDIN And users.keeploggedin = 0) Then users.loggedin = USER_NOTLOGGEDIN
         updateHeader()
 
         'If you are taking a read then reshow the buttons again as they have disappeared
@@ -339,9 +339,9 @@ Public Class frmMeasurementDisplay
                     Else
                         logininsuffientrights("Zero")
                     End If
-                ElseIf users.member(2).pin <> users.disablingpin And users.member(3).pin <> users.disablingpin Then
+                ElseIf users.member(USER_ADMIN).pin <> users.disablingpin And users.member(USER_CALIB).pin <> users.disablingpin Then
                     loginok = users.login(lang.names(6))
-                    If loginok And users.loggedin <> 0 Then
+                    If loginok And users.loggedin <> USER_NOTLOGGEDIN Then
                         updateHeader()
                         If users.member(users.loggedin).rights And classusers.enumrights.zero Then
                             userrights = True
@@ -350,7 +350,7 @@ Public Class frmMeasurementDisplay
                         End If
                     End If
                 Else
-                    users.loggedin = 4
+                    users.loggedin = USER_OPERATOR
                     loggedintemp = True
                     updateHeader()
                     userrights = True
@@ -369,8 +369,8 @@ Public Class frmMeasurementDisplay
 
                     setupheadercolours(COLOUR_HEADER_SUCCESS)
 
-                    If loggedintemp Then users.loggedin = 0
-                    If users.keeploggedin = 0 Then users.loggedin = 0
+                    If loggedintemp Then users.loggedin = USER_NOTLOGGEDIN
+                    If users.keeploggedin = 0 Then users.loggedin = USER_NOTLOGGEDIN
                 End If
 
                 formReturning()
@@ -505,67 +505,67 @@ Public Class frmMeasurementDisplay
             If methods.usemethods Then
                 setupheadercolours(COLOUR_HEADER_DANGER)
                 If users.loggedin > 0 Then
-                    If users.member(2).pin <> users.disablingpin Then
+                    If users.member(USER_ADMIN).pin <> users.disablingpin Then
                         If users.member(users.loggedin).rights And classusers.enumrights.setup Then
                             allowed = True
                         Else
                             logininsuffientrights("Reading Configuration Panel")
-                            users.loggedin = 0
+                            users.loggedin = USER_NOTLOGGEDIN
                         End If
                     Else
-                        users.loggedin = 2
+                        users.loggedin = USER_ADMIN
                         allowed = True
                     End If
                     'Try to log in and set something
-                ElseIf users.member(2).pin <> users.disablingpin Then
+                ElseIf users.member(USER_ADMIN).pin <> users.disablingpin Then
                     If users.login(edittxts(mmitem - 1)) Then
                         updateHeader()
                         If users.member(users.loggedin).rights And classusers.enumrights.setup Then
                             allowed = True
                         Else
                             logininsuffientrights("Reading Configuration Panel")
-                            users.loggedin = 0
+                            users.loggedin = USER_NOTLOGGEDIN
                         End If
                     End If
                 Else
                     'No user needs to log in
-                    users.loggedin = 2
+                    users.loggedin = USER_ADMIN
                     allowed = True
                 End If
             Else
                 setupheadercolours(COLOUR_HEADER_WARNING)
                 If users.loggedin > 0 Then
-                    If users.member(2).pin <> users.disablingpin And users.member(4).pin <> users.disablingpin Then
+                    If users.member(USER_ADMIN).pin <> users.disablingpin And users.member(USER_OPERATOR).pin <> users.disablingpin Then
                         If users.member(users.loggedin).rights And classusers.enumrights.changeprod Then
                             allowed = True
                         Else
                             logininsuffientrights("Reading Configuration Panel")
-                            users.loggedin = 0
+                            users.loggedin = USER_NOTLOGGEDIN
                         End If
                     Else
-                        If users.member(2).pin = users.disablingpin Then
-                            users.loggedin = 2
+                        If users.member(USER_ADMIN).pin = users.disablingpin Then
+                            users.loggedin = USER_ADMIN
                         Else
-                            users.loggedin = 4
+                            users.loggedin = USER_OPERATOR
                         End If
                         allowed = True
                     End If
                 Else
-                    If users.member(2).pin <> users.disablingpin And users.member(4).pin <> users.disablingpin Then
+                    If users.member(USER_ADMIN).pin <> users.disablingpin And users.member(USER_OPERATOR).pin <> users.disablingpin Then
                         If users.login(edittxts(mmitem - 1)) Then
                             updateHeader()
                             If users.member(users.loggedin).rights And classusers.enumrights.changeprod Then
                                 allowed = True
                             Else
                                 logininsuffientrights("Reading Configuration Panel")
-                                users.loggedin = 0
+                                users.loggedin = USER_NOTLOGGEDIN
                             End If
                         End If
                     Else
-                        If users.member(2).pin = users.disablingpin Then
-                            users.loggedin = 2
+                        If users.member(USER_ADMIN).pin = users.disablingpin Then
+                            users.loggedin = USER_ADMIN
                         Else
-                            users.loggedin = 4
+                            users.loggedin = USER_OPERATOR
                         End If
                         allowed = True
                     End If
@@ -594,7 +594,7 @@ Public Class frmMeasurementDisplay
                 methods.copycontents(methodtoedit, methods.items(methods.selected))
                 methods.items(methods.selected).save(False)
 
-                If users.loggedin <> 0 And users.keeploggedin = 0 Then users.loggedin = 0
+                If users.loggedin <> USER_NOTLOGGEDIN And users.keeploggedin = 0 Then users.loggedin = USER_NOTLOGGEDIN
 
             End If
 
@@ -1383,8 +1383,8 @@ Public Class frmMeasurementDisplay
 
         End If
 
-        If users.member(2).pin = users.disablingpin Then
-            users.loggedin = 0
+        If users.member(USER_ADMIN).pin = users.disablingpin Then
+            users.loggedin = USER_NOTLOGGEDIN
         End If
 
         updateRecordButton(BUTTON_UP)
@@ -1505,7 +1505,7 @@ Public Class frmMeasurementDisplay
                         showuserlogoutmessage = True
                         timerLogoutMessage.Interval = 2000
                         timerLogoutMessage.Enabled = True
-                        users.loggedin = 0
+                        users.loggedin = USER_NOTLOGGEDIN
                     Else
                         users.loggedin = tagusernumber
                         users.timeloggedin = Now
@@ -1524,7 +1524,7 @@ Public Class frmMeasurementDisplay
                 difference = Now.Subtract(users.timeloggedin)
                 If Now > lastkeypressdate.AddSeconds(users.keeploggedin) Then
                     If Now > users.timeloggedin.AddSeconds(users.keeploggedin) Then
-                        users.loggedin = 0
+                        users.loggedin = USER_NOTLOGGEDIN
                         updateHeader()
                     End If
                 End If
@@ -1628,11 +1628,11 @@ Public Class frmMeasurementDisplay
 
                     ElseIf alist.action = classalist.actionresult.held Then
 
-                        If users.loggedin <> 0 And users.member(users.loggedin).rights And classusers.enumrights.method Then
+                        If users.loggedin <> USER_NOTLOGGEDIN And users.member(users.loggedin).rights And classusers.enumrights.method Then
                             editmethod = True
                         Else
 
-                            If users.member(2).pin <> users.disablingpin Then
+                            If users.member(USER_ADMIN).pin <> users.disablingpin Then
                                 frm_UIPasswordEntry.buttonheld = True
                                 Dim gps As Graphics = Me.CreateGraphics() ' pass just GCD values into routine
                                 Dim mytext As String
@@ -1747,14 +1747,14 @@ Public Class frmMeasurementDisplay
                         logininsuffientrights(titletxt)
                     End If
                 Else
-                    If Not users.member(2).pin = users.disablingpin And Not users.member(4).pin = users.disablingpin Then
+                    If Not users.member(USER_ADMIN).pin = users.disablingpin And Not users.member(USER_OPERATOR).pin = users.disablingpin Then
                         If methods.usemethods Then
                             allowed = users.login(lang.names(169))
                         Else
                             allowed = users.login(lang.dialogs(156))
                         End If
 
-                        If allowed And users.loggedin <> 0 Then
+                        If allowed And users.loggedin <> USER_NOTLOGGEDIN Then
                             updateHeader()
                             If users.member(users.loggedin).rights And _
                                 classusers.enumrights.changeprod Then
@@ -1779,10 +1779,10 @@ Public Class frmMeasurementDisplay
                         End If
 
                     Else
-                        If users.member(2).pin = users.disablingpin Then
-                            users.loggedin = 2
+                        If users.member(USER_ADMIN).pin = users.disablingpin Then
+                            users.loggedin = USER_ADMIN
                         Else
-                            users.loggedin = 4
+                            users.loggedin = USER_OPERATOR
                         End If
 
                         updateHeader()
@@ -1800,13 +1800,13 @@ Public Class frmMeasurementDisplay
                                 syslog.add(classsyslog.types.settings, "Reading configuration altered. (" & methodtoedit.summary & ")")
                             End If
                         End If
-                        users.loggedin = 0
+                        users.loggedin = USER_NOTLOGGEDIN
                         updateHeader()
 
                     End If
                 End If
 
-                If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Then users.loggedin = 0
+                If instrument.cfrenabled = 0 Or (users.loggedin <> USER_NOTLOGGEDIN And users.keeploggedin = 0) Then users.loggedin = USER_NOTLOGGEDIN
 
                 If Not methods.selected = previousselectedmode OrElse tempmeth.different(methods.items(methods.selected), False) Then
                     result.clear()
@@ -1841,14 +1841,14 @@ Public Class frmMeasurementDisplay
 
         loggedin = False
 
-        If users.loggedin = 0 Then allowlogin = True
+        If users.loggedin = USER_NOTLOGGEDIN Then allowlogin = True
 
-        If users.loggedin <> 0 And users.member(users.loggedin).rights And classusers.enumrights.method Then
+        If users.loggedin <> USER_NOTLOGGEDIN And users.member(users.loggedin).rights And classusers.enumrights.method Then
             editmethod = True
         Else
 
             If allowlogin Then
-                If users.member(2).pin <> users.disablingpin Then
+                If users.member(USER_ADMIN).pin <> users.disablingpin Then
                     frm_UIPasswordEntry.buttonheld = True
 
                     Dim gps As Graphics = Me.CreateGraphics() ' pass just GCD values into routine
@@ -2036,7 +2036,7 @@ Public Class frmMeasurementDisplay
 
         If users.loggedin > 0 Then
             showuserlogoutmessage = True
-            users.loggedin = 0
+            users.loggedin = USER_NOTLOGGEDIN
             updateHeader()
             timerLogoutMessage.Interval = 2000
             timerLogoutMessage.Enabled = True
@@ -2833,9 +2833,9 @@ Public Class frmMeasurementDisplay
                     allowed = False
                 End If
 
-            ElseIf users.member(2).pin <> users.disablingpin Then
+            ElseIf users.member(USER_ADMIN).pin <> users.disablingpin Then
                 allowed = users.login(lang.titles(2))
-                If allowed And users.loggedin <> 0 Then
+                If allowed And users.loggedin <> USER_NOTLOGGEDIN Then
                     updateHeader()
                     If users.member(users.loggedin).rights And (classusers.enumrights.zero Or classusers.enumrights.cal) Then
                         allowed = True
@@ -2846,7 +2846,7 @@ Public Class frmMeasurementDisplay
                 End If
 
             Else
-                users.loggedin = 2
+                users.loggedin = USER_ADMIN
                 allowed = True
                 loggedintemp = True
 
@@ -2855,8 +2855,8 @@ Public Class frmMeasurementDisplay
             If allowed Then
                 frmMenuCalibration.ShowDialog()
 
-                If loggedintemp Then users.loggedin = 0
-                If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedintemp Then users.loggedin = 0
+                If loggedintemp Then users.loggedin = USER_NOTLOGGEDIN
+                If instrument.cfrenabled = 0 Or (users.loggedin <> USER_NOTLOGGEDIN And users.keeploggedin = 0) Or loggedintemp Then users.loggedin = USER_NOTLOGGEDIN
             End If
 
             updateButtons(BUTTON_UP)
@@ -2898,9 +2898,9 @@ Public Class frmMeasurementDisplay
                     allowed = False
                 End If
             Else
-                If users.member(2).pin <> users.disablingpin Then
+                If users.member(USER_ADMIN).pin <> users.disablingpin Then
                     allowed = users.login(lang.titles(51))
-                    If allowed And users.loggedin <> 0 Then
+                    If allowed And users.loggedin <> USER_NOTLOGGEDIN Then
                         updateHeader()
                         If users.member(users.loggedin).rights And classusers.enumrights.setup Then
                             allowed = True
@@ -2911,7 +2911,7 @@ Public Class frmMeasurementDisplay
                     End If
                 Else
 
-                    users.loggedin = 2
+                    users.loggedin = USER_ADMIN
                     allowed = True
                     loggedin = True
 
@@ -2921,8 +2921,8 @@ Public Class frmMeasurementDisplay
             If allowed Then
                 frmMenuSetupRecording.ShowDialog()
 
-                If loggedin Then users.loggedin = 0
-                If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedin Then users.loggedin = 0
+                If loggedin Then users.loggedin = USER_NOTLOGGEDIN
+                If instrument.cfrenabled = 0 Or (users.loggedin <> USER_NOTLOGGEDIN And users.keeploggedin = 0) Or loggedin Then users.loggedin = USER_NOTLOGGEDIN
 
             End If
 
@@ -2950,9 +2950,9 @@ Public Class frmMeasurementDisplay
                     logininsuffientrights("Reading Menu")
                     allowed = False
                 End If
-            ElseIf users.member(2).pin <> users.disablingpin Then
+            ElseIf users.member(USER_ADMIN).pin <> users.disablingpin Then
                 allowed = users.login(lang.titles(18))
-                If allowed And users.loggedin <> 0 Then
+                If allowed And users.loggedin <> USER_NOTLOGGEDIN Then
                     updateHeader()
                     If users.member(users.loggedin).rights And classusers.enumrights.setup Then
                         allowed = True
@@ -2962,7 +2962,7 @@ Public Class frmMeasurementDisplay
                     End If
                 End If
             Else
-                users.loggedin = 2
+                users.loggedin = USER_ADMIN
                 allowed = True
                 loggedin = True
 
@@ -2970,8 +2970,8 @@ Public Class frmMeasurementDisplay
 
             If allowed Then
                 frmMenuSetupReading.ShowDialog()
-                If loggedin Then users.loggedin = 0
-                If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedin Then users.loggedin = 0
+                If loggedin Then users.loggedin = USER_NOTLOGGEDIN
+                If instrument.cfrenabled = 0 Or (users.loggedin <> USER_NOTLOGGEDIN And users.keeploggedin = 0) Or loggedin Then users.loggedin = USER_NOTLOGGEDIN
 
 
             End If
@@ -3001,9 +3001,9 @@ Public Class frmMeasurementDisplay
                     logininsuffientrights("Saved Results")
                     allowed = False
                 End If
-            ElseIf users.member(2).pin <> users.disablingpin Then
+            ElseIf users.member(USER_ADMIN).pin <> users.disablingpin Then
                 allowed = users.login(lang.names(13))
-                If allowed And users.loggedin <> 0 Then
+                If allowed And users.loggedin <> USER_NOTLOGGEDIN Then
                     updateHeader()
                     If users.member(users.loggedin).rights And classusers.enumrights.data Then
                         allowed = True
@@ -3013,7 +3013,7 @@ Public Class frmMeasurementDisplay
                     End If
                 End If
             Else
-                users.loggedin = 2
+                users.loggedin = USER_ADMIN
                 allowed = True
                 loggedin = True
 
@@ -3021,8 +3021,8 @@ Public Class frmMeasurementDisplay
 
             If allowed Then
                 frmMenuDataSaved.ShowDialog()
-                If loggedin Then users.loggedin = 0
-                If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedin Then users.loggedin = 0
+                If loggedin Then users.loggedin = USER_NOTLOGGEDIN
+                If instrument.cfrenabled = 0 Or (users.loggedin <> USER_NOTLOGGEDIN And users.keeploggedin = 0) Or loggedin Then users.loggedin = USER_NOTLOGGEDIN
             End If
 
             updateButtons(BUTTON_UP)
@@ -3035,7 +3035,7 @@ Public Class frmMeasurementDisplay
 
         End If
 
-        If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Then users.loggedin = 0
+        If instrument.cfrenabled = 0 Or (users.loggedin <> USER_NOTLOGGEDIN And users.keeploggedin = 0) Then users.loggedin = USER_NOTLOGGEDIN
 
         updateHeader()
         updateButtons(BUTTON_UP)
@@ -3152,10 +3152,10 @@ Public Class frmMeasurementDisplay
                 logininsuffientrights("Data Menu")
                 allowed = False
             End If
-        ElseIf users.member(2).pin <> users.disablingpin Then
+        ElseIf users.member(USER_ADMIN).pin <> users.disablingpin Then
             allowed = users.login(lang.titles(55))
             updateHeader()
-            If allowed And users.loggedin <> 0 Then
+            If allowed And users.loggedin <> USER_NOTLOGGEDIN Then
                 If users.member(users.loggedin).rights And classusers.enumrights.data Then
                     allowed = True
                 Else
@@ -3166,7 +3166,7 @@ Public Class frmMeasurementDisplay
                 allowed = False
             End If
         Else
-            users.loggedin = 2
+            users.loggedin = USER_ADMIN
             allowed = True
             loggedintemp = True
         End If
@@ -3175,7 +3175,7 @@ Public Class frmMeasurementDisplay
 
         If allowed Then frmMenuData.ShowDialog()
 
-        If instrument.cfrenabled = 0 Or (users.loggedin <> 0 And users.keeploggedin = 0) Or loggedintemp Then users.loggedin = 0
+        If instrument.cfrenabled = 0 Or (users.loggedin <> USER_NOTLOGGEDIN And users.keeploggedin = 0) Or loggedintemp Then users.loggedin = USER_NOTLOGGEDIN
         globalheadercolour = COLOUR_HEADER_SUCCESS
         globalheadericon = MENUICONS_HOMEONGREEN
 
