@@ -146,10 +146,10 @@ Public Class frmMenuDataSavedOptions
         picQuit.Size = New Size(216, 76)
         ' Quit and home use the ids -1 and -2 that the touch handlers test; menu rows carry their
         ' item index.
-        picQuit.Tag = -1
+        picQuit.Tag = MENU_BUTTONID_QUIT
         picHome.Location = New Point(248, 708)
         picHome.Size = New Size(216, 76)
-        picHome.Tag = -2
+        picHome.Tag = MENU_BUTTONID_HOME
         picHeader.Location = New Point(0, 0)
         picHeader.Size = New Size(480, 78)
 
@@ -235,16 +235,16 @@ Public Class frmMenuDataSavedOptions
         noclickevent = False
 
         ' Id 99 is handled only in Click, where it resets curpos to 0 without an action.
-        If itemnumber >= 0 And itemnumber <> 99 Then
+        If itemnumber >= 0 And itemnumber <> MENU_BUTTONID_DISABLED Then
             'pressed an item in the menu
             If menus.valuetouched(e.X, e.Y, sender, itemnumber) Then
                 MenuActions()
                 noclickevent = True
             End If
             menus.picMenuUpDown(sender, BUTTON_DOWN)
-        ElseIf itemnumber = -1 Then
+        ElseIf itemnumber = MENU_BUTTONID_QUIT Then
             updateQuitButton(BUTTON_DOWN, picQuit)
-        ElseIf itemnumber = -2 Then
+        ElseIf itemnumber = MENU_BUTTONID_HOME Then
             updateHomeButton(BUTTON_DOWN, picHome)
         End If
     End Sub
@@ -252,12 +252,12 @@ Public Class frmMenuDataSavedOptions
     Private Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles picMenu0.MouseUp, picMenu1.MouseUp, picMenu2.MouseUp, picMenu3.MouseUp, picMenu4.MouseUp, picMenu5.MouseUp, picMenu6.MouseUp, picQuit.MouseUp, picHome.MouseUp
         Dim itemnumber As Integer = menus.buttonid(sender)
 
-        If itemnumber >= 0 And itemnumber <> 99 Then
+        If itemnumber >= 0 And itemnumber <> MENU_BUTTONID_DISABLED Then
             'pressed an item in the menu
             menus.picMenuUpDown(sender, BUTTON_UP)
-        ElseIf itemnumber = -1 Then
+        ElseIf itemnumber = MENU_BUTTONID_QUIT Then
             updateQuitButton(BUTTON_UP, picQuit)
-        ElseIf itemnumber = -2 Then
+        ElseIf itemnumber = MENU_BUTTONID_HOME Then
             updateHomeButton(BUTTON_UP, picHome)
         End If
     End Sub
@@ -265,21 +265,21 @@ Public Class frmMenuDataSavedOptions
     Private Sub picMenuItems_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles picMenu0.Click, picMenu1.Click, picMenu2.Click, picMenu3.Click, picMenu4.Click, picMenu5.Click, picMenu6.Click, picQuit.Click, picHome.Click
         If noclickevent Then Exit Sub
         Dim itemnumber As Integer = menus.buttonid(sender)
-        If itemnumber = -1 Then
+        If itemnumber = MENU_BUTTONID_QUIT Then
             'quit button
             menus.action = classmenu.menuaction.quit
-        ElseIf itemnumber = -2 Then
+        ElseIf itemnumber = MENU_BUTTONID_HOME Then
             'home button
             menus.action = classmenu.menuaction.quit
             menus.quittomeasurementdisplay = True
-        ElseIf itemnumber = 99 Then
+        ElseIf itemnumber = MENU_BUTTONID_DISABLED Then
             menus.curpos = 0
             menus.action = classmenu.menuaction.none
         Else
             menus.curpos = itemnumber
             menus.action = classmenu.menuaction.selected
         End If
-        If itemnumber <> 99 Then MenuActions()
+        If itemnumber <> MENU_BUTTONID_DISABLED Then MenuActions()
     End Sub
 
     Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick

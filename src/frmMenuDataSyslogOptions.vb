@@ -167,10 +167,10 @@ Public Class frmMenuDataSyslogOptions
         picSeparator.Size = New Size(480, 4)
         picQuit.Location = New Point(16, 708)
         picQuit.Size = New Size(216, 76)
-        picQuit.Tag = -1
+        picQuit.Tag = globals.MENU_BUTTONID_QUIT
         picHome.Location = New Point(248, 708)
         picHome.Size = New Size(216, 76)
-        picHome.Tag = -2
+        picHome.Tag = globals.MENU_BUTTONID_HOME
         picHeader.Location = New Point(0, 0)
         picHeader.Size = New Size(480, 78)
 
@@ -278,26 +278,26 @@ Public Class frmMenuDataSyslogOptions
         ' Click that follows, so one touch never runs MenuActions twice.
         noclickevent = False
         ' An item id of 99 gets no pressed look. A Click on it only resets curpos to 0.
-        If itemnumber >= 0 And itemnumber <> 99 Then
+        If itemnumber >= 0 And itemnumber <> globals.MENU_BUTTONID_DISABLED Then
             If globals.menus.valuetouched(e.X, e.Y, sender, itemnumber) Then
                 MenuActions()
                 noclickevent = True
             End If
             globals.menus.picMenuUpDown(CType(sender, PictureBox), globals.BUTTON_DOWN)
-        ElseIf itemnumber = -1 Then
+        ElseIf itemnumber = globals.MENU_BUTTONID_QUIT Then
             updateQuitButton(globals.BUTTON_DOWN, Me.picQuit)
-        ElseIf itemnumber = -2 Then
+        ElseIf itemnumber = globals.MENU_BUTTONID_HOME Then
             updateHomeButton(globals.BUTTON_DOWN, Me.picHome)
         End If
     End Sub
 
     Private Sub picMenuItems_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles picMenu0.MouseUp, picMenu1.MouseUp, picMenu2.MouseUp, picMenu3.MouseUp, picMenu4.MouseUp, picMenu5.MouseUp, picMenu6.MouseUp, picQuit.MouseUp, picHome.MouseUp
         Dim itemnumber As Integer = globals.menus.buttonid(sender)
-        If itemnumber >= 0 And itemnumber <> 99 Then
+        If itemnumber >= 0 And itemnumber <> globals.MENU_BUTTONID_DISABLED Then
             globals.menus.picMenuUpDown(CType(sender, PictureBox), globals.BUTTON_UP)
-        ElseIf itemnumber = -1 Then
+        ElseIf itemnumber = globals.MENU_BUTTONID_QUIT Then
             updateQuitButton(globals.BUTTON_UP, Me.picQuit)
-        ElseIf itemnumber = -2 Then
+        ElseIf itemnumber = globals.MENU_BUTTONID_HOME Then
             updateHomeButton(globals.BUTTON_UP, Me.picHome)
         End If
 
@@ -309,20 +309,20 @@ Public Class frmMenuDataSyslogOptions
         If Not noclickevent Then
             itemnumber = globals.menus.buttonid(sender)
 
-            If itemnumber = -1 Then
+            If itemnumber = globals.MENU_BUTTONID_QUIT Then
                 ' picBack was touched
                 globals.menus.action = classmenu.menuaction.quit
-            ElseIf itemnumber = -2 Then
+            ElseIf itemnumber = globals.MENU_BUTTONID_HOME Then
                 globals.menus.action = classmenu.menuaction.quit
                 globals.menus.quittomeasurementdisplay = True
-            ElseIf itemnumber <> 99 Then
+            ElseIf itemnumber <> globals.MENU_BUTTONID_DISABLED Then
                 globals.menus.curpos = itemnumber
                 globals.menus.action = classmenu.menuaction.selected
             Else
                 globals.menus.curpos = 0
                 globals.menus.action = classmenu.menuaction.none
             End If
-            If itemnumber <> 99 Then
+            If itemnumber <> globals.MENU_BUTTONID_DISABLED Then
                 MenuActions()
             End If
 
